@@ -1,0 +1,6 @@
+Module ExampleSpe
+    Public Function RunSpe(ByVal job As String, ByVal args As String()) As Integer
+        Console.WriteLine("not joined yet")
+        Return 1
+    End Function
+End Module

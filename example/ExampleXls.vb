@@ -1,0 +1,6 @@
+Module ExampleXls
+    Public Function RunXls(ByVal job As String, ByVal args As String()) As Integer
+        Console.WriteLine("not joined yet")
+        Return 1
+    End Function
+End Module

@@ -1,0 +1,1 @@
+namespace C1.C1Excel { public class Placeholder {} }

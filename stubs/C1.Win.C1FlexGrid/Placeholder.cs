@@ -1,0 +1,1 @@
+namespace C1.Win.C1FlexGrid { public class Placeholder {} }

@@ -1,0 +1,21 @@
+#!/bin/bash
+# Builds the solution and runs every test project under Mono (inside Xvfb, for the forms),
+# then prints one closing line "N passed, N failed".
+set -u
+cd "$(dirname "$0")/.."
+export MONO_IOMAP=all
+dotnet build EldeBex.slnx -v q -nologo || exit 1
+runner=$(ls -d ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
+total=0; failed=0; rc=0
+for dll in tests/*/bin/Debug/*.Tests.dll; do
+  out=$(timeout 900 xvfb-run -a mono "$runner" "$dll" -noshadow -parallel none 2>&1); r=$?
+  echo "$out"
+  line=$(echo "$out" | grep -E '^ *=== TEST EXECUTION SUMMARY ===' -A 20 | grep -E 'Total: *[0-9]+' | tail -1)
+  t=$(echo "$line" | sed -nE 's/.*Total: *([0-9]+).*/\1/p'); f=$(echo "$line" | sed -nE 's/.*Failed: *([0-9]+).*/\1/p')
+  e=$(echo "$line" | sed -nE 's/.*Errors: *([0-9]+).*/\1/p')
+  [ -z "$t" ] && { echo "no result from $dll (exit $r)"; rc=1; continue; }
+  total=$((total + t)); failed=$((failed + f + ${e:-0}))
+  [ $r -ne 0 ] && rc=1
+done
+echo "$((total - failed)) passed, $failed failed"
+[ $failed -eq 0 ] && exit $rc || exit 1
