@@ -8,10 +8,10 @@ Module Program
         Dim rest As String() = args.Skip(1).ToArray()
         Select Case If(args.Length > 0, args(0), "")
             Case "xls", "xls-list" : Return RunXls(args(0), rest)
-            Case "spe", "spe-form", "spe-vals" : Return RunSpe(args(0), rest)
+            Case "spe", "spe-form", "spe-vals", "spe-before" : Return RunSpe(args(0), rest)
             Case "pdf" : Return RunPdf(args(0), rest)
         End Select
-        Console.WriteLine("usage: Example.exe xls|xls-list|spe|spe-form|spe-vals|pdf ...")
+        Console.WriteLine("usage: Example.exe xls|xls-list|spe|spe-form|spe-vals|spe-before|pdf ...")
         Return 2
     End Function
 End Module

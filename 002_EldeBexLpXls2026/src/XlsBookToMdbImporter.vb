@@ -593,7 +593,6 @@ Public Class XlsBookToMdbImporter
                             ' holds a usable code, that row is left out of the text and the code
                             ' is stored instead. For example, "a", "b", "" and "施工歩掛表(X-3)" give
                             ' Koumoku "a b" and code 3 under eDaika1.
-                            If ThatsNull(.Item(nRow2 + 3, 7).Text) <> "" Then
                                 '; USER-使用歩掛欄にあるUserCode
                                 Dim nUserCode As Integer
                                 Dim eUserCodeOf As GEnumReport
@@ -605,7 +604,6 @@ Public Class XlsBookToMdbImporter
                                     sUSP(UtiwakePos.DaikaHoyouhyoNo) = nUserCode
                                     sUSP(UtiwakePos.DaikaReportId) = eUserCodeOf
                                 End If
-                            End If
                             Call SaveDBLineData(eReport, nReportNo, nLine, nSheetIndex, sUSP)
                         End If
                     End If
@@ -658,7 +656,7 @@ Public Class XlsBookToMdbImporter
 
             nRow = .Rows.Count
 
-            Dim nReportNo As Integer = gclsDbWork.ExecuteScalarInteger("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & ThatsNullNum(GEnumReport.eDaika1).ToString) + 1 ' ・・・変換前ファイル上の「頁」単位であり、Mdbファイル上の「頁」単位ではない
+            Dim nReportNo As Integer = gclsDbWork.ExecuteScalarInteger("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & ThatsNullNum(eReport).ToString) + 1 ' ・・・変換前ファイル上の「頁」単位であり、Mdbファイル上の「頁」単位ではない
             nSheetIndex = lSheetNumber
             Dim nLine As Integer = 1
             nRow2 = 1
@@ -729,7 +727,6 @@ Public Class XlsBookToMdbImporter
 
                             ' The usage column is column 6 on this sheet. The join-or-code rule is
                             ' the same as in XlsToMdbDaika.
-                            If ThatsNull(.Item(nRow2 + 3, 6).Text) <> "" Then
                                 '; USER-使用歩掛欄にあるUserCode
                                 Dim nUserCode As Integer
                                 Dim eUserCodeOf As GEnumReport
@@ -741,7 +738,6 @@ Public Class XlsBookToMdbImporter
                                     sUSP(UtiwakePos.DaikaHoyouhyoNo) = nUserCode
                                     sUSP(UtiwakePos.DaikaReportId) = eUserCodeOf
                                 End If
-                            End If
                             Call SaveDBLineData(eReport, nReportNo, nLine, nSheetIndex, sUSP)
                         End If
                     End If

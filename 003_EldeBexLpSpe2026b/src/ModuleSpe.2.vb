@@ -51,25 +51,25 @@ Partial Module ModuleSpe
                 MakePlantValData = "-1"
                 Exit Function
             End If
-            aVal.Code = ModuleSpeProc.ThatsNull(aTable.Rows(0)("Code"))
-            aVal.vName = ModuleSpeProc.ThatsNull(aTable.Rows(0)("vName"))
-            aVal.vStand = ModuleSpeProc.ThatsNull(aTable.Rows(0)("vStand"))
-            aVal.vQuite = ModuleSpeProc.ThatsNull(aTable.Rows(0)("vQuite"))
-            aVal.vUnit = ModuleSpeProc.ThatsNull(aTable.Rows(0)("vUnit"))
-            aVal.Zappi = ModuleSpeProc.ThatsNull(aTable.Rows(0)("Zappi"))
+            aVal.Code = ModuleProc.ThatsNull(aTable.Rows(0)("Code"))
+            aVal.vName = ModuleProc.ThatsNull(aTable.Rows(0)("vName"))
+            aVal.vStand = ModuleProc.ThatsNull(aTable.Rows(0)("vStand"))
+            aVal.vQuite = ModuleProc.ThatsNull(aTable.Rows(0)("vQuite"))
+            aVal.vUnit = ModuleProc.ThatsNull(aTable.Rows(0)("vUnit"))
+            aVal.Zappi = ModuleProc.ThatsNull(aTable.Rows(0)("Zappi"))
             aVal.OutLine = ""
-            aVal.ReCode = ModuleSpeProc.ThatsNull(aTable.Rows(0)("ReCode"))
-            aVal.UserCode = ModuleSpeProc.ThatsNull(aTable.Rows(0)("UserCode"))
-            aVal.Reference = ModuleSpeProc.ThatsNull(aTable.Rows(0)("Reference"))
-            aVal.MakeDay = ModuleSpeProc.ThatsNull(aTable.Rows(0)("MakeDay"))
-            aVal.Search1 = ModuleSpeProc.ThatsNull(aTable.Rows(0)("Search1"))
-            aVal.Search2 = ModuleSpeProc.ThatsNull(aTable.Rows(0)("Search2"))
-            aVal.Search3 = ModuleSpeProc.ThatsNull(aTable.Rows(0)("Search3"))
-            aVal.Message1 = ModuleSpeProc.ThatsNull(aTable.Rows(0)("Message1"))
-            aVal.Message2 = ModuleSpeProc.ThatsNull(aTable.Rows(0)("Message2"))
+            aVal.ReCode = ModuleProc.ThatsNull(aTable.Rows(0)("ReCode"))
+            aVal.UserCode = ModuleProc.ThatsNull(aTable.Rows(0)("UserCode"))
+            aVal.Reference = ModuleProc.ThatsNull(aTable.Rows(0)("Reference"))
+            aVal.MakeDay = ModuleProc.ThatsNull(aTable.Rows(0)("MakeDay"))
+            aVal.Search1 = ModuleProc.ThatsNull(aTable.Rows(0)("Search1"))
+            aVal.Search2 = ModuleProc.ThatsNull(aTable.Rows(0)("Search2"))
+            aVal.Search3 = ModuleProc.ThatsNull(aTable.Rows(0)("Search3"))
+            aVal.Message1 = ModuleProc.ThatsNull(aTable.Rows(0)("Message1"))
+            aVal.Message2 = ModuleProc.ThatsNull(aTable.Rows(0)("Message2"))
             ' JPer defaults to 0 when null. An existing record under the derived code may replace
             ' it later.
-            aVal.ProcessRate = ModuleSpeProc.ThatsNullCur(aTable.Rows(0)("JPer"), 0)
+            aVal.ProcessRate = ModuleProc.ThatsNullCur(aTable.Rows(0)("JPer"), 0)
         End Using
 
         '備考を入れる
@@ -77,8 +77,8 @@ Partial Module ModuleSpe
             Case "90410"
                 ' Characters 8 to 12 of the code, read as a number, decide whether the note is
                 ' added (5 and above).
-                If ModuleSpeProc.ThatsNullCur(Mid(sValCode, 8, 5), 0) >= 5 Then
-                    If ModuleSpeProc.ThatsNullCur(Mid(sValCode, 8, 5), 0) < 60 Then
+                If ModuleProc.ThatsNullCur(Mid(sValCode, 8, 5), 0) >= 5 Then
+                    If ModuleProc.ThatsNullCur(Mid(sValCode, 8, 5), 0) < 60 Then
                         aVal.Message2 = "補植において枯木の撤去を行った場合、枯木の運搬は含まれるが処分費は別途計上すること。"
                     Else
                         aVal.Message2 = "補植において枯木の撤去を行った場合、枯木の運搬は含まれるが処分費は別途計上すること。"
@@ -95,7 +95,7 @@ Partial Module ModuleSpe
         ' Characters 7 to 12 of the code are read as a number and multiplied by 0.01; "000150"
         ' gives 1.5. This value selects Planttable rows by HC and picks the scale band for "10"
         ' rows.
-        wCur = ModuleSpeProc.ThatsNullCur(Mid(sValCode, 7, 6), 0) * 0.01
+        wCur = ModuleProc.ThatsNullCur(Mid(sValCode, 7, 6), 0) * 0.01
         SearchWork3 = ""
 
         '2018.2.19.溝渠工は補正なし
@@ -148,17 +148,17 @@ Partial Module ModuleSpe
             If aTable IsNot Nothing AndAlso aTable.Rows.Count > 0 Then
                 For nCnt = 0 To aTable.Rows.Count - 1
                     '配植データ用
-                    Dim svalcol As Decimal = ModuleSpeProc.ThatsNullNum(aTable.Rows(nCnt)("Col"), 0)
+                    Dim svalcol As Decimal = ModuleProc.ThatsNullNum(aTable.Rows(nCnt)("Col"), 0)
                     ' Col 0 to 49 build the base list in order, Col 50 to 98 edit that list when
                     ' conditions match, and other Col values are ignored.
                     If svalcol >= 0 AndAlso svalcol <= 49 Then
-                        If Len(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Code"))) > 0 Then
-                            Select Case ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Code"))
+                        If Len(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Code"))) > 0 Then
+                            Select Case ModuleProc.ThatsNull(aTable.Rows(nCnt)("Code"))
                                 ' A misc-cost row changes one Zappi percentage slot instead of
                                 ' adding a line.
                                 Case "5"    '雑費
                                     Dim n5 As Integer = 1
-                                    Dim nArch As Integer = ModuleSpeProc.ThatsNullInt(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 3), 0)
+                                    Dim nArch As Integer = ModuleProc.ThatsNullInt(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 3), 0)
                                     SearchWork = ""
                                     sSearch1 = ""
                                     ' The trailing comma makes sure the loop flushes the last
@@ -179,9 +179,9 @@ Partial Module ModuleSpe
                                                     ' + 100) × 0.01 − 100. Example: stored 10 and row 5
                                                     ' give 110 × 105 × 0.01 − 100 = 15.50. With nothing
                                                     ' stored, the row value is used as it is.
-                                                    sSearch1 = sSearch1 & ModuleSpeProc.FormatNumericDecimal(((ModuleSpeProc.ThatsNullCur(SearchWork, 0) + 100) * (ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), 0) + 100)) * 0.01 - 100, "0.00") + ","
+                                                    sSearch1 = sSearch1 & ModuleProc.FormatNumericDecimal(((ModuleProc.ThatsNullCur(SearchWork, 0) + 100) * (ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), 0) + 100)) * 0.01 - 100, "0.00") + ","
                                                 Else
-                                                    sSearch1 = sSearch1 & ModuleSpeProc.FormatNumericDecimal(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), "0.00") + ","
+                                                    sSearch1 = sSearch1 & ModuleProc.FormatNumericDecimal(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), "0.00") + ","
                                                 End If
                                             Else
                                                 sSearch1 = sSearch1 & SearchWork & ","
@@ -203,7 +203,7 @@ Partial Module ModuleSpe
                                     aZappiFlag = True
                                     Dim wDai As Decimal
                                     Dim wDaiZap As String
-                                    If ModuleSpeProc.ThatsNullInt(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 0) = 1 Then
+                                    If ModuleProc.ThatsNullInt(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 0) = 1 Then
                                         wDai = gcPlantZappiKenchikuJyumoku
                                         wDaiZap = gtCriCodeRange.ZappiKenchikuJyumoku
                                     Else
@@ -226,14 +226,14 @@ Partial Module ModuleSpe
                                     aValWork.OutLine(nMakeFlag) = ""
                                     ' The rate and its code are appended to Zappi as a new field
                                     ' in the form "rate;code".
-                                    aVal.Zappi = aVal.Zappi + "," + ModuleSpeProc.FormatNumericDecimal(wDai, "0.00") + ";" + wDaiZap
+                                    aVal.Zappi = aVal.Zappi + "," + ModuleProc.FormatNumericDecimal(wDai, "0.00") + ";" + wDaiZap
                                 Case "32" '雑工
                                     aZappiFlag = True
 
                                     Dim wDai As Decimal
                                     Dim wDaiZap As String
                                     Dim swkZappi As String
-                                    Dim hai As Integer = ModuleSpeProc.ThatsNullInt(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 0)
+                                    Dim hai As Integer = ModuleProc.ThatsNullInt(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 0)
                                     If hai = 1 Then
                                         wDai = gcPlantZappiKenchikuNotRoumu
                                         wDaiZap = gtCriCodeRange.ZappiKenchikuNotRoumu
@@ -262,12 +262,12 @@ Partial Module ModuleSpe
                                     aValWork.Code(nMakeFlag) = wDaiZap  '雑工
                                     aValWork.Quantity(nMakeFlag) = 1
                                     aValWork.OutLine(nMakeFlag) = ""
-                                    aVal.Zappi = aVal.Zappi + "," + ModuleSpeProc.FormatNumericDecimal(wDai, "0.00") + ";" + wDaiZap
+                                    aVal.Zappi = aVal.Zappi + "," + ModuleProc.FormatNumericDecimal(wDai, "0.00") + ";" + wDaiZap
 
                                 Case Else
-                                    aValWork.Zappi(nMakeFlag) = ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Zappi"))
-                                    aValWork.Code(nMakeFlag) = ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Code"))
-                                    aValWork.Quantity(nMakeFlag) = CDec(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")))
+                                    aValWork.Zappi(nMakeFlag) = ModuleProc.ThatsNull(aTable.Rows(nCnt)("Zappi"))
+                                    aValWork.Code(nMakeFlag) = ModuleProc.ThatsNull(aTable.Rows(nCnt)("Code"))
+                                    aValWork.Quantity(nMakeFlag) = CDec(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")))
                                     aValWork.OutLine(nMakeFlag) = ""
                             End Select
                             nMakeFlag = nMakeFlag + 1
@@ -283,17 +283,17 @@ Partial Module ModuleSpe
                         End If
                         ' Only structure rows whose Number contains ";" are evaluated; the others
                         ' only advance the bit counter.
-                        If InStr(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), ";") Then
+                        If InStr(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), ";") Then
                             If Not aTableCOL Is Nothing Then
                                 For nCnt2 = 0 To aTableCOL.Rows.Count - 1
                                     ' The HC = 0 row of the same Col supplies the condition tags
                                     ' (Code), the label delimiters (Disp) and the exclusion tags
                                     ' (Zappi). Without a match, the previous row's values stay in
                                     ' force.
-                                    If ModuleSpeProc.ThatsNull(aTableCOL.Rows(nCnt2)("Col")) = ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Col")) Then
-                                        sSearch2 = ModuleSpeProc.ThatsNull(aTableCOL.Rows(nCnt2)("Code"))
-                                        sPlantDisp = ModuleSpeProc.ThatsNull(aTableCOL.Rows(nCnt2)("Disp"))
-                                        SearchWork3 = ModuleSpeProc.ThatsNull(aTableCOL.Rows(nCnt2)("Zappi"))
+                                    If ModuleProc.ThatsNull(aTableCOL.Rows(nCnt2)("Col")) = ModuleProc.ThatsNull(aTable.Rows(nCnt)("Col")) Then
+                                        sSearch2 = ModuleProc.ThatsNull(aTableCOL.Rows(nCnt2)("Code"))
+                                        sPlantDisp = ModuleProc.ThatsNull(aTableCOL.Rows(nCnt2)("Disp"))
+                                        SearchWork3 = ModuleProc.ThatsNull(aTableCOL.Rows(nCnt2)("Zappi"))
                                         Exit For
                                     End If
                                 Next
@@ -326,7 +326,7 @@ Partial Module ModuleSpe
                                 End If
                                 ' Number item 3 is a 1-based row position; subtracting 1 gives the
                                 ' ID to look for.
-                                nMakeFlag = CInt(ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 3), 0) - 1)
+                                nMakeFlag = CInt(ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 3), 0) - 1)
                                 For nCnt3 = 0 To 39
                                     If aValWork.ID(nCnt3) >= nMakeFlag Then
                                         Exit For
@@ -341,7 +341,7 @@ Partial Module ModuleSpe
                                 ' and 5 misc percentage, 10 scale band, 21 add, 22 multiply, 25
                                 ' alternative choice. Codes 100 and above are step values read
                                 ' from the conditions.
-                                Select Case ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 2)
+                                Select Case ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 2)
                                     Case "1"
                                         ' Replace needs an exact ID match, unlike the at-or-above
                                         ' search just before it.
@@ -349,9 +349,9 @@ Partial Module ModuleSpe
                                             If aValWork.ID(nCnt3) = nMakeFlag Then Exit For
                                         Next
                                         If nCnt3 = 40 Then Exit For
-                                        aValWork.Zappi(nCnt3) = ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Zappi"))
-                                        aValWork.Code(nCnt3) = ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Code"))
-                                        aValWork.Quantity(nCnt3) = ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), 0)
+                                        aValWork.Zappi(nCnt3) = ModuleProc.ThatsNull(aTable.Rows(nCnt)("Zappi"))
+                                        aValWork.Code(nCnt3) = ModuleProc.ThatsNull(aTable.Rows(nCnt)("Code"))
+                                        aValWork.Quantity(nCnt3) = ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), 0)
                                         aValWork.OutLine(nCnt3) = ""
                                         '2000.3.23
                                     Case "2"
@@ -368,10 +368,10 @@ Partial Module ModuleSpe
                                             aValWork.OutLine(nCnt4 + 1) = aValWork.OutLine(nCnt4)
                                         Next
                                         '項目を挿入
-                                        aValWork.Zappi(nCnt3) = ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Zappi"))
+                                        aValWork.Zappi(nCnt3) = ModuleProc.ThatsNull(aTable.Rows(nCnt)("Zappi"))
                                         aValWork.ID(nCnt3) = -1
-                                        aValWork.Code(nCnt3) = ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Code"))
-                                        aValWork.Quantity(nCnt3) = ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), 0)
+                                        aValWork.Code(nCnt3) = ModuleProc.ThatsNull(aTable.Rows(nCnt)("Code"))
+                                        aValWork.Quantity(nCnt3) = ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), 0)
                                         aValWork.OutLine(nCnt3) = ""
                                     Case "3"
                                         For nCnt3 = 0 To 39
@@ -406,9 +406,9 @@ Partial Module ModuleSpe
                                             If Mid(aVal.Zappi, nCnt2, 1) = "," Then
                                                 If nMakeFlag = nCnt3 Then
                                                     If Val(SearchWork) <> 0 Then
-                                                        sSearch1 = sSearch1 & ModuleSpeProc.FormatNumericDecimal(((ModuleSpeProc.ThatsNullCur(SearchWork, 0) + 100) * (ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), 0) * 100)) * 0.01 - 100, "0.00") + ","
+                                                        sSearch1 = sSearch1 & ModuleProc.FormatNumericDecimal(((ModuleProc.ThatsNullCur(SearchWork, 0) + 100) * (ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), 0) * 100)) * 0.01 - 100, "0.00") + ","
                                                     Else
-                                                        sSearch1 = sSearch1 & ModuleSpeProc.FormatNumericDecimal(ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), 0) * 100 - 100, "0.00") + ","
+                                                        sSearch1 = sSearch1 & ModuleProc.FormatNumericDecimal(ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), 0) * 100 - 100, "0.00") + ","
                                                     End If
                                                 Else
                                                     sSearch1 = sSearch1 + SearchWork + ","
@@ -422,7 +422,7 @@ Partial Module ModuleSpe
                                         aVal.Zappi = Left(sSearch1, Len(sSearch1) - 1)
                                     Case "5"    '雑費
                                         nMakeFlag = 1
-                                        nCnt3 = ModuleSpeProc.ThatsNullInt(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 3), 0)
+                                        nCnt3 = ModuleProc.ThatsNullInt(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 3), 0)
                                         SearchWork = ""
                                         sSearch1 = ""
                                         aVal.Zappi = aVal.Zappi & IIf(Right(aVal.Zappi, 1) = ",", "", ",")
@@ -432,13 +432,13 @@ Partial Module ModuleSpe
                                                 If nMakeFlag = nCnt3 Then
                                                     ' An item 1 of "0" forces the slot to 0.00, whatever
                                                     ' was stored.
-                                                    If ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1) = "0" Then
+                                                    If ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1) = "0" Then
                                                         sSearch1 = sSearch1 + "0.00,"
                                                     Else
                                                         If Val(SearchWork) <> 0 Then
-                                                            sSearch1 = sSearch1 & ModuleSpeProc.FormatNumericDecimal(((ModuleSpeProc.ThatsNullCur(SearchWork, 0) + 100) * (ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), 0) + 100)) * 0.01 - 100, "0.00") + ","
+                                                            sSearch1 = sSearch1 & ModuleProc.FormatNumericDecimal(((ModuleProc.ThatsNullCur(SearchWork, 0) + 100) * (ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), 0) + 100)) * 0.01 - 100, "0.00") + ","
                                                         Else
-                                                            sSearch1 = sSearch1 & ModuleSpeProc.FormatNumericDecimal(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), "0.00") + ","
+                                                            sSearch1 = sSearch1 & ModuleProc.FormatNumericDecimal(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), "0.00") + ","
                                                         End If
                                                     End If
                                                 Else
@@ -463,25 +463,25 @@ Partial Module ModuleSpe
                                                 If wCur < 0.02 Then
                                                     '計算不要
                                                 ElseIf wCur < 0.05 Then
-                                                    If aSpeCur(0) >= ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 4), 0) And aSpeCur(0) < ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 5), 0) Then
+                                                    If aSpeCur(0) >= ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 4), 0) And aSpeCur(0) < ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 5), 0) Then
                                                     Else
                                                         GoTo EntryNextContinue
                                                     End If
                                                     sSearch2 = "YES"
                                                 ElseIf wCur < 0.6 Then
-                                                    If aSpeCur(1) >= ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 4), 0) And aSpeCur(1) < ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 5), 0) Then
+                                                    If aSpeCur(1) >= ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 4), 0) And aSpeCur(1) < ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 5), 0) Then
                                                     Else
                                                         GoTo EntryNextContinue
                                                     End If
                                                     sSearch2 = "YES"
                                                 ElseIf wCur < 3 Then
-                                                    If aSpeCur(2) >= ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 4), 0) And aSpeCur(2) < ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 5), 0) Then
+                                                    If aSpeCur(2) >= ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 4), 0) And aSpeCur(2) < ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 5), 0) Then
                                                     Else
                                                         GoTo EntryNextContinue
                                                     End If
                                                     sSearch2 = "YES"
                                                 Else
-                                                    If aSpeCur(3) >= ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 4), 0) And aSpeCur(3) < ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 5), 0) Then
+                                                    If aSpeCur(3) >= ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 4), 0) And aSpeCur(3) < ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 5), 0) Then
                                                     Else
                                                         GoTo EntryNextContinue
                                                     End If
@@ -491,25 +491,25 @@ Partial Module ModuleSpe
                                                 If wCur < 0.02 Then
                                                     '計算不要
                                                 ElseIf wCur < 0.05 Then
-                                                    If aSpeCur(0) >= ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 4), 0) And aSpeCur(0) < ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 5), 0) Then
+                                                    If aSpeCur(0) >= ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 4), 0) And aSpeCur(0) < ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 5), 0) Then
                                                     Else
                                                         GoTo EntryNextContinue
                                                     End If
                                                     sSearch2 = "YES"
                                                 ElseIf wCur < 0.6 Then
-                                                    If aSpeCur(1) >= ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 4), 0) And aSpeCur(1) < ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 5), 0) Then
+                                                    If aSpeCur(1) >= ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 4), 0) And aSpeCur(1) < ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 5), 0) Then
                                                     Else
                                                         GoTo EntryNextContinue
                                                     End If
                                                     sSearch2 = "YES"
                                                 ElseIf wCur < 3 Then
-                                                    If aSpeCur(2) >= ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 4), 0) And aSpeCur(2) < ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 5), 0) Then
+                                                    If aSpeCur(2) >= ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 4), 0) And aSpeCur(2) < ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 5), 0) Then
                                                     Else
                                                         GoTo EntryNextContinue
                                                     End If
                                                     sSearch2 = "YES"
                                                 Else
-                                                    If aSpeCur(3) >= ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 4), 0) And aSpeCur(3) < ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 5), 0) Then
+                                                    If aSpeCur(3) >= ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 4), 0) And aSpeCur(3) < ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 5), 0) Then
                                                     Else
                                                         GoTo EntryNextContinue
                                                     End If
@@ -519,19 +519,19 @@ Partial Module ModuleSpe
                                                 If wCur < 0.02 Then
                                                     '計算不要
                                                 ElseIf wCur < 0.05 Then
-                                                    If aSpeCur(0) >= ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 4), 0) And aSpeCur(0) < ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 5), 0) Then
+                                                    If aSpeCur(0) >= ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 4), 0) And aSpeCur(0) < ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 5), 0) Then
                                                         sSearch2 = "YES"
                                                     End If
                                                 ElseIf wCur < 0.6 Then
-                                                    If aSpeCur(1) >= ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 4), 0) And aSpeCur(1) < ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 5), 0) Then
+                                                    If aSpeCur(1) >= ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 4), 0) And aSpeCur(1) < ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 5), 0) Then
                                                         sSearch2 = "YES"
                                                     End If
                                                 ElseIf wCur < 3 Then
-                                                    If aSpeCur(2) >= ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 4), 0) And aSpeCur(2) < ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 5), 0) Then
+                                                    If aSpeCur(2) >= ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 4), 0) And aSpeCur(2) < ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 5), 0) Then
                                                         sSearch2 = "YES"
                                                     End If
                                                 Else
-                                                    If aSpeCur(3) >= ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 4), 0) And aSpeCur(3) < ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 5), 0) Then
+                                                    If aSpeCur(3) >= ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 4), 0) And aSpeCur(3) < ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 5), 0) Then
                                                         sSearch2 = "YES"
                                                     End If
                                                 End If
@@ -554,9 +554,9 @@ Partial Module ModuleSpe
                                             If Mid(aVal.Zappi, nCnt2, 1) = "," Then
                                                 If nMakeFlag = nCnt3 Then
                                                     If Val(SearchWork) <> 0 Then
-                                                        sSearch1 = sSearch1 & ModuleSpeProc.FormatNumericDecimal(((ModuleSpeProc.ThatsNullCur(SearchWork, 0) + 100) * (ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), 0) + 100)) * 0.01 - 100, "0.00") + ","
+                                                        sSearch1 = sSearch1 & ModuleProc.FormatNumericDecimal(((ModuleProc.ThatsNullCur(SearchWork, 0) + 100) * (ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), 0) + 100)) * 0.01 - 100, "0.00") + ","
                                                     Else
-                                                        sSearch1 = sSearch1 & ModuleSpeProc.FormatNumericDecimal(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), "0.00") + ","
+                                                        sSearch1 = sSearch1 & ModuleProc.FormatNumericDecimal(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), "0.00") + ","
                                                     End If
                                                 Else
                                                     sSearch1 = sSearch1 + SearchWork + ","
@@ -568,20 +568,20 @@ Partial Module ModuleSpe
                                             End If
                                         Next
                                         aVal.Zappi = Left(sSearch1, Len(sSearch1) - 1)
-                                        nMakeFlag = CInt(ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 6), 0) - 1)
+                                        nMakeFlag = CInt(ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 6), 0) - 1)
                                         For nCnt3 = 0 To 39
                                             If aValWork.ID(nCnt3) >= nMakeFlag Then Exit For
                                         Next
                                         If nCnt3 = 40 Then Exit For
-                                        aValWork.Zappi(nCnt3) = ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Zappi"))
-                                        aValWork.Code(nCnt3) = ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Code"))
+                                        aValWork.Zappi(nCnt3) = ModuleProc.ThatsNull(aTable.Rows(nCnt)("Zappi"))
+                                        aValWork.Code(nCnt3) = ModuleProc.ThatsNull(aTable.Rows(nCnt)("Code"))
                                         ' Narrowing makes a full-width percent sign count as "%".
                                         ' In that case item 1 is a percentage, so 15 becomes 0.15.
-                                        aValWork.Quantity(nCnt3) = CDec(ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), 0) * IIf(StrConv(ModuleSpeProc.ThatsNull(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Disp")), 2)), VbStrConv.Narrow) = "%", 0.01, 1)) '2002 7/2
+                                        aValWork.Quantity(nCnt3) = CDec(ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), 0) * IIf(StrConv(ModuleProc.ThatsNull(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Disp")), 2)), VbStrConv.Narrow) = "%", 0.01, 1)) '2002 7/2
                                         aValWork.OutLine(nCnt3) = ""
                                         ' The text between "[" and "]" in Disp becomes the label
                                         ' added to vStand2 below.
-                                        sSearch1 = ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Disp"))
+                                        sSearch1 = ModuleProc.ThatsNull(aTable.Rows(nCnt)("Disp"))
                                         If InStr(sSearch1, "[") Then
                                             sSearch2 = Mid(sSearch1, InStr(sSearch1, "[") + 1, InStr(sSearch1, "]") - InStr(sSearch1, "[") - 1)
                                         Else
@@ -594,14 +594,14 @@ Partial Module ModuleSpe
                                         If nCnt3 = 40 Then Exit For
                                         ' The target is the ID found from Number item 3; item 1 is
                                         ' added to its quantity.
-                                        aValWork.Quantity(nCnt3) = aValWork.Quantity(nCnt3) + ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), 0)
+                                        aValWork.Quantity(nCnt3) = aValWork.Quantity(nCnt3) + ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), 0)
                                     Case "22"
                                         For nCnt3 = 0 To 39
                                             If aValWork.ID(nCnt3) = nMakeFlag Then Exit For
                                         Next
                                         If nCnt3 = 40 Then Exit For
                                         ' The product is passed to RoundCur2 with 4 digits.
-                                        aValWork.Quantity(nCnt3) = ModuleSpeProc.RoundCur2(aValWork.Quantity(nCnt3) * ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), 0), 4)
+                                        aValWork.Quantity(nCnt3) = ModuleSpeProc.RoundCur2(aValWork.Quantity(nCnt3) * ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), 0), 4)
                                     Case "25"
                                         For nCnt2 = 1 To 39
                                             If InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, nCnt2)) > 0 Then Exit For
@@ -615,26 +615,26 @@ Partial Module ModuleSpe
                                         ' The value for the matched alternative sits two items
                                         ' after its tag index in Number, and the matched tag
                                         ' becomes the label.
-                                        SearchWork = ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), nCnt2 + 2)
+                                        SearchWork = ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), nCnt2 + 2)
                                         sSearch2 = ModuleSpeProc.ChooseData(sSearch2, nCnt2)
                                         ' nCnt3 still holds the slot found from Number item 3;
                                         ' slot 0 is never replaced here.
-                                        If nCnt3 > 0 And Len(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Code")), nCnt2)) > 0 Then
-                                            aValWork.Code(nCnt3) = ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Code")), nCnt2)
-                                            aValWork.Quantity(nCnt3) = ModuleSpeProc.ThatsNullCur(SearchWork, 0)
+                                        If nCnt3 > 0 And Len(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Code")), nCnt2)) > 0 Then
+                                            aValWork.Code(nCnt3) = ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Code")), nCnt2)
+                                            aValWork.Quantity(nCnt3) = ModuleProc.ThatsNullCur(SearchWork, 0)
                                         End If
-                                        If Len(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Zappi"))) > 0 Then
+                                        If Len(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Zappi"))) > 0 Then
                                             ' Zappi lists 1-based row positions whose quantities
                                             ' are multiplied by the value, and "99" multiplies
                                             ' nothing. An empty Zappi applies the value as a
                                             ' factor to Zappi slot 8 instead.
-                                            If ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Zappi")) <> "99" Then
+                                            If ModuleProc.ThatsNull(aTable.Rows(nCnt)("Zappi")) <> "99" Then
                                                 For nCnt2 = 1 To 40
-                                                    If Len(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Zappi")), nCnt2)) = 0 Then Exit For
-                                                    nMakeFlag = CInt(ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Zappi")), nCnt2), 0) - 1)
+                                                    If Len(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Zappi")), nCnt2)) = 0 Then Exit For
+                                                    nMakeFlag = CInt(ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Zappi")), nCnt2), 0) - 1)
                                                     For nCnt3 = 0 To 39
                                                         If aValWork.ID(nCnt3) = nMakeFlag Then
-                                                            aValWork.Quantity(nCnt3) = aValWork.Quantity(nCnt3) * ModuleSpeProc.ThatsNullCur(SearchWork, 0)
+                                                            aValWork.Quantity(nCnt3) = aValWork.Quantity(nCnt3) * ModuleProc.ThatsNullCur(SearchWork, 0)
                                                             Exit For
                                                         End If
                                                     Next
@@ -651,10 +651,10 @@ Partial Module ModuleSpe
                                             For nCnt2 = 1 To Len(aVal.Zappi)
                                                 If Mid(aVal.Zappi, nCnt2, 1) = "," Then
                                                     If nMakeFlag = nCnt3 Then
-                                                        If ModuleSpeProc.ThatsNullNum(SearchWork, 0) <> 0 Then
-                                                            sSearch1 = sSearch1 & ModuleSpeProc.FormatNumericDecimal(((ModuleSpeProc.ThatsNullCur(SearchWork, 0) + 100) * (ModuleSpeProc.ThatsNullCur(wStr, 0) * 100)) * 0.01 - 100, "0.00") + ","
+                                                        If ModuleProc.ThatsNullNum(SearchWork, 0) <> 0 Then
+                                                            sSearch1 = sSearch1 & ModuleProc.FormatNumericDecimal(((ModuleProc.ThatsNullCur(SearchWork, 0) + 100) * (ModuleProc.ThatsNullCur(wStr, 0) * 100)) * 0.01 - 100, "0.00") + ","
                                                         Else
-                                                            sSearch1 = sSearch1 & ModuleSpeProc.FormatNumericDecimal(ModuleSpeProc.ThatsNullCur(wStr, 0) * 100 - 100, "0.00") + ","
+                                                            sSearch1 = sSearch1 & ModuleProc.FormatNumericDecimal(ModuleProc.ThatsNullCur(wStr, 0) * 100 - 100, "0.00") + ","
                                                         End If
                                                     Else
                                                         sSearch1 = sSearch1 + SearchWork + ","
@@ -669,20 +669,20 @@ Partial Module ModuleSpe
                                         End If
                                         ' The first Code item, not the matched one, is appended to
                                         ' the conditions for later rows.
-                                        sAutoCalcCondition = sAutoCalcCondition + ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Code")), 1)
+                                        sAutoCalcCondition = sAutoCalcCondition + ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Code")), 1)
                                     Case "100"
                                         ' "100" and "101" only store parameters for "102": a base
                                         ' limit and base quantity, then a step size and a step
                                         ' increment.
-                                        aWorkCur(1) = ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 3), 0)
-                                        aWorkCur(2) = ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), 0)
+                                        aWorkCur(1) = ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 3), 0)
+                                        aWorkCur(2) = ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), 0)
                                         sSearch2 = ""
                                     Case "101"
-                                        aWorkCur(3) = ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 3), 0)
-                                        aWorkCur(4) = ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), 0)
+                                        aWorkCur(3) = ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 3), 0)
+                                        aWorkCur(4) = ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), 0)
                                         sSearch2 = ""
                                     Case "102"
-                                        aWorkCur(0) = ModuleSpeProc.ThatsNullCur(Mid(sAutoCalcCondition, InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, 1)) + Len(ModuleSpeProc.ChooseData(sSearch2, 1)), InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, 2)) - InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, 1)) - Len(ModuleSpeProc.ChooseData(sSearch2, 1))), 0)
+                                        aWorkCur(0) = ModuleProc.ThatsNullCur(Mid(sAutoCalcCondition, InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, 1)) + Len(ModuleSpeProc.ChooseData(sSearch2, 1)), InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, 2)) - InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, 1)) - Len(ModuleSpeProc.ChooseData(sSearch2, 1))), 0)
                                         ' Above the limit, each started step adds the increment.
                                         ' Example: limit 10, base 2, step 5, increment 1 and a
                                         ' value of 23 give 2 + 3 = 5. The step must be positive
@@ -706,14 +706,14 @@ Partial Module ModuleSpe
                                         aValWork.Quantity(nCnt3) = aWorkCur(5)
                                         ' The value times 100, rounded, becomes the nHaiType part
                                         ' of the code; 2.35 gives 235.
-                                        nHaiType = CInt(ModuleSpeProc.RoundCur2(ModuleSpeProc.ThatsNullNum(Mid(sAutoCalcCondition, InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, 1)) + Len(ModuleSpeProc.ChooseData(sSearch2, 1)), InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, 2)) - InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, 1)) - Len(ModuleSpeProc.ChooseData(sSearch2, 1))), 0) * 100, 0))
+                                        nHaiType = CInt(ModuleSpeProc.RoundCur2(ModuleProc.ThatsNullNum(Mid(sAutoCalcCondition, InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, 1)) + Len(ModuleSpeProc.ChooseData(sSearch2, 1)), InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, 2)) - InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, 1)) - Len(ModuleSpeProc.ChooseData(sSearch2, 1))), 0) * 100, 0))
                                         ' The label runs from the start of the first tag to two
                                         ' characters past the start of the second. Example:
                                         ' condition "L3.5km" with tags "L" and "km" gives
                                         ' "L3.5km".
                                         sSearch2 = Mid(sAutoCalcCondition, InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, 1)), InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, 2)) - InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, 1)) + 2)
                                     Case "105"
-                                        aWorkCur(0) = ModuleSpeProc.ThatsNullCur(Mid(sAutoCalcCondition, InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, 1)) + Len(ModuleSpeProc.ChooseData(sSearch2, 1)), InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, 2)) - InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, 1)) - Len(ModuleSpeProc.ChooseData(sSearch2, 1))), 0)
+                                        aWorkCur(0) = ModuleProc.ThatsNullCur(Mid(sAutoCalcCondition, InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, 1)) + Len(ModuleSpeProc.ChooseData(sSearch2, 1)), InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, 2)) - InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, 1)) - Len(ModuleSpeProc.ChooseData(sSearch2, 1))), 0)
                                         nHaiType = CInt(ModuleSpeProc.RoundCur2(aWorkCur(0) * 100, 0))
                                         sSearch2 = Mid(sAutoCalcCondition, InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, 1)), InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, 2)) - InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, 1)) + 2)
                                         ' When none of "8t", "4t" or "2t" is in the conditions,
@@ -732,12 +732,12 @@ Partial Module ModuleSpe
                                         ' Rows of the same Col with HC above 0 hold thresholds in
                                         ' ascending HC order. The first whose Number item 1 is at
                                         ' least the value supplies the code.
-                                        wStr = "SELECT * FROM PlantTable WHERE Kind ='" + Replace(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Kind")), "'", "''") + "' AND COL = " + ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Col")) + " AND HC > 0 ORDER BY HC;"
+                                        wStr = "SELECT * FROM PlantTable WHERE Kind ='" + Replace(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Kind")), "'", "''") + "' AND COL = " + ModuleProc.ThatsNull(aTable.Rows(nCnt)("Col")) + " AND HC > 0 ORDER BY HC;"
 
                                         Using aTable2 As DataTable = gclsDbVal.DataTable(wStr)
                                             If Not aTable2 Is Nothing AndAlso aTable2.Rows.Count > 0 Then
                                                 For nCnt2 = 0 To aTable2.Rows.Count - 1
-                                                    If aWorkCur(0) <= Val(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable2.Rows(nCnt2)("Number")), 1)) Then
+                                                    If aWorkCur(0) <= Val(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable2.Rows(nCnt2)("Number")), 1)) Then
                                                         aValWork.Code(nCnt3) = aTable2.Rows(nCnt2)("Code")
                                                         Exit For
                                                     End If
@@ -754,12 +754,12 @@ Partial Module ModuleSpe
                                         End If
                                         sSearch2 = ""
                                     Case "107"
-                                        aWorkCur(2) = ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), 0)
+                                        aWorkCur(2) = ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), 0)
                                         ' Example: item 1 of 250 gives 1000 / 250 = 4.00.
-                                        aValWork.Quantity(nCnt3) = ModuleSpeProc.ThatsNullCur(ModuleSpeProc.RoundCur2(1000 / aWorkCur(2), 2), 0)
+                                        aValWork.Quantity(nCnt3) = ModuleProc.ThatsNullCur(ModuleSpeProc.RoundCur2(1000 / aWorkCur(2), 2), 0)
                                         sSearch2 = ""
                                     Case "110"
-                                        aWorkCur(0) = ModuleSpeProc.ThatsNullCur(Mid(sAutoCalcCondition, InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, 1)) + Len(ModuleSpeProc.ChooseData(sSearch2, 1)), InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, 2)) - InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, 1)) - Len(ModuleSpeProc.ChooseData(sSearch2, 1))), 0)
+                                        aWorkCur(0) = ModuleProc.ThatsNullCur(Mid(sAutoCalcCondition, InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, 1)) + Len(ModuleSpeProc.ChooseData(sSearch2, 1)), InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, 2)) - InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sSearch2, 1)) - Len(ModuleSpeProc.ChooseData(sSearch2, 1))), 0)
                                         ' This replaces the accumulated bit mask with the value
                                         ' times 100 instead of adding to it, so bits from earlier
                                         ' rows are lost.
@@ -775,11 +775,11 @@ Partial Module ModuleSpe
                                             ' The thresholds are Number items 4 to 23. The first
                                             ' one at or above the value picks Disp item k + 1 as
                                             ' the code.
-                                            If aWorkCur(0) <= Val(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), nCnt2 + 3)) Then
-                                                sSearch2 = ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Disp")), 1) + sSearch2
-                                                aValWork.Code(nCnt3) = ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Disp")), nCnt2 + 1)
+                                            If aWorkCur(0) <= Val(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), nCnt2 + 3)) Then
+                                                sSearch2 = ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Disp")), 1) + sSearch2
+                                                aValWork.Code(nCnt3) = ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Disp")), nCnt2 + 1)
                                                 ' Example: vQuite 100 and item 1 of 40 give 2.50.
-                                                aValWork.Quantity(nCnt3) = ModuleSpeProc.ThatsNullCur(ModuleSpeProc.RoundCur2(ModuleSpeProc.ThatsNullCur(aVal.vQuite, 0) / ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), 0), 2), 0)
+                                                aValWork.Quantity(nCnt3) = ModuleProc.ThatsNullCur(ModuleSpeProc.RoundCur2(ModuleProc.ThatsNullCur(aVal.vQuite, 0) / ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), 0), 2), 0)
                                                 Exit For
                                             End If
                                         Next
@@ -795,18 +795,18 @@ Partial Module ModuleSpe
                                         ' end tag is not found after the start.
                                         nStartPos = InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sPlantDisp, 1)) + Len(ModuleSpeProc.ChooseData(sPlantDisp, 1))
                                         nEndPos = InStr(nStartPos, sAutoCalcCondition, ModuleSpeProc.ChooseData(sPlantDisp, 2))
-                                        If nEndPos > nStartPos Then aWorkCur(0) = ModuleSpeProc.ThatsNullCur(Mid(sAutoCalcCondition, nStartPos, nEndPos - nStartPos), 0) Else aWorkCur(0) = 0
+                                        If nEndPos > nStartPos Then aWorkCur(0) = ModuleProc.ThatsNullCur(Mid(sAutoCalcCondition, nStartPos, nEndPos - nStartPos), 0) Else aWorkCur(0) = 0
                                         sSearch2 = ModuleSpeProc.ChooseData(sSearch2, 1) & aWorkCur(0) & ModuleSpeProc.ChooseData(sSearch2, 2)
                                     Case "113"
                                         nStartPos = InStr(sAutoCalcCondition, ModuleSpeProc.ChooseData(sPlantDisp, 1)) + Len(ModuleSpeProc.ChooseData(sPlantDisp, 1))
                                         nEndPos = InStr(nStartPos, sAutoCalcCondition, ModuleSpeProc.ChooseData(sPlantDisp, 2))
-                                        If nEndPos > nStartPos Then aWorkCur(1) = ModuleSpeProc.ThatsNullCur(Mid(sAutoCalcCondition, nStartPos, nEndPos - nStartPos), 0) Else aWorkCur(1) = 0
+                                        If nEndPos > nStartPos Then aWorkCur(1) = ModuleProc.ThatsNullCur(Mid(sAutoCalcCondition, nStartPos, nEndPos - nStartPos), 0) Else aWorkCur(1) = 0
                                         sSearch2 = ModuleSpeProc.ChooseData(sSearch2, 1) & aWorkCur(1) & ModuleSpeProc.ChooseData(sSearch2, 2)
                                     Case "114"
-                                        aWorkCur(2) = ModuleSpeProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), 0)
+                                        aWorkCur(2) = ModuleProc.ThatsNullCur(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 1), 0)
                                         ' Example: vQuite 10, values 1.5 and 0.5, and item 1 of 2
                                         ' give 10 × 2 × 2 = 40.
-                                        aValWork.Quantity(nCnt3) = ModuleSpeProc.ThatsNullCur(ModuleSpeProc.RoundCur2(ModuleSpeProc.ThatsNullCur(aVal.vQuite, 0) * (aWorkCur(0) + aWorkCur(1)) * aWorkCur(2), 4), 0)
+                                        aValWork.Quantity(nCnt3) = ModuleProc.ThatsNullCur(ModuleSpeProc.RoundCur2(ModuleProc.ThatsNullCur(aVal.vQuite, 0) * (aWorkCur(0) + aWorkCur(1)) * aWorkCur(2), 4), 0)
                                         ' Both values are packed into nHaiType; 3 and 2 give
                                         ' 30200. Setting aHaiCodeSgn skips the quantity check at
                                         ' the end.
@@ -818,7 +818,7 @@ Partial Module ModuleSpe
                                 End Select
                                 ' The label is added only when the row's item 2 is not empty, and
                                 ' only if vStand2 does not already contain it.
-                                If Len(ModuleSpeProc.ChooseData(ModuleSpeProc.ThatsNull(aTable.Rows(nCnt)("Number")), 2)) > 0 Then
+                                If Len(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 2)) > 0 Then
                                     If Len(aVal.vStand2) = 0 Then
                                         aVal.vStand2 = sSearch2
                                     ElseIf InStr(aVal.vStand2, sSearch2) = 0 Then
@@ -936,8 +936,8 @@ EntryNextContinue:          '2018.2.14
             If Not aTable Is Nothing AndAlso aTable.Rows.Count > 0 Then
                 ' An existing record under the derived code keeps its own JPer unless that field
                 ' is empty.
-                If Len(ModuleSpeProc.ThatsNull(aTable.Rows(0).Item(0))) > 0 Then
-                    aVal.ProcessRate = ModuleSpeProc.ThatsNullCur(aTable.Rows(0).Item(0), 0)
+                If Len(ModuleProc.ThatsNull(aTable.Rows(0).Item(0))) > 0 Then
+                    aVal.ProcessRate = ModuleProc.ThatsNullCur(aTable.Rows(0).Item(0), 0)
                 End If
 
                 'Val**s読み込み(机積内訳）
@@ -948,9 +948,9 @@ EntryNextContinue:          '2018.2.14
                         For nCnt = 0 To aTable2.Rows.Count - 1
                             ' Quantity2 values of the existing record are copied by row order.
                             ' They are written back only when at least one is positive.
-                            If ModuleSpeProc.ThatsNullCur(aTable2.Rows(nCnt)("Quantity2"), 0) > 0 Then
+                            If ModuleProc.ThatsNullCur(aTable2.Rows(nCnt)("Quantity2"), 0) > 0 Then
                                 aQuantity2Flag = True
-                                aValWork.Quantity2(nCnt) = ModuleSpeProc.ThatsNullCur(aTable2.Rows(nCnt)("Quantity2"), 0)
+                                aValWork.Quantity2(nCnt) = ModuleProc.ThatsNullCur(aTable2.Rows(nCnt)("Quantity2"), 0)
                             End If
                         Next
                     End If
@@ -994,7 +994,7 @@ EntryNextContinue:          '2018.2.14
                 If aValWork.Zappi(nCnt) = "8" Then aValWork.Zappi(nCnt) = CStr(aStr.Length + 1)
             Next
             ' When slot 1 is zero, the first 諸雑費 line is removed and the lines below it move up.
-            If ModuleSpeProc.ThatsNullNum(aStr3, 0) = 0 Then
+            If ModuleProc.ThatsNullNum(aStr3, 0) = 0 Then
                 For nCnt = 0 To 39
                     If aValWork.Code(nCnt) = gtCriCodeRange.諸雑費 Then
                         For nCnt2 = nCnt + 1 To 39

@@ -44,7 +44,7 @@ Partial Module ModuleSpe
 			.機械賃料2.Min = "8023000000"
 			.機械賃料2.Max = "8024000000" ' 98.12.20
 			.機械賃料3.Min = "8099000000"
-			.機械賃料2.Max = "8100000000"
+			.機械賃料3.Max = "8100000000"
 			.市場単価1.Min = "9600000000"
 			.市場単価1.Max = "9700000000"
 			.市場単価2.Min = "9660000000"
@@ -221,15 +221,15 @@ Partial Module ModuleSpe
 		Dim sData(38, 3) As String
 		Dim valRows() As DataRow = gdtValCode.Select("Code='" & gsBeforeValCode & "'")
 		If valRows.Length > 0 Then
-			sName = ModuleSpeProc.ThatsNull(valRows(0)("vName"))
-			sStand = ModuleSpeProc.ThatsNull(valRows(0)("vStand")) & vbCrLf & ModuleSpeProc.ThatsNull(valRows(0)("vStand2"))
-			sUnit = ModuleSpeProc.ThatsNull(valRows(0)("vQuite")) & " " & ModuleSpeProc.ThatsNull(valRows(0)("vUnit")) & " 当り"
+			sName = ModuleProc.ThatsNull(valRows(0)("vName"))
+			sStand = ModuleProc.ThatsNull(valRows(0)("vStand")) & vbCrLf & ModuleProc.ThatsNull(valRows(0)("vStand2"))
+			sUnit = ModuleProc.ThatsNull(valRows(0)("vQuite")) & " " & ModuleProc.ThatsNull(valRows(0)("vUnit")) & " 当り"
 		End If
 		Dim saveRows() As DataRow = gdtValSave.Select("ValCode='" & gsBeforeValCode & "'")
 		Dim n As Integer
 		For n = 0 To saveRows.Length - 1
-			Dim sCode As String = ModuleSpeProc.ThatsNull(saveRows(n)("Code"))
-			Dim nRow As Integer = ModuleSpeProc.ThatsNullInt(saveRows(n)("ID"), 0) - 1
+			Dim sCode As String = ModuleProc.ThatsNull(saveRows(n)("Code"))
+			Dim nRow As Integer = ModuleProc.ThatsNullInt(saveRows(n)("ID"), 0) - 1
 			' Select Case takes the first matching case, so "Is < 8" must stay before "Is <
 			' gnCodeKeta代価表Min". Codes under 8 characters are skipped. Codes of 8 to 15 characters
 			' are standard codes. Codes of 16 or more are nested composite codes.
@@ -239,25 +239,25 @@ Partial Module ModuleSpe
 					Dim criRows() As DataRow = gdtUsedCri.Select("[Code]='" & sCode & "'")
 					If criRows.Length > 0 Then
 						If Not IsDBNull(criRows(0)("Code")) Then
-							sData(nRow, 0) = ModuleSpeProc.ThatsNull(criRows(0)("cName"))
-							sData(nRow, 1) = ModuleSpeProc.ThatsNull(criRows(0)("cStand"))
-							sData(nRow, 2) = ModuleSpeProc.ThatsNull(criRows(0)("cUnit"))
+							sData(nRow, 0) = ModuleProc.ThatsNull(criRows(0)("cName"))
+							sData(nRow, 1) = ModuleProc.ThatsNull(criRows(0)("cStand"))
+							sData(nRow, 2) = ModuleProc.ThatsNull(criRows(0)("cUnit"))
 						End If
 					End If
 					' This is an ordinal string comparison. It orders like a number only because
 					' the codes are zero padded to the same width, for example "0000000101" >
 					' "0000000100". Codes at or below 空白行 get no quantity.
 					If sCode > gtCriCodeRange.空白行 Then
-						sData(nRow, 3) = ModuleSpeProc.ThatsNull(saveRows(n)("Quantity1"))
+						sData(nRow, 3) = ModuleProc.ThatsNull(saveRows(n)("Quantity1"))
 					End If
 				Case Else
 					valRows = gdtValCode.Select("Code='" & sCode & "'")
 					If valRows.Length > 0 Then
-						sData(nRow, 0) = ModuleSpeProc.ThatsNull(valRows(0)("vName"))
-						sData(nRow, 1) = ModuleSpeProc.ThatsNull(valRows(0)("vStand")) & vbCrLf & ModuleSpeProc.ThatsNull(valRows(0)("vStand2"))
-						sData(nRow, 2) = ModuleSpeProc.ThatsNull(valRows(0)("vUnit"))
+						sData(nRow, 0) = ModuleProc.ThatsNull(valRows(0)("vName"))
+						sData(nRow, 1) = ModuleProc.ThatsNull(valRows(0)("vStand")) & vbCrLf & ModuleProc.ThatsNull(valRows(0)("vStand2"))
+						sData(nRow, 2) = ModuleProc.ThatsNull(valRows(0)("vUnit"))
 					End If
-					sData(nRow, 3) = ModuleSpeProc.ThatsNull(saveRows(n)("Quantity1"))
+					sData(nRow, 3) = ModuleProc.ThatsNull(saveRows(n)("Quantity1"))
 			End Select
 		Next n
 		' Created once and then reused on later calls.
@@ -279,7 +279,7 @@ Partial Module ModuleSpe
 		Dim sDate As String = ""
 		Using dt As DataTable = gclsDbVal.DataTable("SELECT Comment FROM Version;")
 			If dt.Rows.Count > 0 Then
-				sDate = ModuleSpeProc.ThatsNull(dt.Rows(0)(0))
+				sDate = ModuleProc.ThatsNull(dt.Rows(0)(0))
 				If sDate.Length > 6 Then
 					If IsNumeric(sDate.Substring(0, 6)) Then
 						sDate = sDate.Substring(0, 6)
@@ -441,6 +441,7 @@ Partial Module ModuleSpe
 	Friend Enum ParentAppKind
 		eOyaZouen
 		eOyaDoboku
+		エクセル見積
 	End Enum
 	Friend Enum genmControl
 		eForm = 1

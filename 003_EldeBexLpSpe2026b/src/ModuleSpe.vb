@@ -34,10 +34,6 @@ Partial Module ModuleSpe
     Friend gsSep As String
     Friend gsSpeCodeOya As String
     Friend gfrmParent As Form
-    ''' <summary>
-    ''' Each routine sets this on entry, and ShowSpeError shows it as the error location.
-    ''' </summary>
-    Friend gsProcName As String
 
     ''' <summary>
     ''' 0 means the level has not been read yet.

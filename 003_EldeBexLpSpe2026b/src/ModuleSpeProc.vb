@@ -35,139 +35,6 @@ Module ModuleSpeProc ' ユーティリティ関数等をまとめたもの
     End Function
 
     ''' <summary>
-    ''' 単純な文字列byte数を返す。
-    ''' </summary>
-    ''' <param name="sTarget"></param>
-    ''' <returns></returns>
-    Public Function GetLenB(ByVal sTarget As String) As Integer
-
-        '-->単純に文字のバイト数を返す。--2009.11.26
-        gsProcName = "mdlSpeProc.GetLenB(" & sTarget & ")"
-
-        ' Shift-JIS counts a full-width character as 2 bytes and a half-width one as 1: "AB" →
-        ' 2, "あい" → 4.
-        Return System.Text.Encoding.GetEncoding("Shift-JIS").GetByteCount(sTarget)
-
-    End Function
-
-    ''' <summary>
-    ''' Null値対応(文字)
-    ''' </summary>
-    ''' <param name="vValue"></param>
-    ''' <returns></returns>
-    ''' <remarks></remarks>
-    Public Function ThatsNull(ByVal vValue As Object) As String
-        Try
-            ' Nothing and DBNull both give "", and anything CStr cannot convert also gives "".
-            If vValue Is Nothing Then
-                Return ""
-            ElseIf IsDBNull(vValue) Then
-                Return ""
-            Else
-                If vValue Is Nothing Then
-                    Return ""
-                Else
-                    Return CStr(vValue)
-                End If
-
-            End If
-        Catch
-            Err.Clear()
-            Return ""
-        End Try
-    End Function
-
-    ''' <summary>
-    ''' 文字列をDecimalに変換する。(NULL値もDecimal値とする)
-    ''' </summary>
-    ''' <param name="vValue"></param>
-    ''' <param name="cInit"></param>
-    ''' <returns></returns>
-    ''' <remarks></remarks>
-    Public Function ThatsNullNum(ByVal vValue As Object, Optional ByVal cInit As Decimal = 0) As Decimal
-        Return ThatsNullCur(vValue, cInit)
-    End Function
-
-    ''' <summary>
-    ''' 文字列をDecimalに変換する。(NULL値もDecimal値とする)
-    ''' </summary>
-    ''' <param name="vValue"></param>
-    ''' <param name="cInit"></param>
-    ''' <returns></returns>
-    ''' <remarks></remarks>
-    Public Function ThatsNullCur(ByVal vValue As Object, Optional ByVal cInit As Decimal = 0) As Decimal
-        Try
-            If vValue Is Nothing Then
-                Return cInit
-            ElseIf IsDBNull(vValue) Then
-                Return cInit
-            ElseIf Not IsNumeric(vValue) Then
-                Return cInit
-            Else
-                Return CDec(vValue)
-            End If
-        Catch
-            Err.Clear()
-            Return cInit
-        End Try
-    End Function
-
-    ''' <summary>
-    ''' 文字列をIntegerに変換する。(NULL値もInteger値とする)
-    ''' </summary>
-    ''' <param name="vValue"></param>
-    ''' <param name="nInit"></param>
-    ''' <returns></returns>
-    ''' <remarks></remarks>
-    Public Function ThatsNullInt(ByVal vValue As Object, Optional ByVal nInit As Integer = 0) As Integer
-        Try
-            If vValue Is Nothing Then
-                Return nInit
-            ElseIf IsDBNull(vValue) Then
-                Return nInit
-            ElseIf Not IsNumeric(vValue) Then
-                Return nInit
-            Else
-                ' CInt rounds half to even (2.5 → 2, 3.5 → 4). Values outside the Integer
-                ' range give nInit.
-                Return CInt(vValue)
-            End If
-        Catch
-            Err.Clear()
-            Return nInit
-        End Try
-    End Function
-
-    ''' <summary>
-    ''' 文字列をBooleanに変換する。(NULL値もBoolean値とする)
-    ''' </summary>
-    ''' <param name="vValue"></param>
-    ''' <param name="bInitValue"></param>
-    ''' <returns></returns>
-    ''' <remarks></remarks>
-    Friend Function ThatsNullBln(ByVal vValue As Object, Optional bInitValue As Boolean = False) As Boolean
-
-        Try
-            If vValue Is Nothing Then
-                Return bInitValue
-            ElseIf IsDBNull(vValue) Then
-                Return bInitValue
-            ElseIf vValue.GetType Is Type.GetType("System.Boolean") Then
-                Return CBool(vValue)
-            ElseIf ThatsNull(vValue).ToUpper() = "TRUE" Then
-                Return True
-            ElseIf ThatsNull(vValue).ToUpper() = "FALSE" Then
-                Return False
-            Else
-                Return CBool(vValue)
-            End If
-        Catch
-            Err.Clear()
-            Return bInitValue
-        End Try
-    End Function
-
-    ''' <summary>
     ''' データベースの値をBoolean型に変換する　※旧名：ToBln
     ''' </summary>
     ''' <param name="vValue">データベースの値</param>
@@ -188,7 +55,7 @@ Module ModuleSpeProc ' ユーティリティ関数等をまとめたもの
         Else
             GetToBln = True
         End If
-        If Err Then
+        If Err.Number Then
             Err.Clear()
         End If
     End Function
@@ -204,7 +71,7 @@ Module ModuleSpeProc ' ユーティリティ関数等をまとめたもの
         If Len(vValue) <> 0 Then
             GetBool = CBool(vValue)
         End If
-        If Err Then
+        If Err.Number Then
             Err.Clear()
         End If
     End Function
@@ -221,7 +88,7 @@ Module ModuleSpeProc ' ユーティリティ関数等をまとめたもの
         If Len(vValue) <> 0 Then
             GetBool = CBool(vValue)
         End If
-        If Err Then
+        If Err.Number Then
             Err.Clear()
         End If
     End Function
@@ -450,7 +317,7 @@ Module ModuleSpeProc ' ユーティリティ関数等をまとめたもの
                 Num = RoundCur(wNum, 2)
         End Select
         Fract = Num
-        If Err Then
+        If Err.Number Then
             Err.Clear()
         End If
     End Function
@@ -491,7 +358,7 @@ Module ModuleSpeProc ' ユーティリティ関数等をまとめたもの
                 RoundDownCur = Int(cNum * dw) / dw
             End If
         End If
-        If Err Then
+        If Err.Number Then
             Err.Clear()
         End If
 
@@ -527,7 +394,7 @@ Module ModuleSpeProc ' ユーティリティ関数等をまとめたもの
         Else
             RoundUpCur = (Fix(wNum * dw) + 1) * dm
         End If
-        If Err Then
+        If Err.Number Then
             Err.Clear()
         End If
 
@@ -572,7 +439,7 @@ Module ModuleSpeProc ' ユーティリティ関数等をまとめたもの
                 RoundCur = Fix(wNum * dw) / dw
             End If
         End If
-        If Err Then
+        If Err.Number Then
             Err.Clear()
         End If
 
@@ -607,7 +474,7 @@ Module ModuleSpeProc ' ユーティリティ関数等をまとめたもの
             End If
         End If
 
-        If Err Then
+        If Err.Number Then
             Err.Clear()
         End If
 
@@ -642,7 +509,7 @@ Module ModuleSpeProc ' ユーティリティ関数等をまとめたもの
         ' at the thousands. Effect gives 12000, EffectUp 13000 and EffectDown 12000.
         nPoint = nKeta - nPos + 1
         Effect = RoundCur(wNum, -nPoint)
-        If Err Then
+        If Err.Number Then
             Err.Clear()
         End If
     End Function
@@ -654,7 +521,7 @@ Module ModuleSpeProc ' ユーティリティ関数等をまとめたもの
         nKeta = GetLog10(wNum)
         nPoint = nKeta - nPos + 1
         EffectUp = RoundUpCur(wNum, -nPoint)
-        If Err Then
+        If Err.Number Then
             Err.Clear()
         End If
     End Function
@@ -666,26 +533,9 @@ Module ModuleSpeProc ' ユーティリティ関数等をまとめたもの
         nKeta = GetLog10(wNum)
         nPoint = nKeta - nPos + 1
         EffectDown = RoundDownCur(wNum, -nPoint)
-        If Err Then
+        If Err.Number Then
             Err.Clear()
         End If
-    End Function
-
-    ''' <summary>
-    ''' 文字列中の空白を取る　※旧名：Atrim
-    ''' </summary>
-    ''' <param name="sValue">変換する文字列</param>
-    Public Function Atrim(ByVal sValue As String) As String
-        Dim i As Integer
-        Dim sMoji As String
-        Dim sWork As String = ""
-        For i = 1 To Len(sValue)
-            sMoji = Mid(sValue, i, 1)
-            If sMoji <> " " And sMoji <> "　" Then
-                sWork = sWork & sMoji
-            End If
-        Next i
-        Atrim = sWork
     End Function
 
     ''' <summary>
@@ -851,43 +701,6 @@ ErrorHandler:
     ''' <param name="sKey"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function GetXmlSettingStr(ByVal sFileFullName As String, ByVal sSection As String, ByVal sKey As String) As String
-        On Error Resume Next
-
-        Dim xdoc As New System.Xml.XmlDocument
-        Dim rtnSt = ""
-
-        If System.IO.File.Exists(sFileFullName) Then
-            '**Xmlをロード
-            xdoc.Load(sFileFullName)
-            Dim nodeList = xdoc.SelectNodes("Root/" & sSection & "/" & sKey)
-
-            ' The first matching node wins. A missing file, a missing node or any error gives
-            ' "".
-            For Each node As System.Xml.XmlNode In nodeList
-                rtnSt = node.InnerText
-                Exit For
-            Next
-
-            nodeList = Nothing
-            xdoc = Nothing
-        End If
-
-        If Err Then
-            Err.Clear()
-        End If
-        Return rtnSt
-
-    End Function
-
-    ''' <summary>
-    ''' 変数の値を取得する
-    ''' </summary>
-    ''' <param name="sFileFullName"></param>
-    ''' <param name="sSection"></param>
-    ''' <param name="sKey"></param>
-    ''' <returns></returns>
-    ''' <remarks></remarks>
     Public Function GetXmlSettingNum(ByVal sFileFullName As String, ByVal sSection As String, ByVal sKey As String) As Decimal
         On Error Resume Next
 
@@ -907,7 +720,7 @@ ErrorHandler:
             Next
 
             xdoc = Nothing
-            If Err Then
+            If Err.Number Then
                 Err.Clear()
             End If
         End If
@@ -938,29 +751,9 @@ ErrorHandler:
             GetLocalSettingStr = ""
         End If
 
-        If Err Then
+        If Err.Number Then
             Err.Clear()
         End If
-    End Function
-
-    Public Function GetLocalSettingFilePath(Optional ByVal bShowErrMessage As Boolean = True) As String
-        On Error Resume Next
-        Dim edition As String = My.Application.Info.DirectoryPath
-        ' Makes sure there is exactly one "\" between the folder and the file name.
-        If edition.Substring(edition.Length - 1, 1) <> "\" Then
-            edition = edition & "\"
-        End If
-        edition = edition & "LandSetting.xml"
-
-        ' Returns "" when the file is missing. The message box appears only when
-        ' bShowErrMessage is True.
-        If Not System.IO.File.Exists(edition) Then
-            If bShowErrMessage = True Then
-                MsgBox("設定保存用のファイルが見つかりません", , "エラーメッセージ")
-            End If
-            edition = "" '2013.11.12 追加
-        End If
-        Return edition
     End Function
 
     Public Function ChooseData(ByVal sSource As String, ByVal nChooseIndex As Integer) As String
@@ -1008,7 +801,7 @@ ErrorHandler:
         Dim sOn As String = "<PASSWORD_"
         sOn &= "SUFFIX>"
         GetLongP = "<PASSWORD_PREFIX>" & sYama & sBon & sOn & sBon & sOn
-        If Err Then Err.Clear()
+        If Err.Number Then Err.Clear()
     End Function
 
     Friend Function GetShortP() As String
@@ -1019,7 +812,7 @@ ErrorHandler:
         Dim sOn As String = "<PASSWORD_"
         sOn &= "SUFFIX>"
         GetShortP = "<PASSWORD_PREFIX>" & sYama & sBon & sOn
-        If Err Then Err.Clear()
+        If Err.Number Then Err.Clear()
     End Function
 
     ''' <summary>
@@ -1098,7 +891,7 @@ ErrorHandler:
             End Using
         End If
 
-        If Err Then
+        If Err.Number Then
             Err.Clear()
         End If
     End Sub
@@ -1126,7 +919,7 @@ ErrorHandler:
             End If
         End If
 
-        If Err Then
+        If Err.Number Then
             Err.Clear()
         End If
         Return sValue
@@ -1243,7 +1036,7 @@ ErrorHandler:
 
         CompareFormat("FormatPaddingZero", result, o, ZeroFormat)
 
-        If Err Then
+        If Err.Number Then
             Err.Clear()
         End If
         Return result
@@ -1279,7 +1072,7 @@ ErrorHandler:
         End If
 
         CompareFormat("FormatToString", result, o, "")
-        If Err Then
+        If Err.Number Then
             Err.Clear()
         End If
         Return result
@@ -1311,42 +1104,13 @@ ErrorHandler:
 
         CompareFormat("FormatNumericComma", result, o, "#,##0")
 
-        If Err Then
+        If Err.Number Then
             Err.Clear()
         End If
         Return result
 
     End Function
 
-
-    ''' <summary>
-    ''' 数字をカンマ付き、小数点付で桁をそろえる。DecimalFormatに小数点以下を#なら無効なケタをスキップ、０なら無効なケタは０ で置き換える。
-    ''' DecimalFormat付きであればDecimal値に変換する。書式209;
-    ''' </summary>
-    ''' <returns></returns>
-    ''' <remarks></remarks>
-    Friend Function FormatNumericDecimal(ByVal o As Object, ByVal DecimalFormat As String) As String
-
-        On Error Resume Next
-
-        If o Is Nothing Then
-            Return ""
-        End If
-        Dim result As String = ""
-
-        If IsNumeric(o) Then
-            result = ThatsNullNum(o, 0).ToString(DecimalFormat)
-        Else
-            result = ThatsNull(o)
-        End If
-
-        CompareFormat("FormatNumericDecimal", result, o, DecimalFormat)
-
-        If Err Then
-            Err.Clear()
-        End If
-        Return result
-    End Function
 
     ''' <summary>
     ''' 和暦、異字体を組み合わせることができる日付文字列返却
@@ -1386,7 +1150,7 @@ ErrorHandler:
             result = result.Substring(1)
         End If
 
-        If Err Then
+        If Err.Number Then
             Err.Clear()
         End If
         Return result
@@ -1437,24 +1201,12 @@ ErrorHandler:
             result = result.Substring(1)
         End If
 
-        If Err Then
+        If Err.Number Then
             Err.Clear()
         End If
         Return result
 
     End Function
-
-    ''' <summary>
-    ''' 整形前と整形後の値を比較する　※旧名：myFormatComp
-    ''' </summary>
-    ''' <param name="MethodName"></param>
-    ''' <param name="result"></param>
-    ''' <param name="o"></param>
-    ''' <param name="ZeroFormat"></param>
-    ''' <remarks></remarks>
-    Private Sub CompareFormat(ByVal MethodName As String, ByVal result As String, ByVal o As Object, ByVal ZeroFormat As String)
-
-    End Sub
 
     ''' <summary>
     ''' グリッドに入れる単価をチェックするロジック

@@ -319,6 +319,22 @@ Partial Friend Class ClassPdfDef
     End Sub
 
     ''' <summary>
+    ''' [ＭＤＢ構造変換]秋田県一式内訳: 内訳(帳票4)の単位「１式」「1式」「一式」を単位「式」、数量1にする
+    ''' </summary>
+    Private Sub SetMdbStreamHeadSpecialAkitaken()
+        On Error Resume Next
+
+        For Each dr As DataRow In gdtHead.Select("ReportId=" & EnumReport.erepUtiwake & " AND (hUnit='１式' OR hUnit='1式')")
+            dr("hUnit") = "一式"
+        Next
+        SetMdbStreamHeadSpecialSplitUnitIssiki(EnumReport.erepUtiwake)
+
+        If Err.Number <> 0 Then
+            Err.Clear()
+        End If
+    End Sub
+
+    ''' <summary>
     ''' [ＭＤＢ構造変換]福井
     ''' </summary>
     ''' <param name="eTargetReport"></param>

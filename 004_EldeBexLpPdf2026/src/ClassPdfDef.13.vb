@@ -14,7 +14,7 @@ Partial Friend Class ClassPdfDef
     ''' <summary>
     ''' 内訳工事で鬼軍曹の総括表1に算出済項目として出てきてほしい項目があるため
     ''' </summary>
-    Private Sub SetMdbStreamHeadSpecialDratetraUtiwake2(ByVal eTargetReport As EnumReport)
+    Private Sub SetMdbStreamHeadSpecialTakayamaUtiwake2(ByVal eTargetReport As EnumReport)
         ' Any failing statement is skipped and the loop goes on. The error is cleared at the end,
         ' so the caller never sees it.
         On Error Resume Next
@@ -48,7 +48,7 @@ Partial Friend Class ClassPdfDef
     ''' <summary>
     ''' ホリデーの下にある備考の行をここでは見つけにくかった。最初は　Temp2　に格納される
     ''' </summary>
-    Private Sub SetMdbStreamHeadSpecialDratetraHolidayText(ByVal eTargetReport As EnumReport)
+    Private Sub SetMdbStreamHeadSpecialTakayamaHolidayText(ByVal eTargetReport As EnumReport)
         On Error Resume Next
         Dim lCou1 As Integer
         Dim daRows() As DataRow
@@ -76,7 +76,7 @@ Partial Friend Class ClassPdfDef
     ''' <summary>
     ''' 内訳書で頭に請負工事費などと付いているので先頭からチェックして内訳書対象を選別
     ''' </summary>
-    Private Sub SetMdbStreamHeadSpecialCynetraHead(ByVal eTargetReport As EnumReport)
+    Private Sub SetMdbStreamHeadSpecialTochigiHead(ByVal eTargetReport As EnumReport)
         On Error Resume Next
         Dim nUserCode As Integer = 1
         Dim nUserCodeMaxOfDaika6 As Integer
@@ -239,7 +239,7 @@ Partial Friend Class ClassPdfDef
     ''' <summary>
     ''' この種の複合文書を単にPDFにしたもの（パッケージ）を作りたい場合、対象帳票に付け替える
     ''' </summary>
-    Private Sub SetMdbStreamHeadSpecialDalnevoPackage(ByVal eTargetReport As EnumReport)
+    Private Sub SetMdbStreamHeadSpecialOhtawaraPackage(ByVal eTargetReport As EnumReport)
         On Error Resume Next
         Dim lCou1 As Integer
         Dim daRows() As DataRow

@@ -116,6 +116,57 @@ Partial Friend Class ClassPdfDef
 	End Sub
 
 	''' <summary>
+	''' 複数冊のチェック: when gdtHead holds two or more 内訳書 books, lets the user choose in
+	''' FormCheckMultipleBook which to import, and deletes the rows the returned keys exclude:
+	''' "4;page.line;page.line" is the range of an unticked head book, and "reportId;userCode;page"
+	''' the ReportNo block whose header row (LineNo 0) on that page carries that code.
+	''' </summary>
+	Private Sub SetMdbStreamHeadCheckMultipleBook()
+
+		On Error Resume Next
+
+		Dim sDocumentName(,) As String = Nothing
+		Dim sKeys As String
+		Dim sKey() As String
+		Dim sFrom() As String
+		Dim sTo() As String
+		Dim sWhere As String
+
+		Call GetDocumentName(sDocumentName)
+		Using frm As New FormCheckMultipleBook
+			sKeys = frm.CheckMultipleBook(sDocumentName)
+		End Using
+
+		For Each sExclude As String In Split(sKeys, ",")
+			sKey = Split(sExclude, ";")
+			If UBound(sKey) = 2 Then
+				If InStr(sKey(1), ".") > 0 Then
+					sFrom = Split(sKey(1), ".")
+					sTo = Split(sKey(2), ".")
+					sWhere = "ReportId=" & CInt(sKey(0)) & " AND (PageNo>" & CInt(sFrom(0)) & " OR (PageNo=" & CInt(sFrom(0)) & " AND LineNo>=" & CInt(sFrom(1)) & "))" & _
+						" AND (PageNo<" & CInt(sTo(0)) & " OR (PageNo=" & CInt(sTo(0)) & " AND LineNo<=" & CInt(sTo(1)) & "))"
+					For Each dr As DataRow In gdtHead.Select(sWhere)
+						dr.Delete()
+					Next
+				Else
+					For Each drTop As DataRow In gdtHead.Select("ReportId=" & CInt(sKey(0)) & " AND UserCode=" & CInt(sKey(1)) & " AND PageNo=" & CInt(sKey(2)) & " AND LineNo=0")
+						If (drTop.RowState And (DataRowState.Deleted Or DataRowState.Detached)) = 0 Then
+							For Each dr As DataRow In gdtHead.Select("ReportId=" & CInt(sKey(0)) & " AND ReportNo=" & ThatsNullInt(drTop("ReportNo")))
+								dr.Delete()
+							Next
+						End If
+					Next
+				End If
+			End If
+		Next
+
+		If Err.Number <> 0 Then
+			Err.Clear()
+		End If
+
+	End Sub
+
+	''' <summary>
 	''' Appends "R1:&lt;next row's Quantity1&gt;," when K is 0, R is positive and R1 is 0 or absent.
 	''' Example: "K:0,R:40," with next Quantity1 15 returns "K:0,R:40,R1:15,". A zero or empty next
 	''' quantity appends nothing.

@@ -296,6 +296,8 @@ Partial Friend Class ClassPdfDef
         ecolTemp16
         ecolTableColEnd
         eColEnd
+        ' Last column that rules are kept for.
+        ecolReportColOpNo = ecolTemp16
     End Enum
 
     Private Enum EnumReport As Integer
@@ -316,6 +318,16 @@ Partial Friend Class ClassPdfDef
         erepDaika9
         erepOther
         erepEnd
+        ' Last report that rules are kept for (LoadPdfDefFile's loops).
+        erepOuka = erepOther
+        ' Report that receives the blocks built from an item's own lines (KOKUDOKOUSTUUSYOU). Its
+        ' value is given explicitly, so it must stay the last member.
+        Head = erepDaika1
+    End Enum
+
+    ''' <summary>UserCodeType values: the report that holds the linked block.</summary>
+    Private Enum EnumUserCodeType As Integer
+        Head = EnumReport.Head
     End Enum
 
     Private Enum EnumSection As Integer
@@ -326,6 +338,8 @@ Partial Friend Class ClassPdfDef
         esecBodyInfo
         esecBodyCol
         esecEnd
+        ' Last section that rules are kept for.
+        esecHosoku = esecBodyCol
     End Enum
 
     Private Enum EnumStackType As Integer

@@ -430,6 +430,101 @@ Partial Friend Class ClassPdfDef
     End Sub
 
     '****************************************************************************************************
+    '　　機能：ヘッダーテーブルデータ設定(京都市内訳書)
+    '　引数：(I) eTargetReport：読込対象帳票制御コード
+    ' 
+    '　備考：単位のある行で名称が空ならば、最も下位のレベル名称を名称にする
+    '****************************************************************************************************
+    Private Sub SetMdbStreamHeadSpecialKyotosi(ByVal eTargetReport As EnumReport)
+        On Error Resume Next
+
+        Dim dr() As DataRow = gdtHead.Select("ReportId=" & eTargetReport & " AND ReportNo>0 AND LineNo>0", "ReportNo,LineNo")
+        For i As Integer = 0 To dr.Length - 1
+            If ThatsNull(dr(i)("hUnit")).Trim.Length > 0 AndAlso ThatsNull(dr(i)("hName")).Trim.Length = 0 Then
+                For j As Integer = 3 To 0 Step -1
+                    If ThatsNull(dr(i)("Level" & j)).Trim.Length > 0 Then
+                        dr(i)("hName") = ThatsNull(dr(i)("Level" & j)).Trim
+                        Exit For
+                    End If
+                Next
+                ' The levels are cleared only when one of them became the name.
+                If ThatsNull(dr(i)("hName")) <> "" Then
+                    For j As Integer = 0 To 3
+                        dr(i)("Level" & j) = ""
+                    Next
+                End If
+            End If
+        Next
+
+        If Err.Number <> 0 Then
+            Err.Clear()
+        End If
+
+    End Sub
+
+    '****************************************************************************************************
+    '　　機能：ヘッダーテーブルデータ設定(佐賀県内訳書)
+    '　引数：(I) eTargetReport：読込対象帳票制御コード
+    ' 
+    '　備考：名称欄に改行して書かれた2行目以降は規格とする
+    '****************************************************************************************************
+    Private Sub SetMdbStreamHeadSpecialSageken(ByVal eTargetReport As EnumReport)
+        On Error Resume Next
+
+        Dim dr() As DataRow = gdtHead.Select("ReportId=" & eTargetReport & " AND ReportNo>0", "ReportNo,LineNo")
+        For i As Integer = 0 To dr.Length - 1
+            Dim strName As String = ThatsNull(dr(i)("hName"))
+            Dim iSep As Integer = strName.IndexOf(vbCrLf)
+            If iSep > 0 Then
+                ' Example: hName "A" CrLf "B" CrLf "C" and hStand "D" give hName "A" and hStand "B C D".
+                dr(i)("hName") = strName.Substring(0, iSep)
+                dr(i)("hStand") = (strName.Substring(iSep + 2).Replace(vbCrLf, " ") & " " & ThatsNull(dr(i)("hStand"))).Trim
+            End If
+        Next
+
+        If Err.Number <> 0 Then
+            Err.Clear()
+        End If
+
+    End Sub
+
+    '****************************************************************************************************
+    '　　機能：ヘッダーテーブルデータ設定(佐賀県内訳書H22)
+    '　引数：(I) eTargetReport：読込対象帳票制御コード
+    ' 
+    '　備考：H22様式は規格が名称の下の行に出るので、規格だけの行を上の行の規格に連結して削除する
+    '****************************************************************************************************
+    Private Sub SetMdbStreamHeadSpecialSageken3(ByVal eTargetReport As EnumReport)
+        On Error Resume Next
+
+        Dim dr() As DataRow = gdtHead.Select("ReportId=" & eTargetReport & " AND ReportNo>0 AND LineNo>0", "ReportNo,LineNo")
+        For i As Integer = dr.Length - 1 To 1 Step -1
+            If (ThatsNull(dr(i)("Level0")) & ThatsNull(dr(i)("Level1")) & ThatsNull(dr(i)("Level2")) & ThatsNull(dr(i)("Level3")) & ThatsNull(dr(i)("hName")) & ThatsNull(dr(i)("hUnit"))).Length = 0 _
+                AndAlso ThatsNull(dr(i)("hStand")).Length > 0 AndAlso ThatsNullNum(dr(i)("Quantity1"), 0) = 0 _
+                AndAlso ThatsNullInt(dr(i)("ReportNo"), 0) = ThatsNullInt(dr(i - 1)("ReportNo"), 0) Then
+                dr(i - 1)("hStand") = (ThatsNull(dr(i - 1)("hStand")) & " " & ThatsNull(dr(i)("hStand"))).Trim
+                dr(i).Delete()
+            End If
+        Next
+
+        If Err.Number <> 0 Then
+            Err.Clear()
+        End If
+
+    End Sub
+
+    '****************************************************************************************************
+    '　　機能：ヘッダーテーブルデータ設定(佐賀県内訳書H22_2)
+    '　引数：(I) eTargetReport：読込対象帳票制御コード
+    ' 
+    '　備考：H22様式で、規格が名称欄の2行目と下の行の両方に出る場合
+    '****************************************************************************************************
+    Private Sub SetMdbStreamHeadSpecialSageken2(ByVal eTargetReport As EnumReport)
+        SetMdbStreamHeadSpecialSageken(eTargetReport)
+        SetMdbStreamHeadSpecialSageken3(eTargetReport)
+    End Sub
+
+    '****************************************************************************************************
     '　　機能：ヘッダーテーブルデータ設定(個別)
     '　引数：(I) eTargetReport：読込対象帳票制御コード
     ' 

@@ -417,7 +417,7 @@ Partial Friend Class ClassPdfDef
     '=============================================================================
     ' 機能         : 工種を規格を表す文字を追加
     '=============================================================================
-    Private Sub SetMdbStreamHeadSpecialKousyuAddStand(eTargetReport As EnumReport)
+    Private Sub SetMdbStreamHeadSpecialMergeKousyuStand(eTargetReport As EnumReport)
         On Error Resume Next
 
         Dim Levelx As Integer
@@ -435,6 +435,76 @@ Partial Friend Class ClassPdfDef
                     gyo(L1)("Level" & Levelx) = ThatsNull(gyo(L1)("Level" & Levelx)) & " " & ThatsNull(gyo(L1)("hStand"))
                     gyo(L1)("hStand") = ""
                 End If
+            End If
+        Next
+
+        If Err.Number <> 0 Then Err.Clear()
+
+    End Sub
+    '=============================================================================
+    ' 機能         : 工種の下位レベルを最上位レベルに連結
+    '=============================================================================
+    Private Sub SetMdbStreamHeadSpecialMergeKousyuTopLevel(eTargetReport As EnumReport)
+        On Error Resume Next
+
+        Dim Levelx As Integer
+        Dim gyo() As DataRow = gdtHead.Select("ReportId=" & eTargetReport & " AND ReportNo > 0 AND LineNo > 0 AND MUSI=0", "ReportNo,LineNo")
+        For L1 = 0 To gyo.Length - 1
+            For Levelx = 0 To 3
+                If Len(ThatsNull(gyo(L1)("Level" & Levelx))) > 0 Then
+                    Exit For
+                End If
+            Next
+            ' As in MergeKousyuStand, only headings with UserCode 0. The deeper levels are joined
+            ' after a space to the first level with text, e.g. Level1 "X" and Level3 "Y" give
+            ' Level1 "X Y".
+            If Levelx < 3 AndAlso ThatsNullInt(gyo(L1)("UserCode"), 0) = 0 Then
+                For L2 = Levelx + 1 To 3
+                    If Len(ThatsNull(gyo(L1)("Level" & L2))) > 0 Then
+                        gyo(L1)("Level" & Levelx) = ThatsNull(gyo(L1)("Level" & Levelx)) & " " & ThatsNull(gyo(L1)("Level" & L2))
+                        gyo(L1)("Level" & L2) = ""
+                    End If
+                Next
+            End If
+        Next
+
+        If Err.Number <> 0 Then Err.Clear()
+
+    End Sub
+    '=============================================================================
+    ' 機能         : 備考(Temp2)を摘要に連結
+    '=============================================================================
+    Private Sub SetMdbStreamHeadSpecialMergeTemp2Outline(eTargetReport As EnumReport)
+        On Error Resume Next
+
+        Dim gyo() As DataRow = gdtHead.Select("ReportId=" & eTargetReport & " AND ReportNo > 0", "ReportNo,LineNo")
+        For I = 0 To gyo.Length - 1
+            If ThatsNull(gyo(I)("Temp2")) <> "" Then
+                gyo(I)("Outline1") = (ThatsNull(gyo(I)("Outline1")) & " " & ThatsNull(gyo(I)("Temp2"))).Trim
+                gyo(I)("Temp2") = ""
+            End If
+        Next
+
+        If Err.Number <> 0 Then Err.Clear()
+
+    End Sub
+    '=============================================================================
+    ' 機能         : 単位だけの行を上の行に移す
+    ' 機能説明     : 名称が2行になり単位・数量が下の行に出た場合
+    '=============================================================================
+    Private Sub SetMdbStreamHeadSpecialUpperOnlyUnit(eTargetReport As EnumReport)
+        On Error Resume Next
+
+        Dim gyo() As DataRow = gdtHead.Select("ReportId=" & eTargetReport & " AND ReportNo > 0 AND LineNo > 0", "ReportNo,LineNo")
+        For I = gyo.Length - 1 To 1 Step -1
+            ' A row with a unit and nothing else takes the unit and quantity to the row above in
+            ' the same report, when that row has no unit yet, and is deleted.
+            If Len(ThatsNull(gyo(I)("Level0")) & ThatsNull(gyo(I)("Level1")) & ThatsNull(gyo(I)("Level2")) & ThatsNull(gyo(I)("Level3")) & ThatsNull(gyo(I)("hName")) & ThatsNull(gyo(I)("hStand"))) = 0 _
+                AndAlso Len(ThatsNull(gyo(I)("hUnit"))) > 0 AndAlso Len(ThatsNull(gyo(I - 1)("hUnit"))) = 0 _
+                AndAlso ThatsNullInt(gyo(I)("ReportNo"), 0) = ThatsNullInt(gyo(I - 1)("ReportNo"), 0) Then
+                gyo(I - 1)("hUnit") = gyo(I)("hUnit")
+                gyo(I - 1)("Quantity1") = gyo(I)("Quantity1")
+                gyo(I).Delete()
             End If
         Next
 

@@ -9,6 +9,27 @@ Partial Friend Class ClassPdfDef
 
 #Region "変更設定"
 
+    Private Sub SetMdbStreamHeadSpecialNousuiKeihi()
+        On Error Resume Next
+
+        '経費（率計算）の行は内訳の項目でないので削除する（帳票4）
+        Dim arrKeihi() As String = {"純工事費", "共通仮設費計", "間接工事費", "現場管理費", "工事原価", "一般管理費等", "工事価格", "消費税相当額", "工事費計"}
+        Dim MyRows() As DataRow = gdtHead.Select("ReportId=4 AND ReportNo>0 AND LineNo>0", "ReportNo,LineNo")
+        For I As Integer = 0 To MyRows.Length - 1
+            ' The first text of Level0 to Level3 and hName is the row's label; spaces are ignored.
+            Dim sLabel As String = ""
+            For Each sCol As String In {"Level0", "Level1", "Level2", "Level3", "hName"}
+                sLabel = ThatsNull(MyRows(I).Item(sCol)).Replace(" ", "").Replace("　", "")
+                If sLabel <> "" Then Exit For
+            Next
+            If Array.IndexOf(arrKeihi, sLabel) > -1 Then MyRows(I).Delete()
+        Next I
+
+        If Err.Number Then ShowError()
+        If Err.Number Then Err.Clear()
+
+    End Sub
+
     Private Sub SetMdbStreamHeadSpecialNousuiDivideHead()
         On Error Resume Next
 

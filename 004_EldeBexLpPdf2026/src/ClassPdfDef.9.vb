@@ -39,7 +39,7 @@ Partial Friend Class ClassPdfDef
 						sOldUnit = ModuleProc.ThatsNull(rows(i)("hUnit"))
 						If (ModuleProc.ThatsNull(rows(i)("Outline1"))) Like "割戻: ÷*" Then
 							sTargetString = ModuleProc.ThatsNull(rows(i)("Outline1"))
-							dKakeSu = ModulePdfProc.GetNumInText(sTargetString)
+							dKakeSu = ModuleProc.GetNumInText(sTargetString)
 							If dKakeSu = 0 Then
 								dKakeSu = 1
 							End If
@@ -199,7 +199,7 @@ Partial Friend Class ClassPdfDef
 		If eReport = ClassPdfDef.EnumReport.erepDaika1 Then
 			If ModuleProc.ThatsNull(targetRow(lDbRow)("Outline1")) <> "" Then
 				sWork = ModuleProc.ThatsNull(targetRow(lDbRow)("Outline1"))
-				newRow("Quantity1") = ModulePdfProc.GetNumInText(sWork)
+				newRow("Quantity1") = ModuleProc.GetNumInText(sWork)
 			Else
 				newRow("Quantity1") = 1
 			End If
@@ -539,7 +539,7 @@ Partial Friend Class ClassPdfDef
 						' An empty header unit always passes this check.
 						sTargetName = ReplaceText(sTargetName, "当り計", "")
 						If Right(sTargetName, Len(sTargetUnit)) = sTargetUnit Then
-							dWorkNum = ModulePdfProc.GetNumInText(sTargetName)
+							dWorkNum = ModuleProc.GetNumInText(sTargetName)
 							If dWorkNum > 0 Then
 								rows(i)("Quantity1") = dWorkNum
 								k = i

@@ -367,6 +367,12 @@ Friend Class FormCheckMultipleBook
                     ' The "Open" verb launches whatever application is associated with PDF files.
                     cmp.StartInfo.Verb = "Open"
                     cmp.StartInfo.WindowStyle = ProcessWindowStyle.Normal
+                    If Environment.OSVersion.Platform = PlatformID.Unix Then
+                        ' Mono's shell execute fails for a document even where an opener exists, so
+                        ' the desktop's opener is started with the file.
+                        cmp.StartInfo.FileName = "xdg-open"
+                        cmp.StartInfo.Arguments = """" & mdlPdf.gsPdfFileNames(0) & """"
+                    End If
                     cmp.Start()
                 Catch
                     MsgBox("PDF文書の表示に失敗しました。" & vbCrLf & vbCrLf & "エラー№" & Err.Number & vbCrLf & "エラー№" & Err.Description, MsgBoxStyle.OkOnly, "確認メッセージ")

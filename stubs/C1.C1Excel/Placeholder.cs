@@ -1,1 +1,0 @@
-namespace C1.C1Excel { public class Placeholder {} }

@@ -1,1 +1,0 @@
-namespace C1.Win.C1FlexGrid { public class Placeholder {} }

@@ -1,0 +1,130 @@
+Imports System.IO
+Imports EldeBex.LpPdf2026
+Imports Xunit
+
+' The PDF conversion: the whole job through ClassPdf, then the rules it rests on, run through
+' ClassPdfDef's own steps on text items put into gdtTj. The sample PDF is left in the output folder.
+Public Class PdfCoreTests
+    Private Shared ReadOnly Dir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "pdfcore-" & Guid.NewGuid().ToString("N"))).FullName
+    Private Shared ReadOnly SampleDef As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Meisai.def")
+
+    <Fact>
+    Public Sub ConvertPdf_WritesHeadRowAndLinesOfEachPage()
+        Dim sDb As String = Path.Combine(Dir, "work.mdb")
+        Dim db As New ClassHandleDatabase
+        db.CreateDatabase(sDb, Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sql", "Work.sql"))
+        db.CloseDatabase()
+        Dim pdf As New ClassPdf(Nothing)
+        Dim steps As New List(Of String)
+        AddHandler pdf.Progress, Sub(m, s, p) If Not steps.Contains(s) Then steps.Add(s)
+        Assert.True(pdf.ConvertPdf({SamplePdf.Build(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sample.pdf"))}, SampleDef, sDb))
+        Assert.Equal({"1/4", "2/4", "3/4", "4/4"}, steps)
+        db.OpenDatabase(sDb)
+        Dim rows = From r As DataRow In db.DataTable("SELECT * FROM PdfStreamHead ORDER BY ReportNo, LineNo").Rows
+                   Select String.Join("|", r("ReportId"), r("ReportNo"), r("LineNo"), r("PageNo"), r("hName"), r("hStand"), r("hUnit"), CDec(r("Quantity1")))
+        db.CloseDatabase()
+        ' Page 2's 小計 line (LineNo 2) carries MUSI ONTHIS and is dropped.
+        Assert.Equal({"5|1|0|1|道路改良工事|||0", "5|1|1|1|掘削工|土砂|m3|120", "5|1|2|1|盛土工|路体|m3|80", "5|1|3|1|法面整形工|盛土部|m2|45.5",
+                      "5|2|0|2|道路改良工事|||0", "5|2|1|2|側溝工|U型300|m|36", "5|2|3|2|舗装工|表層 t=5cm|m2|250"}, rows.ToArray)
+    End Sub
+
+    <Fact>
+    Public Sub ConvertPdf_DefinitionNamingNoReport_GivesNoRows()
+        Dim sDb As String = Path.Combine(Dir, "none.mdb")
+        Dim db As New ClassHandleDatabase
+        db.CreateDatabase(sDb, Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sql", "Work.sql"))
+        Assert.False(New ClassPdf(Nothing).ConvertPdf({SamplePdf.Build(Path.Combine(Dir, "none.pdf"))}, WriteDef("' no report", "NOREPORT", ">REPORT", ">>ISREPORT", ">>>VALUE", ">>>>BOOL_True"), sDb))
+        Assert.Equal(0, db.ExecuteScalarInteger("SELECT COUNT(*) FROM PdfStreamHead"))
+        db.CloseDatabase()
+    End Sub
+
+    ' One TAB per level; comments, blank and too deep lines are skipped; an unknown keyword keeps
+    ' the context above it; a token splits at its first "_" only.
+    <Fact>
+    Public Sub LoadPdfDefFile_FillsRuleByLevels()
+        Dim def As ClassPdfDef = Run(WriteDef("' comment", "MEISAI", ">BODYCOL", ">>HNAME", ">>>VALUE", ">>>>STR_'a_b'", "", ">>UNKNOWN", ">>>>VALUE_TEXT", ">>>>>NUM_1"))
+        Dim v As Object = Nothing
+        def.GetJokenValue(v)
+        Dim tokens(,) As Object = v(5, 5, 24, 2)   'MEISAI, BODYCOL, HNAME, VALUE
+        Assert.Equal(2, UBound(tokens, 2))
+        Assert.Equal({"STR", "'a_b'", "VALUE", "TEXT"}, {tokens(0, 0), tokens(1, 0), tokens(0, 1), tokens(1, 1)})
+    End Sub
+
+    ' ISREPORT LIKE over the page's running text (split items join); ISREPORTNEXT keeps a page
+    ' without its own heading in the previous page's report only.
+    <Fact>
+    Public Sub SetMdbPdfStreamTjToReportId_ClassifiesPages()
+        Dim def As ClassPdfDef = Run(WriteDef("MEISAI", ">REPORT", ">>ISREPORT", ">>>VALUE", ">>>>VALUE_TEXTCON", ">>>>STR_'*明細書*'", ">>>>PROC_LIKE",
+                                              ">>ISREPORTNEXT", ">>>VALUE", ">>>>VALUE_TEXT", ">>>>STR_'続き'", ">>>>PROC_="),
+                                     Tj(1, "明細書", 50, 40), Tj(2, "続き", 50, 40), Tj(3, "その他", 50, 40), Tj(4, "続き", 50, 40), Tj(5, "明", 50, 40), Tj(5, "細書", 62, 40))
+        Assert.True(def.SetMdbPdfStreamTjToReportId())
+        Assert.Equal({5, 5, 0, 0, 5, 5}, From r As DataRow In ModuleDataBase.gdtTj.Select("", "PageNo,X1") Select ThatsNullInt(r("ReportId")))
+    End Sub
+
+    ' Rows of the body (from 110 to 195) by a fixed ROWHEIGHT of 20, or (-1) between the
+    ' horizontal lines crossing X 60 (ROWANALYZEHLINEX).
+    <Theory>
+    <InlineData("NUM_20", "a1|b2|c4")>
+    <InlineData("NUM_-1", "a1|b2|c3")>
+    Public Sub SetMdbStreamTjToMdbStreamHead_CutsRows(ByVal sRowHeight As String, ByVal sExpected As String)
+        Dim def As ClassPdfDef = Run(TableDef(sRowHeight), Tj(1, "明細書", 50, 40), Tj(1, "名称", 50, 105), Tj(1, "a", 60, 125), Tj(1, "b", 60, 145), Tj(1, "c", 60, 170), Tj(1, "合計", 50, 200),
+                                     HLine(110), HLine(140), HLine(150), HLine(190))
+        Assert.Equal(sExpected, Convert(def))
+    End Sub
+
+    ' MUSI flags read from the column at X 450-500: 1 ONTHIS drops the line, 2 ONUNDER the lines
+    ' below, 4 OFFTHIS keeps its line, 8 OFFUNDER ends ONUNDER after its line, 16 ONTHISFIRST drops it.
+    <Fact>
+    Public Sub SetMdbStreamTjToMdbStreamHead_AppliesMusiFlags()
+        Dim items As New List(Of Object()) From {Tj(1, "明細書", 50, 40), Tj(1, "名称", 50, 105)}
+        Dim flags As String() = {"", "1", "2", "", "4", "", "8", "", "16"}
+        For i As Integer = 0 To flags.Length - 1
+            items.Add(Tj(1, ChrW(AscW("a") + i), 60, 125 + 20 * i))
+            If flags(i) <> "" Then items.Add(Tj(1, flags(i), 460, 125 + 20 * i))
+        Next
+        items.Add(Tj(1, "合計", 50, 310))
+        Assert.Equal("a1|c3|e5|h8", Convert(Run(TableDef("NUM_20", ">>MUSI", ">>>JOKEN", ">>>>VALUE_XZ", ">>>>NUM_450", ">>>>NUM_500", ">>>>PROC_BETWEEN", ">>>VALUE", ">>>>VALUE_TEXT"), items.ToArray)))
+    End Sub
+
+    ' A 明細書 table: body from 5 below 名称 to 5 below 合計's line start, hName from the text left of X 200.
+    Private Shared Function TableDef(ByVal sRowHeight As String, ParamArray sBodyCol As String()) As String
+        Return WriteDef({"MEISAI", ">REPORT", ">>ISREPORT", ">>>VALUE", ">>>>VALUE_TEXTCON", ">>>>STR_'*明細書*'", ">>>>PROC_LIKE", ">>BASEPOINTCNTMAX", ">>>VALUE", ">>>>NUM_9",
+                         ">BODYINFO", ">>ROWHEIGHT", ">>>VALUE", ">>>>" & sRowHeight, ">>ROWANALYZEHLINEX", ">>>VALUE", ">>>>NUM_60",
+                         ">>BASEPOINTSTART", ">>>JOKEN", ">>>>VALUE_TEXT", ">>>>STR_'名称'", ">>>>PROC_=", ">>>VALUE", ">>>>STR_'-999,110'",
+                         ">>BASEPOINTEND", ">>>JOKEN", ">>>>VALUE_TEXT", ">>>>STR_'合計'", ">>>>PROC_=", ">>>VALUE", ">>>>NUM_-999", ">>>>CONST_C_KANMA", ">>>>PROC_&", ">>>>VALUE_YZ", ">>>>NUM_5", ">>>>PROC_-", ">>>>PROC_&",
+                         ">BODYCOL", ">>HNAME", ">>>JOKEN", ">>>>VALUE_XZ", ">>>>NUM_200", ">>>>PROC_<", ">>>VALUE", ">>>>VALUE_TEXTCON"}.Concat(sBodyCol).ToArray)
+    End Function
+
+    ' Each leading ">" is one TAB, so one level down.
+    Private Shared Function WriteDef(ParamArray sLines As String()) As String
+        Dim sFile As String = Path.Combine(Dir, Guid.NewGuid().ToString("N") & ".def")
+        File.WriteAllLines(sFile, sLines.Select(Function(s) New String(ControlChars.Tab, s.Length - s.TrimStart(">"c).Length) & s.TrimStart(">"c)))
+        Return sFile
+    End Function
+
+    Private Shared Function Tj(ByVal lPage As Integer, ByVal sText As String, ByVal cX As Decimal, ByVal cY As Decimal) As Object()
+        Return {lPage, "Tj", sText, cX, cY, cX + 10, cY}
+    End Function
+
+    Private Shared Function HLine(ByVal cY As Decimal) As Object()
+        Return {1, "S", "", 50D, cY, 500D, cY}
+    End Function
+
+    Private Shared Function Run(ByVal sDef As String, ParamArray items As Object()()) As ClassPdfDef
+        mdlPdf.gclsPdf = New ClassPdf(Nothing)
+        ModuleDataBase.InitDataTables()
+        For i As Integer = 0 To items.Length - 1
+            ModuleDataBase.gdtTj.Rows.Add(items(i)(0), DBNull.Value, i, items(i)(1), items(i)(2), items(i)(3), items(i)(4), items(i)(5), items(i)(6), 10)
+        Next
+        Dim def As New ClassPdfDef
+        def.LoadPdfDefFile(sDef)
+        Return def
+    End Function
+
+    ' Classifies and converts; gives "hName LineNo" of the lines.
+    Private Shared Function Convert(ByVal def As ClassPdfDef) As String
+        def.SetMdbPdfStreamTjToReportId()
+        def.SetMdbStreamTjToMdbStreamHead()
+        Return String.Join("|", From r As DataRow In ModuleDataBase.gdtHead.Select("LineNo>0", "LineNo") Select CStr(r("hName")) & CStr(r("LineNo")))
+    End Function
+End Class

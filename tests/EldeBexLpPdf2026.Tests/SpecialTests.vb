@@ -1,0 +1,114 @@
+Imports System.IO
+Imports EldeBex.LpPdf2026
+Imports Xunit
+
+' SPECIAL keywords run through ClassPdfDef.SetMdbStreamHeadSpecial on gdtHead rows; the keywords
+' come from a definition file read by LoadPdfDefFile. One test per kind of rewrite.
+Public Class SpecialTests
+
+    ' Adds a row of report rep: ReportNo no, LineNo line, numbers 0, then the given column/value pairs.
+    Private Shared Sub Row(rep As Integer, no As Integer, line As Integer, ParamArray cols() As Object)
+        Dim dr As DataRow = ModuleDataBase.gdtHead.NewRow()
+        For Each c As DataColumn In ModuleDataBase.gdtHead.Columns
+            If c.DataType IsNot GetType(String) Then dr(c) = 0
+        Next
+        dr("ReportId") = rep : dr("ReportNo") = no : dr("LineNo") = line
+        For i = 0 To cols.Length - 1 Step 2
+            dr(CStr(cols(i))) = cols(i + 1)
+        Next
+        ModuleDataBase.gdtHead.Rows.Add(dr)
+    End Sub
+
+    ' reportsAndKeywords: report keyword, then its SPECIAL keywords separated by "|", and so on.
+    Private Shared Sub RunSpecial(ParamArray reportsAndKeywords() As String)
+        Dim def As New Text.StringBuilder
+        For r = 0 To reportsAndKeywords.Length - 1 Step 2
+            def.Append(reportsAndKeywords(r) & vbLf & vbTab & "REPORT" & vbLf & vbTab & vbTab & "SPECIAL" & vbLf & vbTab & vbTab & vbTab & "VALUE" & vbLf)
+            Dim kw = reportsAndKeywords(r + 1).Split("|"c)
+            For k = 0 To kw.Length - 1
+                def.Append(vbTab & vbTab & vbTab & vbTab & "CONST_SPECIAL_" & kw(k) & vbLf)
+                If k > 0 Then def.Append(vbTab & vbTab & vbTab & vbTab & "PROC_&" & vbLf)
+                If k < kw.Length - 1 Then def.Append(vbTab & vbTab & vbTab & vbTab & "CONST_C_TAB" & vbLf & vbTab & vbTab & vbTab & vbTab & "PROC_&" & vbLf)
+            Next
+        Next
+        Dim sDef = Path.Combine(Path.GetTempPath(), "special-" & Guid.NewGuid().ToString("N") & ".def")
+        File.WriteAllText(sDef, def.ToString())
+        Dim cls As New ClassPdfDef()
+        cls.LoadPdfDefFile(sDef)
+        GetType(ClassPdfDef).GetMethod("SetMdbStreamHeadSpecial", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(cls, Nothing)
+    End Sub
+
+    ' "ReportNo.LineNo:col|col..." for the current rows of report rep, in ReportNo, LineNo order.
+    Private Shared Function Dump(rep As Integer, cols As String) As String
+        Return String.Join(" / ", From r In ModuleDataBase.gdtHead.Select("ReportId=" & rep, "ReportNo,LineNo")
+                                  Select $"{r("ReportNo")}.{r("LineNo")}:" & String.Join("|", From c In cols.Split(","c) Select If(IsDBNull(r(c)), "", CStr(r(c)).Replace(vbCrLf, "\n"))))
+    End Function
+
+    Public Sub New()
+        ModuleDataBase.InitDataTables()
+    End Sub
+
+    <Fact>
+    Public Sub LevelAndNameMerges()
+        Row(4, 1, 1, "Level1", "道路改良", "Level2", "土工", "hStand", "A区間")
+        Row(4, 1, 2, "Level3", "掘削", "hUnit", "m3", "Quantity1", 10D)
+        Row(4, 1, 3, "hName", "盛土" & vbCrLf & "流用土", "hStand", "購入土除く", "hUnit", "m3")
+        Row(4, 1, 4, "Level1", "舗装", "UserCode", 3, "hStand", "B")
+        RunSpecial("UTIWAKE", "MERGEKOUSYUSTAND|MERGEKOUSYUTOPLEVEL|京都市内訳書用|佐賀県内訳書用")
+        Assert.Equal("1.1:|道路改良 A区間 土工|||| / 1.2:||||掘削| / 1.3:||||盛土|流用土 購入土除く / 1.4:|舗装||||B",
+                     Dump(4, "Level0,Level1,Level2,Level3,hName,hStand"))
+    End Sub
+
+    <Fact>
+    Public Sub RowsFoldedIntoTheRowAbove()
+        Row(4, 1, 1, "hName", "側溝")
+        Row(4, 1, 2, "hUnit", "m", "Quantity1", 25D)
+        Row(4, 1, 3, "hName", "集水桝", "hUnit", "箇所", "Quantity1", 2D)
+        Row(4, 1, 4, "hStand", "600×600")
+        Row(4, 1, 5)
+        RunSpecial("UTIWAKE", "UPPERONLYUNIT|佐賀県内訳書用H22|DELETENULLLINE")
+        Assert.Equal("1.1:側溝||m|25 / 1.3:集水桝|600×600|箇所|2", Dump(4, "hName,hStand,hUnit,Quantity1"))
+    End Sub
+
+    <Fact>
+    Public Sub TempTextMovedToOutlineAndStand()
+        Row(4, 1, 0, "hStand", "舗装工", "Temp2", "週休2日")
+        Row(4, 1, 1, "Outline1", "A", "Temp1", "単価契約")
+        Row(4, 1, 2, "Temp1", "x", "Temp2", "材料持込", "UserCodeType", 6)
+        Row(5, 1, 1, "Outline1", "B", "Temp2", "再生材")
+        RunSpecial("UTIWAKE", "高山市週休２日|高山市内訳表2", "MEISAI", "MERGETEMP2OUTLINE")
+        Assert.Equal("1.0:舗装工 週休2日||| / 1.1:|A 単価契約|| / 1.2:|材料持込||", Dump(4, "hStand,Outline1,Temp1,Temp2"))
+        Assert.Equal("1.1:B 再生材|", Dump(5, "Outline1,Temp2"))
+    End Sub
+
+    <Fact>
+    Public Sub UnitAndExpenseRowsOfTheBreakdown()
+        Row(4, 1, 1, "hName", "仮設工", "hUnit", "１式")
+        Row(4, 1, 2, "hName", "安全費", "hUnit", "一式", "Quantity1", 2D)
+        Row(4, 1, 3, "Level2", "現場管理費")
+        Row(4, 1, 4, "hName", "一般管理費 等")
+        RunSpecial("UTIWAKE", "秋田県一式内訳用|農政水産部内訳書用")
+        Assert.Equal("1.1:仮設工|式|1 / 1.2:安全費|式|2", Dump(4, "hName,hUnit,Quantity1"))
+    End Sub
+
+    <Fact>
+    Public Sub CodesLinkedToBlocks()
+        Row(4, 1, 1, "hName", "掘削", "hUnit", "１式", "Temp1", "土砂")
+        Row(4, 1, 2, "hName", "運搬", "hStand", "DID", "Temp2", "10km")
+        Row(8, 1, 0, "hName", "舗装P", "UserCode", 5)
+        Row(5, 1, 1, "UserCode", 5, "UserCodeType", 7)
+        Row(5, 1, 2, "UserCode", 6, "UserCodeType", 7)
+        RunSpecial("UTIWAKE", "栃木県数量総括表", "DAIKA3", "大田原市施工パッケージ")
+        Assert.Equal("1.1:1|6|式|1|土砂 / 1.2:2|6||0|DID\n10km", Dump(4, "UserCode,UserCodeType,hUnit,Quantity1,hStand"))
+        Assert.Equal("1.1:8 / 1.2:7", Dump(5, "UserCodeType"))
+    End Sub
+
+    <Fact>
+    Public Sub ItemLinesBuiltIntoBlocks()
+        Row(4, 1, 1, "hName", "区画線", "hUnit", "式", "Quantity1", 1D, "Temp1", "実線" & vbCrLf & "破線", "Temp2", "m" & vbCrLf & "m", "Temp3", "100" & vbCrLf & "50")
+        RunSpecial("UTIWAKE", "KOKUDOKOUSTUUSYOU")
+        Assert.Equal("1.1:1|6|", Dump(4, "UserCode,UserCodeType,Temp1"))
+        Assert.Equal("1.0:区画線|式|1|1 / 1.1:実線|m|100|2 / 1.2:破線|m|50|3 / 2.0:実線|m|1|2 / 3.0:破線|m|1|3",
+                     Dump(6, "hName,hUnit,Quantity1,UserCode"))
+    End Sub
+End Class

@@ -1,5 +1,0 @@
-Public Class Smoke
-    <Xunit.Fact> Public Sub Runs()
-        Xunit.Assert.Equal(2, 1 + 1)
-    End Sub
-End Class
