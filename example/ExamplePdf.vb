@@ -10,26 +10,22 @@ Module ExamplePdf
             Console.WriteLine("usage: Example.exe pdf <def file> <work.mdb> <file.pdf> [more.pdf]")
             Return 2
         End If
-        If Not IO.File.Exists(args(1)) Then
-            AccessEngine.Jet.CreateDatabase(args(1))
-            Using cn = AccessEngine.Jet.OpenDatabase(args(1))
-                For Each sSql As String In IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sql", "Work.sql")).Split(";"c)
-                    If sSql.Trim <> "" Then AccessEngine.Jet.CreateCommand(cn, sSql).ExecuteNonQuery()
-                Next
-            End Using
-        End If
+        Dim db As New ClassHandleDatabase
+        If Not IO.File.Exists(args(1)) Then db.CreateDatabase(args(1), IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sql", "Work.sql"))
+        db.CloseDatabase()
         Dim clsPdf As New EldeBex.LpPdf2026.ClassPdf(gfrmHost)
         AddHandler clsPdf.Progress, Sub(sMessage, sStep, nPercent) Console.WriteLine("progress " & sStep & " " & nPercent & "% " & sMessage)
+        ' A PDF with two or more 内訳書 books shows the book dialog; an XML beside the first PDF
+        ' (a.pdf -> a.xml, Root/MultiBook/AutoStart|Checked|Unchecked) picks the books instead.
+        clsPdf.DebugMultiBookAutoSelect = True
         Dim bConverted As Boolean = clsPdf.ConvertPdf(args.Skip(2).ToArray, args(0), args(1))
         Console.WriteLine("converted " & bConverted)
-        Using cn = AccessEngine.Jet.OpenDatabase(args(1)), cmd = AccessEngine.Jet.CreateCommand(cn, "SELECT * FROM PdfStreamHead ORDER BY ReportId, ReportNo, LineNo")
-            Dim dt As New DataTable
-            dt.Load(cmd.ExecuteReader())
-            Console.WriteLine(String.Join(vbTab, PrintCols))
-            For Each dr As DataRow In dt.Rows
-                Console.WriteLine(String.Join(vbTab, PrintCols.Select(Function(c) dr(c))))
-            Next
-        End Using
+        db.OpenDatabase(args(1))
+        Console.WriteLine(String.Join(vbTab, PrintCols))
+        For Each dr As DataRow In db.DataTable("SELECT * FROM PdfStreamHead ORDER BY ReportId, ReportNo, LineNo").Rows
+            Console.WriteLine(String.Join(vbTab, PrintCols.Select(Function(c) dr(c))))
+        Next
+        db.CloseDatabase()
         Return If(bConverted, 0, 1)
     End Function
 End Module

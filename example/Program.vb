@@ -4,7 +4,7 @@ Module Program
     Public gfrmHost As Form
 
     Public Function Main(ByVal args As String()) As Integer
-        gfrmHost = New Form With {.Text = "Example host"}
+        gfrmHost = New Form With {.Text = "Example host", .Bounds = Screen.PrimaryScreen.WorkingArea}
         Dim rest As String() = args.Skip(1).ToArray()
         Select Case If(args.Length > 0, args(0), "")
             Case "xls", "xls-list" : Return RunXls(args(0), rest)

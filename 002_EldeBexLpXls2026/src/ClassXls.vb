@@ -10,7 +10,7 @@ Imports C1.C1Excel
 ''' </summary>
 Public Class ClassXls
 
-    Public Event Progress(ByVal sMsg As String, ByVal sStep As String, ByVal nPercent As Integer)
+    Public Event Progress(ByVal sMessage As String, ByVal sStep As String, ByVal nPercent As Integer)
 
     Private msWorkMdb As String
     Private mobjPackage As Object
@@ -23,8 +23,8 @@ Public Class ClassXls
         gclsXls = Me
     End Sub
 
-    Friend Sub RaiseEventProgress(ByVal sMsg As String, ByVal sStep As String, ByVal nPercent As Integer)
-        RaiseEvent Progress(sMsg, sStep, nPercent)
+    Friend Sub RaiseEventProgress(ByVal sMessage As String, ByVal sStep As String, ByVal nPercent As Integer)
+        RaiseEvent Progress(sMessage, sStep, nPercent)
     End Sub
 
     ''' <summary>対応書式の一覧（GEnumDefListCol の列）。bCsv = True で CSV 用</summary>
@@ -74,7 +74,7 @@ Public Class ClassXls
         gclsDbWork.OpenDatabase(msWorkMdb)
         If Err.Number = 0 Then InitColName()
 
-        RaiseEventProgress("XLSファイルを読込中...", "1/4", 0)
+        RaiseEventProgress("XLSファイルを読込中...", "2/4", 0)
         Dim xlsBook As New C1XLBook
         If Err.Number = 0 Then xlsBook.Load(sXlsFileName)
 

@@ -225,7 +225,7 @@ Public Class XlsBookToMdbImporter
         Next
 
         '//プログレスバー表示(XLS読込中)
-        gclsXls.RaiseEventProgress((nSheetIndex.ToString & "シート目を読込中..."), "", CInt(10 + Int(nSheetIndex / (xlsBook.Sheets.Count - 1) * 80)))
+        gclsXls.RaiseEventProgress((nSheetIndex.ToString & "シート目を読込中..."), "", CInt(10 + Int(nSheetIndex / Math.Max(xlsBook.Sheets.Count - 1, 1) * 80)))
 
         ' Dispatch is by exact sheet name. Any other name writes nothing and returns 0.
         If sSheetName = "設計書鏡" Then

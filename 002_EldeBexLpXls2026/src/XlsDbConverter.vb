@@ -113,7 +113,7 @@ Public Class XlsDbConverter
 		' Progress runs from 10 to 90 in proportion to the sheet index. For example, index 3 of
 		' five sheets gives 10 + Int(3 / 4 * 80) = 70. If no sheet name matches, iSheetNumber ends
 		' at Sheets.Count.
-		gclsXls.RaiseEventProgress(iSheetNumber.ToString & "シート目を読込中...", "", CInt(10 + Int(iSheetNumber / lSheetCount * 80)))
+		gclsXls.RaiseEventProgress(iSheetNumber.ToString & "シート目を読込中...", "", CInt(10 + Int(iSheetNumber / Math.Max(lSheetCount, 1) * 80)))
         ' The cover address must be read before the first 設計内訳書 sheet. The cover record built
         ' there takes msCoverAddress as it stands, so a later 鏡 sheet leaves the address empty.
         If sSheetName = "鏡(金抜き指定)" Then
@@ -315,7 +315,7 @@ Public Class XlsDbConverter
             ' A new header is written only when the user code differs from the previous sheet's. A
             ' sheet with the same code is treated as a continuation of the same table.
             If mnUtiwake2BeforeUserCode = ModuleProc.ThatsNullInt(vDoc(33)) Then
-                lLineNo = mnUtiwake2LineNo
+                lLineNo = mnUtiwake2LineNo : lReportNo -= 1
             Else
                 mnUtiwake2LineNo = 1
                 mbUtiwake2GetLine = True
@@ -399,6 +399,7 @@ Public Class XlsDbConverter
                 lRow = nRow
                 sGiketsu = sNextGiketsu
             End While
+            mnUtiwake2LineNo = lLineNo
         End With
         xlsSheet = Nothing
         XlsToMdbUtiwake2 = Err.Number
@@ -452,7 +453,7 @@ Public Class XlsDbConverter
             vDoc(34) = ModuleProc.ThatsNull(7)
             vDoc(33) = ModuleProc.GetNumInTextStr(ModuleProc.ThatsNull(.Item(4, 1).Text).Replace("-", ""))
             If mnDaikaBeforeUserCode = ModuleProc.ThatsNullInt(vDoc(33)) Then
-                lLineNo = mnDaikaLineNo
+                lLineNo = mnDaikaLineNo : lReportNo -= 1
             Else
                 mnDaikaLineNo = 1
                 mbDaikaGetLine = True
@@ -629,7 +630,7 @@ Public Class XlsDbConverter
             ' Marks this header as a package table header.
             vDoc(40) = "1"
             If mnPackageBeforeUserCode = ModuleProc.ThatsNullInt(vDoc(33)) Then
-                lLineNo = mnPackageLineNo
+                lLineNo = mnPackageLineNo : lReportNo -= 1
             Else
                 mnPackageLineNo = 1
                 mbPackageGetLine = True

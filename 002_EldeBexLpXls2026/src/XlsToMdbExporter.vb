@@ -132,9 +132,7 @@ Public Class XlsToMdbExporter
             If xlsBook.Sheets(iSheetCount).Name = sSheetName Then Exit For
         Next
         ' The percentage runs from 10 to 90, e.g. sheet 5 with iSheetMax 10 gives 10 + 40 = 50.
-        ' With a single sheet the ratio is 0/0, and the resulting error is swallowed, so no
-        ' progress is raised.
-        gclsXls.RaiseEventProgress((iSheetCount).ToString & "シート目を読込中...", "", CInt(10 + Int(iSheetCount / iSheetMax * 80)))
+        gclsXls.RaiseEventProgress((iSheetCount).ToString & "シート目を読込中...", "", CInt(10 + Int(iSheetCount / Math.Max(iSheetMax, 1) * 80)))
         If sSheetName.StartsWith("積算情報書<鑑>") Then
 
             iRet = XlsToMdbHyousi(xlsBook, sSheetName)
@@ -421,9 +419,6 @@ Public Class XlsToMdbExporter
                                 sHeader(GColumn2単価表.単価) = ThatsNull(GetNumInText(sTest))
                                 sHeader(GColumn2単価表.単位) = sTest.Substring(sHeader(GColumn2単価表.単価).Length)
                             End If
-                            If sHeader(GColumn2単価表.単価) <> "" AndAlso sHeader(GColumn2単価表.単位) <> "" Then
-                                sHeader(GColumn2単価表.単位) = sHeader(GColumn2単価表.単位).Substring(sHeader(GColumn2単価表.単価).Length)
-                            End If
 
                             ' A missing number defaults to 1 and a missing unit to "？", so neither
                             ' column is left empty.
@@ -577,9 +572,6 @@ Public Class XlsToMdbExporter
                                 sHeader(GColumn2積算.単位) = sTest.Substring(sHeader(GColumn2積算.単価).Length)
                             End If
 
-                            If sHeader(GColumn2積算.単価) <> "" AndAlso sHeader(GColumn2積算.単位) <> "" Then
-                                sHeader(GColumn2積算.単位) = sHeader(GColumn2単価表.単位).Substring(sHeader(GColumn2単価表.単価).Length)
-                            End If
 
                             If sHeader(GColumn2積算.単価) = "" Then
                                 sHeader(GColumn2積算.単価) = "1"
@@ -637,10 +629,10 @@ Public Class XlsToMdbExporter
                         If sFstName <> "" Then
                             sHeader(GColumn2積算.名称) = sFstName
                             sHeader(GColumn2積算.規格) = (ThatsNull(.Item(iRowCount + 1, 1).Text) & " " & ThatsNull(.Item(iRowCount + 2, 1).Text)).Trim
-                            sHeader(GColumn2積算.単位) = "0"
-                            sHeader(GColumn2積算.単価) = "％"
+                            sHeader(GColumn2積算.単位) = "％"
+                            sHeader(GColumn2積算.単価) = "0"
                             GetUserCode(ThatsNull(.Item(iRowCount + 2, 6).Text), iUserCode, eType)
-                            If iUserCode = 0 Then
+                            If iUserCode <> 0 Then
                                 sHeader(GColumn2積算.設計単価番号) = iUserCode
                                 sHeader(GColumn2積算.設計単価区分) = eType
                             End If

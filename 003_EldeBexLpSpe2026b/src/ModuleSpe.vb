@@ -397,15 +397,17 @@ Partial Module ModuleSpe
 
 #Region "エラー処理"
     Public Sub ShowSpeError()
+        Dim exErr As Exception = Err.GetException() ' On Error and FormatDate clear Err, so the error is put back below
         On Error Resume Next
 
         '有効なエラーを捕捉した場合、エラー情報を与えるメッセージボックスを表示します。
-        If Err.Number <> 0 Then
+        If exErr IsNot Nothing Then
             ' This acts only when Err already carries an error. Otherwise nothing is shown or
             ' written.
             Dim wMsg As String
 
             wMsg = "日付 : " & FormatDate(Now, "yy/MM/dd HH:mm") & vbCrLf
+            Microsoft.VisualBasic.CompilerServices.ProjectData.SetProjectError(exErr)
             wMsg &= "アプリケーション名 : " & Err.Source & vbCrLf
             wMsg &= "アプリケーションパス : " & My.Application.Info.DirectoryPath & vbCrLf
             ' Major.Minor.Revision is shown; the build number is left out.

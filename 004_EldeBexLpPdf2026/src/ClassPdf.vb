@@ -83,7 +83,7 @@ Public Class ClassPdf
             Dim cX1 As Decimal = Math.Round(CDec(lst(0).StartBaseLine.X), 2)
             Dim cY As Decimal = Math.Round(cH - CDec(lst(0).StartBaseLine.Y), 2)
             If cLineY <> -999 AndAlso cY - cLineY < cTfs / 4 Then cY = cLineY Else cLineY = cY
-            AddTjRow(lPageNo, grp.Key, "Tj", sText, cX1, cY, GetTextX2(sText, cX1, cTfs, lst), cY, cTfs)
+            AddTjRow(lPageNo, grp.Key, "Tj", sText, cX1, cY, GetTextX2(sText, cX1, cTfs), cY, cTfs)
             lOrder = Math.Max(lOrder, grp.Key + 1)
         Next
         For Each path In pg.Paths
@@ -111,9 +111,15 @@ Public Class ClassPdf
         Next
     End Sub
 
-    ''' <summary>The right end of a text item: here the right edge of its last glyph box.</summary>
-    Private Function GetTextX2(ByVal sText As String, ByVal cX1 As Decimal, ByVal cTfs As Decimal, ByVal lstLetters As List(Of Letter)) As Decimal
-        Return Math.Round(CDec(lstLetters.Max(Function(l) l.GlyphRectangle.Right)), 2)
+    Private mfrmFontSize As FormGetFontSize
+
+    ''' <summary>
+    ''' The right end of a text item: X1 plus the text's width measured by FormGetFontSize at 30pt,
+    ''' scaled to the item's font size.
+    ''' </summary>
+    Private Function GetTextX2(ByVal sText As String, ByVal cX1 As Decimal, ByVal cTfs As Decimal) As Decimal
+        If mfrmFontSize Is Nothing Then mfrmFontSize = New FormGetFontSize
+        Return Math.Round(cX1 + mfrmFontSize(sText) * cTfs / 30, 2)
     End Function
 
     Private Sub AddTjRow(ByVal lPageNo As Integer, ByVal lObjOrder As Integer, ByVal sOperator As String, ByVal sText As String,

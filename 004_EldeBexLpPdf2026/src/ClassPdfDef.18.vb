@@ -26,13 +26,13 @@ Partial Friend Class ClassPdfDef
                         iParentRow = i
                         ltFlag = True
                         ' Item scale factor. Example: Quantity1 10 and hUnit "千m2" gives 10 × 1000
-                        ' = 10000 and unit "m2". A 千/百 prefix sets the unit over Unit. Quantity1 1
+                        ' = 10000 and unit "m2". A 千/百 prefix sets the unit over hUnit. Quantity1 1
                         ' with no prefix leaves everything as is.
                         Dim lQuantity As Int32 = 1
                         Dim tNewUnit As String = ""
                         If ThatsNullNum(ltblRow(i)("Quantity1"), 0) <> 1 Then
                             lQuantity *= ThatsNullInt(ltblRow(i)("Quantity1"), 0)
-                            tNewUnit = ThatsNull(ltblRow(i)("Unit"))
+                            tNewUnit = ThatsNull(ltblRow(i)("hUnit"))
                         End If
                         If ThatsNull(ltblRow(i)("hUnit")).StartsWith("千") Then
                             lQuantity *= 1000

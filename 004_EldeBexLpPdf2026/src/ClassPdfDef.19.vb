@@ -27,7 +27,7 @@ Partial Friend Class ClassPdfDef
                         ' 1000 and unit "m", so a line quantity of 0.5 becomes 500.
                         If ThatsNullNum(drsHead(i)("Quantity1"), 0) <> 1 Then
                             iMul *= ThatsNullInt(drsHead(i)("Quantity1"), 0)
-                            sQUnit = ThatsNull(drsHead(i)("Unit"))
+                            sQUnit = ThatsNull(drsHead(i)("hUnit"))
                         End If
                         If ThatsNull(drsHead(i)("hUnit")).StartsWith("千") Then
                             iMul *= 1000
@@ -197,9 +197,7 @@ Partial Friend Class ClassPdfDef
                         nPackageRow = i
                         bTanni = False
                     Else
-                        ' The test is > 0, so when the header is the first row of the array, its
-                        ' lines are not processed here.
-                        If nPackageRow > 0 Then
+                        If nPackageRow > -1 Then
                             If ThatsNull(drsHead(i)("hName")).IndexOf("積算単価") > -1 Then
                                 drsHead(i).Delete()
                             ElseIf ThatsNull(drsHead(i)("hStand")).IndexOf("単位当り") > -1 Then
@@ -368,7 +366,7 @@ Partial Friend Class ClassPdfDef
                         bTanni = False
                     Else
                         '機械〜その他まで
-                        If nPackageRow > 0 Then
+                        If nPackageRow > -1 Then
                             ' Here the per-unit list starts at a row whose TEMP2 contains "積算単価",
                             ' not at one whose hName does.
                             If ThatsNull(drsHead(i)("TEMP2")).IndexOf("積算単価") > -1 Then

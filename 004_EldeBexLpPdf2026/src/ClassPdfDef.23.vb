@@ -166,7 +166,7 @@ Partial Friend Class ClassPdfDef
 						nParentRowNo = nRow
 						bDel = False
 					Else
-						If nParentRowNo <= 0 Then
+						If nParentRowNo < 0 Then
 							'続行
 						Else
 							'明細行
@@ -249,7 +249,7 @@ Partial Friend Class ClassPdfDef
 						nParentRowNo = nRow
 						bDel = False
 					Else
-						If nParentRowNo > 0 Then
+						If nParentRowNo > -1 Then
 							'明細行
 							Dim sTemp As String = ThatsNull(drHs(nRow).Item("TEMP2")).Trim
 							'明細中のゴミテキスト

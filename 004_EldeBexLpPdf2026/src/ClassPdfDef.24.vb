@@ -36,7 +36,7 @@ Partial Friend Class ClassPdfDef
                         ' 5000 and hUnit "m". Quantity1 0 gives nC 0.
                         If ThatsNullNum(rows(i)("Quantity1"), 0) <> 1 Then
                             nC = nC * ThatsNullInt(rows(i)("Quantity1"), 0)
-                            strU = ThatsNull(rows(i)("Unit"))
+                            strU = ThatsNull(rows(i)("hUnit"))
                         End If
                         If ThatsNull(rows(i)("hUnit")).StartsWith("千") Then
                             nC = nC * 1000

@@ -428,6 +428,7 @@ Partial Friend Class ClassPdfDef
                                         Inf4 = chk & Inf4
                                     Case "一" '単位行に「一式」が数量のみ入力されている場合がある｡
                                         Inf4 = 1
+                                        k -= 1
                                         Exit For
                                     Case " "
                                         If Len(Inf4) > 0 Then

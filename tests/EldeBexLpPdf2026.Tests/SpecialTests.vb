@@ -22,19 +22,21 @@ Public Class SpecialTests
     ' reportsAndKeywords: report keyword, then its SPECIAL keywords separated by "|", and so on.
     Private Shared Sub RunSpecial(ParamArray reportsAndKeywords() As String)
         Dim def As New Text.StringBuilder
+        Dim L = Sub(level As Integer, s As String) def.Append(New String(CChar(vbTab), level) & s & vbLf)
         For r = 0 To reportsAndKeywords.Length - 1 Step 2
-            def.Append(reportsAndKeywords(r) & vbLf & vbTab & "REPORT" & vbLf & vbTab & vbTab & "SPECIAL" & vbLf & vbTab & vbTab & vbTab & "VALUE" & vbLf)
+            L(0, reportsAndKeywords(r)) : L(1, "REPORT") : L(2, "SPECIAL") : L(3, "VALUE")
             Dim kw = reportsAndKeywords(r + 1).Split("|"c)
             For k = 0 To kw.Length - 1
-                def.Append(vbTab & vbTab & vbTab & vbTab & "CONST_SPECIAL_" & kw(k) & vbLf)
-                If k > 0 Then def.Append(vbTab & vbTab & vbTab & vbTab & "PROC_&" & vbLf)
-                If k < kw.Length - 1 Then def.Append(vbTab & vbTab & vbTab & vbTab & "CONST_C_TAB" & vbLf & vbTab & vbTab & vbTab & vbTab & "PROC_&" & vbLf)
+                If k > 0 Then L(4, "CONST_C_TAB") : L(4, "PROC_&")
+                L(4, "CONST_SPECIAL_" & kw(k))
+                If k > 0 Then L(4, "PROC_&")
             Next
         Next
         Dim sDef = Path.Combine(Path.GetTempPath(), "special-" & Guid.NewGuid().ToString("N") & ".def")
         File.WriteAllText(sDef, def.ToString())
         Dim cls As New ClassPdfDef()
         cls.LoadPdfDefFile(sDef)
+        File.Delete(sDef)
         GetType(ClassPdfDef).GetMethod("SetMdbStreamHeadSpecial", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(cls, Nothing)
     End Sub
 
@@ -103,12 +105,43 @@ Public Class SpecialTests
         Assert.Equal("1.1:8 / 1.2:7", Dump(5, "UserCodeType"))
     End Sub
 
+    ' An item's own lines become a block it links to: KOKUDOKOUSTUUSYOU from Temp1-3 (report Head),
+    ' 岡山市内訳書用 from the "[内訳]" text of Temp1 (a new 代価2 block above the existing ones).
     <Fact>
     Public Sub ItemLinesBuiltIntoBlocks()
-        Row(4, 1, 1, "hName", "区画線", "hUnit", "式", "Quantity1", 1D, "Temp1", "実線" & vbCrLf & "破線", "Temp2", "m" & vbCrLf & "m", "Temp3", "100" & vbCrLf & "50")
-        RunSpecial("UTIWAKE", "KOKUDOKOUSTUUSYOU")
-        Assert.Equal("1.1:1|6|", Dump(4, "UserCode,UserCodeType,Temp1"))
+        Row(3, 1, 1, "hName", "区画線", "hUnit", "式", "Quantity1", 1D, "Temp1", "実線" & vbCrLf & "破線", "Temp2", "m" & vbCrLf & "m", "Temp3", "100" & vbCrLf & "50")
+        Row(7, 1, 0, "hName", "既存", "UserCode", 3)
+        Row(4, 1, 1, "hName", "標示工", "hUnit", "式", "Quantity1", 1D, "PageNo", 1, "Temp1", "[内訳]1式当り" & vbCrLf & "矢印 一式" & vbCrLf & "文字 100 m")
+        RunSpecial("KUTIWAKE", "KOKUDOKOUSTUUSYOU", "UTIWAKE", "岡山市内訳書用")
+        Assert.Equal("1.1:1|6|", Dump(3, "UserCode,UserCodeType,Temp1"))
         Assert.Equal("1.0:区画線|式|1|1 / 1.1:実線|m|100|2 / 1.2:破線|m|50|3 / 2.0:実線|m|1|2 / 3.0:破線|m|1|3",
                      Dump(6, "hName,hUnit,Quantity1,UserCode"))
+        Assert.Equal("1.1:4|7|", Dump(4, "UserCode,UserCodeType,Temp1"))
+        Assert.Equal("1.0:既存||0|3 / 2.0:標示工|式|1|4 / 2.1:矢印|式|1|4 / 2.2:文字|m|100|4", Dump(7, "hName,hUnit,Quantity1,UserCode"))
+    End Sub
+
+    ' A package head for 10 units scales its linked lines (by UserCode/UserCodeType) and keeps its unit.
+    <Fact>
+    Public Sub PackageHeadScalesLinkedLines()
+        Row(8, 1, 0, "hName", "区画線P", "hUnit", "m", "Quantity1", 10D, "UserCode", 1, "UserCodeType", 8)
+        Row(8, 1, 1, "hName", "【機械】", "Quantity1", 40D)
+        Row(5, 1, 1, "hName", "区画線P", "Quantity1", 3D, "UserCode", 1, "UserCodeType", 8)
+        RunSpecial("DAIKA3", "Package京都2019")
+        Assert.Equal("1.0:m|10|K:40,", Dump(8, "hUnit,Quantity1,Outline1").Split({" / "}, StringSplitOptions.None)(0))
+        Assert.Equal("1.1:m|30", Dump(5, "hUnit,Quantity1"))
+    End Sub
+
+    ' Rows after 積算単価 up to a ＊＊＊＊＊ row are condition text for the package head's Temp2; a head
+    ' with none gets 条件なし. The first head of the report takes part too.
+    <Fact>
+    Public Sub PackageConditionsGatheredIntoHeadTemp2()
+        Row(8, 1, 0, "hName", "舗装P")
+        Row(8, 1, 1, "hName", "表層", "Temp2", "材料")
+        Row(8, 1, 2, "Temp2", "積算単価")
+        Row(8, 1, 3, "Temp2", "厚さ  5cm")
+        Row(8, 1, 4, "Temp2", "＊＊＊＊＊")
+        Row(8, 2, 0, "hName", "区画線P")
+        RunSpecial("DAIKA3", "Package山梨2022")
+        Assert.Equal("1.0:厚さ 5cm / 1.1: / 2.0:条件なし", Dump(8, "Temp2"))
     End Sub
 End Class

@@ -36,13 +36,14 @@ Friend Module XlsBooks
     ''' <summary>
     ''' Converts the workbook with the named converter into a new work database and returns its
     ''' PdfStreamHead rows as "ReportId/ReportNo/LineNo/PageNo BodyDelimiter|Level0..3|hName|hStand|
-    ''' hUnit|Quantity1|UserCode|UserCodeType|Outline1|Temp2|IsPackage" (trailing empties dropped).
+    ''' hUnit|Quantity1|UserCode|UserCodeType|Outline1|Temp2|IsPackage" (trailing empties dropped, line
+    ''' breaks as " / "). The workbook stays in the test output folder, named after the calling test.
     ''' </summary>
-    Friend Function Convert(ByVal sPackage As String, ByVal sExt As String, ByVal sItems() As String, Optional ByVal lstProgress As List(Of String) = Nothing) As List(Of String)
+    Friend Function Convert(ByVal sPackage As String, ByVal sExt As String, ByVal sItems() As String, Optional ByVal lstProgress As List(Of String) = Nothing, <Runtime.CompilerServices.CallerMemberName> Optional ByVal sTest As String = "") As List(Of String)
         Dim sDir As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString)
         Directory.CreateDirectory(sDir)
         Try
-            Dim sBook As String = Path.Combine(sDir, "book" & sExt), sMdb As String = Path.Combine(sDir, "work.mdb")
+            Dim sBook As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, sTest & sExt), sMdb As String = Path.Combine(sDir, "work.mdb")
             MakeBook(sBook, sItems)
             gclsDbWork.CreateDatabase(sMdb, Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sql", "Work.sql"))
             gclsDbWork.CloseDatabase()
@@ -55,9 +56,7 @@ Friend Module XlsBooks
             gclsDbWork.OpenDatabase(sMdb)
             Dim dt As DataTable = gclsDbWork.DataTable("SELECT ReportId,ReportNo,LineNo,PageNo,BodyDelimiter,Level0,Level1,Level2,Level3,hName,hStand,hUnit,Quantity1,UserCode,UserCodeType,Outline1,Temp2,IsPackage FROM PdfStreamHead")
             gclsDbWork.CloseDatabase()
-            Dim lst = dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join("/", r.ItemArray.Take(4)) & " " & String.Join("|", r.ItemArray.Skip(4)).TrimEnd("|"c)).ToList
-            IO.File.WriteAllLines("/tmp/w6/" & sPackage & ".txt", lst.Concat(If(lstProgress, New List(Of String))))  'DEBUG
-            Return lst
+            Return dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join("/", r.ItemArray.Take(4)) & " " & String.Join("|", r.ItemArray.Skip(4)).TrimEnd("|"c).Replace(vbCrLf, " / ")).ToList
         Finally
             Directory.Delete(sDir, True)
         End Try

@@ -8,7 +8,7 @@ Public Class XlsJobTests
 
     ' 設計書鏡 / 内訳表 (4-row items, level by leading half-width spaces, code in N4) /
     ' 単価表（施工単価） (two blocks of one code: a continuation) / 単価表（未登録代価）.
-    Friend Shared ReadOnly BookToMdb() As String = {
+    Friend Shared ReadOnly BookToMdbBook() As String = {
         "設計書鏡", "1|4|○○線道路改良工事", "4|4|○○市○○町地内",
         "内訳表", "2|1|名　称",
         "4|2|道路改良", "8|2|  道路土工", "12|2|    掘削工",
@@ -30,17 +30,44 @@ Public Class XlsJobTests
         "8|1|特殊作業員", "10|2|0.3", "10|3|人",
         "14|1|合計", "17|0|-"}
 
-    <Fact> Public Sub BookToMdbImporter()
+    <Fact> Public Sub XlsBookToMdbImporterJob()
         Dim lstProgress As New List(Of String)
-        Dim rows As List(Of String) = Convert("XlsBookToMdbImporter", ".xls", BookToMdb, lstProgress)
-        Assert.Equal({"x"}, rows)
-        Assert.Equal({"x"}, lstProgress)
+        Assert.Equal({
+            "6/-1/-1/-1 ||||UserCodeFormat|施工歩掛表 ,号",
+            "7/-1/-1/-1 ||||UserCodeFormat|単価表 SJ ,号",
+            "8/-1/-1/-1 ||||UserCodeFormat|単価表 F ,号",
+            "9/-1/-1/-1 ||||UserCodeFormat|施工P単価表 ,号",
+            "2/1/0/0 0|||||○○線道路改良工事|○○市○○町地内||1|0|0|式",
+            "4/1/1/1 0|道路改良||||||式|1|0|0",
+            "4/1/2/1 0||道路土工|||||式|1|0|0",
+            "4/1/3/1 0|||掘削工||||式|1|0|0",
+            "4/1/4/1 0|||||掘削（土砂）|バックホウ山積0.8m3|m3|1200|1|6",
+            "4/1/5/1 0|||||盛土|締固め|m3|800|2|7",
+            "6/1/0/3 0|||||掘削（土砂）|バックホウ 山積0.8m3|m3|100|1|6",
+            "6/1/1/3 0|||||土木一般世話役||人|0.2|0|0|昼間",
+            "6/1/2/3 0|||||バックホウ運転|排出ガス対策型|h|1.5|2|7",
+            "6/1/4/4 0|||||普通作業員||人|0.1|0|0",
+            "6/1/5/4 0|||||諸雑費||式|1|0|0",
+            "7/1/0/4 0|||||盛土|締固め ブルドーザ|m3|100|2|7",
+            "7/1/1/4 0|||||ブルドーザ運転|15t級|h|0.8|1|6|昼間",
+            "7/1/2/4 0|||||特殊作業員||人|0.3|0|0"}, Convert("XlsBookToMdbImporter", ".xls", BookToMdbBook, lstProgress))
+        Assert.Equal({
+            "0 XLSファイルを読込中...",
+            "10 0シート目を読込中...",
+            "10 工事情報を読込中...",
+            "36 1シート目を読込中...",
+            "20 内訳表を読込中...",
+            "63 2シート目を読込中...",
+            "40 単価表（施工単価）を読込中...",
+            "90 3シート目を読込中...",
+            "60 単価表（未登録代価）を読込中...",
+            "100 XLSファイルの読込終了"}, lstProgress)
     End Sub
 
     ' 鏡(金抜き指定) (address) / 設計内訳書 (level by leading full-width spaces) / 内訳書 items
     ' delimited by top borders in column C, the second sheet a continuation of the same code /
     ' 単価表 with a J-condition list / 単価表 of a 施工パッケージ (J3).
-    Friend Shared ReadOnly DbConverter() As String = {
+    Friend Shared ReadOnly DbConverterBook() As String = {
         "鏡(金抜き指定)", "11|2|○○市○○町地内",
         "設計内訳書", "5|4|○○線||道路改良工事",
         "11|2|道路改良|（その１）", "15|2|　道路土工", "19|2|　　掘削工",
@@ -68,7 +95,7 @@ Public Class XlsJobTests
 
     ' 本工事費内訳書 (fixed 45-row page, 4-row records, level by indent; the first record with a
     ' reference in G3 sets the detail indent) / 明細書 / 施工単価表 / 単価表, each with a page header.
-    Friend Shared ReadOnly EstimateImporter() As String = {
+    Friend Shared ReadOnly EstimateBook() As String = {
         "本工事費内訳書",
         "6|1|  道路改良", "10|1|    道路土工", "14|1|      掘削工", "18|1|        土工", "21|2|1", "21|3|式",
         "22|1|          掘削|土砂|バックホウ", "25|2|1200", "25|3|m3", "24|6|第 1号", "25|7|昼間",
@@ -85,7 +112,7 @@ Public Class XlsJobTests
 
     ' 積算情報書<鑑> / 本工事費内訳書（金抜） (3-row items, level by indent or a code in G3) /
     ' N号 単価表（金抜） with a [条件] block / N号 施工単価表（金抜） / N号 施工パッケージ（金抜）.
-    Friend Shared ReadOnly ToMdbExporter() As String = {
+    Friend Shared ReadOnly ExporterBook() As String = {
         "積算情報書<鑑>", "3|6|工事年度", "5|19|○○線道路改良工事",
         "本工事費内訳書（金抜）", "2|1|費目・工種・種別・細目",
         "3|1|道路改良", "6|1|  道路土工", "9|1|    掘削工",
@@ -106,16 +133,75 @@ Public Class XlsJobTests
         "8|1|材料費|再生密粒度", "10|6|単1号",
         "11|1|【端数調整】", "15|1|[条件]|[施工規模] = 標準", "18|0|-"}
 
-    <Fact> Public Sub DbConverter_()
-        Assert.Equal({"x"}, Convert("XlsDbConverter", ".xlsx", DbConverter))
+    <Fact> Public Sub XlsDbConverterJob()
+        Assert.Equal({
+            "6/-1/-1/-1 ||||UserCodeFormat|内,号",
+            "7/-1/-1/-1 ||||UserCodeFormat|単,号",
+            "8/-1/-1/-1 ||||UserCodeFormat|単,号",
+            "2/1/0/0 0|||||○○線道路改良工事|○○市○○町地内||1|0|0|式",
+            "4/1/1/1 0||道路改良||||||0|0|0",
+            "4/1/2/1 0|||道路土工|||||0|0|0",
+            "4/1/3/1 0||||掘削工||||0|0|0",
+            "4/1/4/1 0|||||掘削|土砂バックホウ山積0.8m3|m3|1200|1|6|施工 昼間",
+            "4/1/5/1 0|||||舗装|再生密粒度|m2|500|3|7",
+            "6/1/0/3 0|||||掘削（土砂）|バックホウ|式|1|1|6",
+            "6/1/1/3 0|||||バックホウ掘削土砂|山積0.8m3|m3|1200|0|0|昼間",
+            "6/1/2/3 0|||||積込|ダンプ|m3|1200|3|7",
+            "6/1/4/3 0|||||残土運搬|DID区間無し|m3|300|0|0",
+            "6/1/5/3 0|||||整地||m2|200|0|0",
+            "7/1/0/5 0|||||積込（土砂）|バックホウ山積0.8m3|m3|100|3|7||J01 施工区分 = 昼間 / J02 規模 = 大",
+            "7/1/1/5 0|||||バックホウ運転|排出ガス対策型|h|2.5|0|0|昼間",
+            "7/1/2/5 0|||||アスファルト混合物|再生密粒度|t|12|5|8",
+            "8/1/0/6 0|||||アスファルト舗装|再生密粒度|m2|100|5|8||J01 施工規模 = 標準|1",
+            "8/1/1/6 0|||||機械経費||％|12.5|0|0|賃料",
+            "8/1/2/6 0|||||労務費||％|30|0|0"}, Convert("XlsDbConverter", ".xlsx", DbConverterBook))
     End Sub
 
-    <Fact> Public Sub EstimateImporter_()
-        Assert.Equal({"x"}, Convert("XlsEstimateImporter", ".xlsx", EstimateImporter))
+    <Fact> Public Sub XlsEstimateImporterJob()
+        Assert.Equal({
+            "6/-1/-1/-1 ||||UserCodeFormat|第,号",
+            "7/-1/-1/-1 ||||UserCodeFormat|明,号",
+            "8/-1/-1/-1 ||||UserCodeFormat|施,号",
+            "9/-1/-1/-1 ||||UserCodeFormat|単,号",
+            "10/-1/-1/-1 ||||UserCodeFormat|Ｐ,号",
+            "4/1/1/1 0|道路改良|||||||0|0|0",
+            "4/1/2/1 0||道路土工||||||0|0|0",
+            "4/1/3/1 0|||掘削工|||||0|0|0",
+            "4/1/4/1 0||||土工||||0|0|0",
+            "4/1/5/1 0|||||掘削|土砂 バックホウ|m3|1200|1|6|昼間",
+            "4/1/6/1 0|||||盛土||m3|800|2|7",
+            "6/1/0/1 0|||||掘削|土砂 バックホウ|m3|1200|1|6",
+            "6/1/1/1 0|||||バックホウ掘削|山積0.8m3|m3|1200|3|8|昼間",
+            "6/1/2/1 0|||||残土運搬||m3|1200|4|9",
+            "8/1/0/1 0|||||バックホウ掘削|山積0.8m3 排出ガス対策型|h|1|3|8",
+            "8/1/1/1 0|||||運転手（特殊）||人|0.2|0|0",
+            "8/1/2/1 0|||||軽油||L|5|0|0",
+            "9/1/0/1 0|||||残土運搬||m3|1|4|9",
+            "9/1/1/1 0|||||ダンプトラック運転||h|0.05|0|0",
+            "9/1/2/1 0|||||普通作業員||人|0.01|0|0"}, Convert("XlsEstimateImporter", ".xlsx", EstimateBook))
     End Sub
 
-    <Fact> Public Sub ToMdbExporter_()
-        Assert.Equal({"x"}, Convert("XlsToMdbExporter", ".xlsx", ToMdbExporter))
+    <Fact> Public Sub XlsToMdbExporterJob()
+        Assert.Equal({
+            "6/-1/-1/-1 ||||UserCodeFormat|単,号",
+            "7/-1/-1/-1 ||||UserCodeFormat|施,号",
+            "8/-1/-1/-1 ||||UserCodeFormat|Ｐ,号",
+            "2/1/0/0 0|||||○○線道路改良工事||式|1|0|0",
+            "4/1/1/1 0|道路改良||||||式|1|0|0",
+            "4/1/2/1 0||道路土工|||||式|1|0|0",
+            "4/1/3/1 0|||掘削工||||式|1|0|0",
+            "4/1/4/1 0|||||掘削|土砂 バックホウ|m3|1200|1|6",
+            "4/1/5/1 0|||||路盤工|下層路盤 t=150|m2|500|2|7",
+            "4/1/6/1 0|||||アスファルト舗装|表層|m2|500|3|8",
+            "6/1/0/3 0|||||掘削|土砂|m3|10|1|6||[施工区分] = 昼間 / [規模] = 大 / [土質] = 砂質土",
+            "6/1/1/3 0|||||普通作業員||人|0.1|0|0|昼間",
+            "6/1/2/3 0|||||バックホウ運転|排出ガス対策型|h|0.5|2|7",
+            "7/1/0/4 0|||||路盤工|下層路盤 t=150|m2|1|2|7",
+            "7/1/1/4 0|||||再生クラッシャラン|RC-40|m3|0.18|0|0",
+            "7/1/2/4 0|||||モータグレーダ運転||h|0.02|0|0",
+            "8/1/0/5 0|||||アスファルト舗装|表層|m2|100|3|8||[施工規模] = 標準|1",
+            "8/1/1/5 0|||||機械経費|賃料|％|0|0|0|標準",
+            "8/1/2/5 0|||||材料費|再生密粒度|％|0|1|6"}, Convert("XlsToMdbExporter", ".xlsx", ExporterBook))
     End Sub
 
 End Class
