@@ -428,9 +428,7 @@ Public Class XlsBookToMdbImporter
                 nRow2 = nRow2 + 4
                 ' Each page of the sheet holds eight items, so after every eighth saved line
                 ' (nLine 9, 17, ...; (9 - 1) Mod 8 = 0) the scan looks for the next "名称" header.
-                ' The test also passes when nLine has not moved, for example when a computed row
-                ' is skipped right after the eighth line or before any line is saved.
-                If (nLine - 1) Mod 8 = 0 Then
+                If 0 <= nKbn AndAlso (nLine - 1) Mod 8 = 0 Then
                     While nRow2 < nRow - 1
                         If ThatsNull(.Item(nRow2, 1).Text).Replace("　", "").Replace(" ", "") = "名称" Then
                             nRow2 = nRow2 + 2

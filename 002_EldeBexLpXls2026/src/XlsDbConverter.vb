@@ -290,7 +290,7 @@ Public Class XlsDbConverter
         Dim xlsSheet As XLSheet = xlsBook.Sheets(sSheetName)
         With xlsSheet
             Dim lRows As Integer = .Rows.Count
-            Dim lReportNo As Integer = gclsDbWork.ExecuteScalarInteger("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & ModuleProc.ThatsNullNum(GEnumReport.eDaika1).ToString) + 1
+            Dim lReportNo As Integer = Math.Max(0, gclsDbWork.ExecuteScalarInteger("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & ModuleProc.ThatsNullNum(GEnumReport.eDaika1).ToString))
             Dim lSheetNumberDb As Integer = lSheetNumber
             Dim lLineNo As Integer = 1
             Dim lRow As Integer = 11
@@ -315,7 +315,7 @@ Public Class XlsDbConverter
             ' A new header is written only when the user code differs from the previous sheet's. A
             ' sheet with the same code is treated as a continuation of the same table.
             If mnUtiwake2BeforeUserCode = ModuleProc.ThatsNullInt(vDoc(33)) Then
-                lLineNo = mnUtiwake2LineNo : lReportNo -= 1
+                lLineNo = mnUtiwake2LineNo
             Else
                 mnUtiwake2LineNo = 1
                 mbUtiwake2GetLine = True
@@ -415,7 +415,7 @@ Public Class XlsDbConverter
         Dim xlsSheet As XLSheet = xlsBook.Sheets(sSheetName)
         With xlsSheet
             Dim lRows As Integer = .Rows.Count
-            Dim lReportNo As Integer = gclsDbWork.ExecuteScalarInteger("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & ModuleProc.ThatsNullNum(GEnumReport.eDaika2).ToString) + 1
+            Dim lReportNo As Integer = Math.Max(0, gclsDbWork.ExecuteScalarInteger("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & ModuleProc.ThatsNullNum(GEnumReport.eDaika2).ToString))
             Dim lSheetNumberDb As Integer = lSheetNumber
             Dim lLineNo As Integer = 1
             Dim lRow As Integer = 16
@@ -453,7 +453,7 @@ Public Class XlsDbConverter
             vDoc(34) = ModuleProc.ThatsNull(7)
             vDoc(33) = ModuleProc.GetNumInTextStr(ModuleProc.ThatsNull(.Item(4, 1).Text).Replace("-", ""))
             If mnDaikaBeforeUserCode = ModuleProc.ThatsNullInt(vDoc(33)) Then
-                lLineNo = mnDaikaLineNo : lReportNo -= 1
+                lLineNo = mnDaikaLineNo
             Else
                 mnDaikaLineNo = 1
                 mbDaikaGetLine = True
@@ -491,6 +491,7 @@ Public Class XlsDbConverter
             Next
             lColTekiyo -= 2
             Dim sGiketsu As String = ModuleProc.ThatsNull(.Item(lRow, 2).Value) & ModuleProc.ThatsNull(.Item(lRow + 1, 2).Value)
+            sGiketsu = sGiketsu.Trim()
             While lRow < lRows
                 Dim nRow As Integer = lRow + 2
                 Dim sNextGiketsu As String = ""
@@ -593,7 +594,7 @@ Public Class XlsDbConverter
         Dim xlsSheet As XLSheet = xlsBook.Sheets(sSheetName)
         With xlsSheet
             Dim lRows As Integer = .Rows.Count
-            Dim lReportNo As Integer = gclsDbWork.ExecuteScalarInteger("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & ModuleProc.ThatsNullNum(GEnumReport.eDaika3).ToString) + 1
+            Dim lReportNo As Integer = Math.Max(0, gclsDbWork.ExecuteScalarInteger("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & ModuleProc.ThatsNullNum(GEnumReport.eDaika3).ToString))
             Dim lSheetNumberDb As Integer = lSheetNumber
             Dim lLineNo As Integer = 1
             Dim lRow As Integer = 16
@@ -630,7 +631,7 @@ Public Class XlsDbConverter
             ' Marks this header as a package table header.
             vDoc(40) = "1"
             If mnPackageBeforeUserCode = ModuleProc.ThatsNullInt(vDoc(33)) Then
-                lLineNo = mnPackageLineNo : lReportNo -= 1
+                lLineNo = mnPackageLineNo
             Else
                 mnPackageLineNo = 1
                 mbPackageGetLine = True

@@ -136,6 +136,8 @@ Public Class XlsEstimateImporter
         ElseIf sSheetName.IndexOf("明細書") > -1 Then
             gclsXls.RaiseEventProgress("明細書を読込中...", "3/4", 40)
             lRet = XlsToMdbMeisai(xlsBook, sSheetName, "明細書を読込中...", "3/4", 40, 70)
+        ElseIf sSheetName.IndexOf("施工Ｐ単価表") > -1 Then
+            lRet = XlsToMdbDaika(xlsBook, sSheetName, GEnumReport.eDaika5, "施工Ｐ単価表を読込中...", "3/4", 80, 90)
         ElseIf sSheetName.IndexOf("施工単価表") > -1 Then
             gclsXls.RaiseEventProgress("施工単価表を読込中...", "3/4", 70)
             lRet = XlsToMdbDaika(xlsBook, sSheetName, GEnumReport.eDaika3, "施工単価表を読込中...", "3/4", 70, 80)
@@ -340,6 +342,8 @@ Public Class XlsEstimateImporter
                                 dbnCellUnit = ThatsNull(.Item(lXlsY + 3, 3).Text).Trim
                                 decCellNum = ThatsNullNum(.Item(lXlsY + 3, 2).Text)
                                 lCellLv = 3
+                            Case Else
+                                lCellLv = -1
                         End Select
 
                     End If
@@ -434,7 +438,7 @@ Public Class XlsEstimateImporter
             lCol = 1
             Dim lCelly As Integer = 6
             sCode = ""
-            lKijyun = 0
+            lKijyun = ThatsNullInt(gclsDbWork.DataTable("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE LineNo=0 AND ReportId=@p0", CInt(eRpt)).Rows(0)(0))
             Dim lCelly2 As Integer = 1
             Do While lCelly < lXlsY - 1
                 If lCelly2 = 1 Then
@@ -575,7 +579,7 @@ Public Class XlsEstimateImporter
             lCol = 1
             Dim lCelly As Integer = 6
             sCode = ""
-            lKijyun = 0
+            lKijyun = ThatsNullInt(gclsDbWork.DataTable("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE LineNo=0 AND ReportId=@p0", CInt(eReport)).Rows(0)(0))
             Dim lCelly2 As Integer = 1
             Dim bValid As Boolean = True
             Do While lCelly < lXlsY - 1

@@ -301,7 +301,7 @@ Public Class XlsToMdbExporter
                 ' Every 12 saved lines the page ends and the scan skips to the next header row.
                 ' Only saved lines advance iInsertCount, so a skipped block does not count toward
                 ' the 12.
-                If (iInsertCount - 1) Mod 12 = 0 Then
+                If ColumnNo >= 0 AndAlso (iInsertCount - 1) Mod 12 = 0 Then
                     Do While iRowCount < iTotalRowcount - 1
                         If ThatsNull(.Item(iRowCount, 1).Text).Replace("　", "").Replace(" ", "") = "費目・工種・種別・細目" Then
                             iRowCount = iRowCount + 1
@@ -370,7 +370,7 @@ Public Class XlsToMdbExporter
             Dim iTotalRowcount As Integer = .Rows.Count
             ' Report numbers continue after the highest one already stored for this ReportId. Each
             ' new code adds 1 before its first save.
-            Dim iReportNo As Integer = gclsDbWork.ExecuteScalarInteger("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & ThatsNullNum(eReport).ToString) + 1
+            Dim iReportNo As Integer = Math.Max(0, gclsDbWork.ExecuteScalarInteger("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & ThatsNullNum(eReport).ToString))
             Dim iReportNoHead As Integer = lSheetNumber
             Dim iInsertCount As Integer = 1
             Dim iRowCount As Integer = 1
@@ -530,7 +530,7 @@ Public Class XlsToMdbExporter
         With xlsSheet
 
             Dim iTotalRowcount As Integer = .Rows.Count
-            Dim iReportNo As Integer = gclsDbWork.ExecuteScalarInteger("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & ThatsNullNum(eReport).ToString) + 1
+            Dim iReportNo As Integer = Math.Max(0, gclsDbWork.ExecuteScalarInteger("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & ThatsNullNum(eReport).ToString))
             Dim iReportNoHead As Integer = lSheetNumber
             Dim iInsertCount As Integer = 1
             Dim iRowCount As Integer = 1

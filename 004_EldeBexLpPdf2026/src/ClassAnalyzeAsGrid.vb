@@ -54,13 +54,8 @@ Friend Class ClassAnalyzeAsGrid
         Return If(NotTrim, s, Trim(s))
     End Function
 
-    ''' <summary>The texts of the columns "from-to" (or a single column) in the current row, joined.</summary>
+    ''' <summary>The texts of the columns sRange names, one digit each ("1234": columns 1 to 4), in the current row, joined.</summary>
     Friend Function GetColDataRange(ByVal sRange As String) As Object
-        Dim s() As String = sRange.Split("-"c)
-        Dim sRet As String = ""
-        For n As Integer = CInt(Val(s(0))) To CInt(Val(s(UBound(s))))
-            sRet &= GetColData(n)
-        Next
-        Return sRet
+        Return String.Concat(sRange.Select(Function(c) GetColData(CInt(Val(c)))))
     End Function
 End Class

@@ -112,14 +112,18 @@ Public Class ClassPdf
     End Sub
 
     Private mfrmFontSize As FormGetFontSize
+    Private mcPointsPerPixel As Decimal
 
     ''' <summary>
-    ''' The right end of a text item: X1 plus the text's width measured by FormGetFontSize at 30pt,
-    ''' scaled to the item's font size.
+    ''' The right end of a text item: X1 plus the text's width measured by FormGetFontSize at 30pt
+    ''' (in pixels, turned into points by the screen's resolution), scaled to the item's font size.
     ''' </summary>
     Private Function GetTextX2(ByVal sText As String, ByVal cX1 As Decimal, ByVal cTfs As Decimal) As Decimal
-        If mfrmFontSize Is Nothing Then mfrmFontSize = New FormGetFontSize
-        Return Math.Round(cX1 + mfrmFontSize(sText) * cTfs / 30, 2)
+        If mfrmFontSize Is Nothing Then
+            mfrmFontSize = New FormGetFontSize
+            Using g As System.Drawing.Graphics = mfrmFontSize.CreateGraphics() : mcPointsPerPixel = CDec(72 / g.DpiX) : End Using
+        End If
+        Return Math.Round(cX1 + mfrmFontSize(sText) * mcPointsPerPixel * cTfs / 30, 2)
     End Function
 
     Private Sub AddTjRow(ByVal lPageNo As Integer, ByVal lObjOrder As Integer, ByVal sOperator As String, ByVal sText As String,

@@ -175,11 +175,11 @@ Partial Friend Class ClassPdfDef
                             daRows(lCou1).Item("UserCode") = 0
                             daRows(lCou1).Item("UserCodeType") = lReportIdOfDaika6
                             daRows(lCou1).Item("Temp3") = ""
-                            sOutlineOfDaika6 = daRows(lCou1).Item("Outline1")
+                            sOutlineOfDaika6 = ThatsNull(daRows(lCou1).Item("Outline1"))
                             ' The header takes the UserCode of the head row before the marker
                             ' whose Outline1 matches. When several rows match, the last one wins.
                             For lCou2 As Integer = 0 To lLineNo0ofEigyouTani - 1
-                                If daRows(lCou2).Item("Outline1") = sOutlineOfDaika6 Then
+                                If ThatsNull(daRows(lCou2).Item("Outline1")) = sOutlineOfDaika6 Then
                                     daRows(lCou1).Item("UserCode") = daRows(lCou2).Item("UserCode")
                                 End If
                             Next

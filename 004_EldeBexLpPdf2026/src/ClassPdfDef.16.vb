@@ -211,8 +211,8 @@ Partial Friend Class ClassPdfDef
 			' そのためK=0 R>0 R1=0の場合は、その次のO行がR1>0ならばR>0のあとにR1の出力を行う
 			If dOutlineK = 0 AndAlso dOutlineR > 0 AndAlso dOutlineR1 = 0 Then
 
-				' The next row is read only when at least two rows follow nCurrentRow.
-				If targetRow.Length - 1 > nCurrentRow + 1 Then
+				' The next row is read when one follows nCurrentRow.
+				If targetRow.Length - 1 >= nCurrentRow + 1 Then
 					NextReec = CStr(ThatsNull(targetRow(nCurrentRow + 1).Item("Quantity1")))
 					If ThatsNullNum(NextReec, 0) <> 0 Then
 						' Keeps the comma-separated "key:value," format when sOutline lacks a
@@ -282,7 +282,7 @@ Partial Friend Class ClassPdfDef
 						' continuation rows from being merged.
 						rows(i).Item("Outline1") = strOutline
 
-					ElseIf nKaisiLineNo > 0 Then
+					ElseIf nKaisiLineNo >= 0 Then
 
 						Select Case ThatsNull(rows(i).Item("Outline1"))
 
@@ -301,7 +301,7 @@ Partial Friend Class ClassPdfDef
 						' 数量は一つの項目毎に数量が立っている
 						' これを先頭行に集約する
 						If ThatsNullInt(rows(i).Item("Musi"), 0) = mlMUSI_ON_THIS_JYOKEN AndAlso _
-							nKaisiLineNo > 0 Then
+							nKaisiLineNo >= 0 Then
 
 							Dim strEdit As String
 
@@ -411,7 +411,7 @@ Partial Friend Class ClassPdfDef
 
 						rows(i).Item("Outline1") = strOutline
 
-					ElseIf nKaisiLineNo > 0 Then
+					ElseIf nKaisiLineNo >= 0 Then
 
 						Select Case ThatsNull(rows(i).Item("Outline1"))
 
@@ -426,7 +426,7 @@ Partial Friend Class ClassPdfDef
 						End Select
 
 						If ThatsNullInt(rows(i).Item("Musi"), 0) = mlMUSI_ON_THIS_JYOKEN AndAlso _
-							nKaisiLineNo > 0 Then
+							nKaisiLineNo >= 0 Then
 
 							' Level 0~3の内容を結合、並列に比較して順番にTemp2の頭にもってくる
 							Dim s0() As String

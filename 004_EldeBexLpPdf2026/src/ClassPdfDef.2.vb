@@ -431,20 +431,18 @@ Partial Friend Class ClassPdfDef
                 End If
             End If
 
-            ' After the last text of the report, a block that is still open is flushed. This only
-            ' happens when a page range is set.
-            If Not lTablePageEnd = -999 Then
-                If lHTjYmin(0) = True OrElse lHTjYmin(2) = True Then
-                    If lHy1(1) > lTablePageEnd AndAlso lTablePageEnd <> -999 Then
-                        lHy1(1) = lTablePageEnd
-                    End If
-                    If lHy1(3) > lTablePageEnd AndAlso lTablePageEnd <> -999 Then
-                        lHy1(3) = lTablePageEnd
-                    End If
-                    '出力処理(メモリーから)
-                    SetMdbStreamTjToMdbStreamHeadDetail(lReportId, lPageNo, lHx1, lHy1, lHTjYmin, 0, 0, lRowHeight, lTjNextPageFr, lOutputNo, lObjOrderOutput, lValueOutput, lAreaNo, lDrawNo, lPrint, lHead3Key, lMusiDelKetaKey, lX1Y1ValueOutput, lMusiDelKetaValue, larrTj, larrSF)
-
+            ' After the last text of the report, a block that is still open is flushed, as at a
+            ' page switch.
+            If lHTjYmin(0) = True OrElse lHTjYmin(2) = True Then
+                If lHy1(1) > lTablePageEnd AndAlso lTablePageEnd <> -999 Then
+                    lHy1(1) = lTablePageEnd
                 End If
+                If lHy1(3) > lTablePageEnd AndAlso lTablePageEnd <> -999 Then
+                    lHy1(3) = lTablePageEnd
+                End If
+                '出力処理(メモリーから)
+                SetMdbStreamTjToMdbStreamHeadDetail(lReportId, lPageNo, lHx1, lHy1, lHTjYmin, 0, 0, lRowHeight, lTjNextPageFr, lOutputNo, lObjOrderOutput, lValueOutput, lAreaNo, lDrawNo, lPrint, lHead3Key, lMusiDelKetaKey, lX1Y1ValueOutput, lMusiDelKetaValue, larrTj, larrSF)
+
             End If
 
             '一つのレポートの処理終了処理

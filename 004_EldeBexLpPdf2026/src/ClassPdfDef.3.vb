@@ -197,9 +197,7 @@ Partial Friend Class ClassPdfDef
                                     ' rows come from horizontal lines, and -2 means rows come from
                                     ' objSource.
                                     If cRowHeight > Decimal.Zero Then
-                                        If cLocalY <> Decimal.Zero Then
-                                            lRow = Int(cLocalY / cRowHeight)
-                                        End If
+                                        lRow = Int(cLocalY / cRowHeight)
                                         cLocalY = cLocalY - (lRow * cRowHeight)
                                         lRow = lRow + 1
                                     ElseIf cRowHeight = -1 Then

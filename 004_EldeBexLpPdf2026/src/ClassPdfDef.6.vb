@@ -444,15 +444,12 @@ Partial Friend Class ClassPdfDef
                 For j As Integer = 3 To 0 Step -1
                     If ThatsNull(dr(i)("Level" & j)).Trim.Length > 0 Then
                         dr(i)("hName") = ThatsNull(dr(i)("Level" & j)).Trim
+                        For k As Integer = 0 To 3
+                            dr(i)("Level" & k) = ""
+                        Next
                         Exit For
                     End If
                 Next
-                ' The levels are cleared only when one of them became the name.
-                If ThatsNull(dr(i)("hName")) <> "" Then
-                    For j As Integer = 0 To 3
-                        dr(i)("Level" & j) = ""
-                    Next
-                End If
             End If
         Next
 

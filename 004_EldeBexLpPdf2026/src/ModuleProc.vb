@@ -4,7 +4,7 @@
 Friend Module ModuleProc
 
     ''' <summary>
-    ''' Each routine sets this on entry, and ShowSpeError shows it as the error location.
+    ''' Each routine sets this on entry to its own name (the routine last entered).
     ''' </summary>
     Friend gsProcName As String
 

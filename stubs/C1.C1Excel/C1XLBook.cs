@@ -7,7 +7,8 @@ using NPOI.SS.UserModel;
 
 namespace C1.C1Excel
 {
-    public enum XLLineStyleEnum { None, Thin, Medium, Dashed, Dotted, Thick, Double, Hair, MediumDashed, ThinDashDotted, MediumDashDotted, ThinDashDotDotted, MediumDashDotDotted, SlantedMediumDashDotted }
+    /// <summary>Only None is compared against; other line styles keep NPOI's BorderStyle number.</summary>
+    public enum XLLineStyleEnum { None }
 
     public class C1XLBook
     {

@@ -50,6 +50,22 @@ Public Class PdfCoreTests
         Assert.Equal({"STR", "'a_b'", "VALUE", "TEXT"}, {tokens(0, 0), tokens(1, 0), tokens(0, 1), tokens(1, 1)})
     End Sub
 
+    ' The evaluator, through the USERCODEFORMAT rule (its value is the hName of the report's marker
+    ' row): the example's operators, the pairs JOKEN/VALUE then JOKEN2/VALUE2, no row when none holds.
+    <Fact>
+    Public Sub CalcStack_EvaluatesRulePairs()
+        Dim def As ClassPdfDef = Run(WriteDef(
+            "HYOUSI", ">REPORT", ">>USERCODEFORMAT", ">>>JOKEN", ">>>>STR_'第12号明細書'", ">>>>STR_'*明細書'", ">>>>PROC_LIKE",
+            ">>>VALUE", ">>>>NUM_-999", ">>>>CONST_C_KANMA", ">>>>PROC_&", ">>>>NUM_100", ">>>>NUM_5", ">>>>PROC_-", ">>>>PROC_&",
+            "KUTIWAKE", ">REPORT", ">>USERCODEFORMAT", ">>>JOKEN", ">>>>BOOL_False", ">>>VALUE", ">>>>STR_'x'",
+            ">>>JOKEN2", ">>>>NUM_350", ">>>>NUM_300", ">>>>NUM_400", ">>>>PROC_BETWEEN", ">>>VALUE2", ">>>>STR_'第12号明細書'", ">>>>PROC_NUMINTEXT",
+            "UTIWAKE", ">REPORT", ">>USERCODEFORMAT", ">>>JOKEN", ">>>>NUM_5", ">>>>NUM_8", ">>>>NUM_0,0,10,10", ">>>>PROC_INAREA",
+            ">>>VALUE", ">>>>CONST_MUSI_ONTHIS", ">>>>NUM_1", ">>>>PROC_+",
+            "MEISAI", ">REPORT", ">>USERCODEFORMAT", ">>>JOKEN", ">>>>NUM_1", ">>>>NUM_2", ">>>>PROC_>=", ">>>VALUE", ">>>>STR_'x'"))
+        def.SetMdbStreamTjToMdbStreamHead()
+        Assert.Equal({"2|-999,95", "3|12", "4|2"}, From r As DataRow In ModuleDataBase.gdtHead.Select("LineNo=-1", "ReportId") Select r("ReportId") & "|" & r("hName"))
+    End Sub
+
     ' ISREPORT LIKE over the page's running text (split items join); ISREPORTNEXT keeps a page
     ' without its own heading in the previous page's report only.
     <Fact>
@@ -61,13 +77,14 @@ Public Class PdfCoreTests
         Assert.Equal({5, 5, 0, 0, 5, 5}, From r As DataRow In ModuleDataBase.gdtTj.Select("", "PageNo,X1") Select ThatsNullInt(r("ReportId")))
     End Sub
 
-    ' Rows of the body (from 110 to 195) by a fixed ROWHEIGHT of 20, or (-1) between the
-    ' horizontal lines crossing X 60 (ROWANALYZEHLINEX).
+    ' Rows of the body (from 110 down; no 合計, so the block is flushed at the report's end) by a
+    ' fixed ROWHEIGHT of 20, or (-1) between the horizontal lines crossing X 60 (ROWANALYZEHLINEX);
+    ' texts on the body's top edge share line 1.
     <Theory>
-    <InlineData("NUM_20", "a1|b2|c4")>
-    <InlineData("NUM_-1", "a1|b2|c3")>
+    <InlineData("NUM_20", "ax1|b2|c4")>
+    <InlineData("NUM_-1", "ax1|b2|c3")>
     Public Sub SetMdbStreamTjToMdbStreamHead_CutsRows(ByVal sRowHeight As String, ByVal sExpected As String)
-        Dim def As ClassPdfDef = Run(TableDef(sRowHeight), Tj(1, "明細書", 50, 40), Tj(1, "名称", 50, 105), Tj(1, "a", 60, 125), Tj(1, "b", 60, 145), Tj(1, "c", 60, 170), Tj(1, "合計", 50, 200),
+        Dim def As ClassPdfDef = Run(TableDef(sRowHeight), Tj(1, "明細書", 50, 40), Tj(1, "名称", 50, 105), Tj(1, "a", 60, 110), Tj(1, "x", 100, 110), Tj(1, "b", 60, 145), Tj(1, "c", 60, 170),
                                      HLine(110), HLine(140), HLine(150), HLine(190))
         Assert.Equal(sExpected, Convert(def))
     End Sub

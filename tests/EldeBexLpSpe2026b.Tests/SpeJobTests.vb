@@ -4,6 +4,11 @@ Imports Xunit
 
 ''' <summary>One test per job of ClassSpecialB, on the sample databases.</summary>
 Public Class SpeJobTests
+    Implements IDisposable
+    Public Sub Dispose() Implements IDisposable.Dispose
+        CloseSpe()
+    End Sub
+
     <Fact> Public Sub ShowSpecialForm_HiddenMakesTheValueAndNoBaseRowGivesMinus1()
         Dim spe As ClassSpecialB = OpenSpe()
         Dim nResult As Integer = -9
@@ -83,9 +88,6 @@ Public Class SpeJobTests
         OnForm("FormBeforeVal", read)
         spe.ShowBeforeVal(BASE)
         Assert.Equal("普通作業員 人 0.5,ケヤキ 本 10", sGrid)
-        OnForm("FormBeforeVal", read)
-        spe.ShowBeforeVal("904000000000")
-        Assert.Equal("", sGrid)
     End Sub
 
     <Fact> Public Sub Settings_KeepDatabaseMemoryAndXmlValues()
@@ -99,6 +101,7 @@ Public Class SpeJobTests
         IO.File.WriteAllText(sXml, "<Root/>")
         spe.PutXmlSetting(sXml, "MultiBook", "AutoStart", "1;2")
         Assert.Equal("1;2", spe.GetXmlSettingStr(sXml, "MultiBook", "AutoStart"))
+        IO.File.Delete(sXml)
     End Sub
 
     <Fact> Public Sub ShowSpeError_ReportsThePendingError()

@@ -3,6 +3,11 @@ Imports Xunit
 
 ''' <summary>The rules MakePlantValData and GetCriPriceCalc rest on.</summary>
 Public Class SpeRuleTests
+    Implements IDisposable
+    Public Sub Dispose() Implements IDisposable.Dispose
+        CloseSpe()
+    End Sub
+
     <Fact> Public Sub MakePlantValData_AppliesEachPlanttableOperation()
         Dim spe As ClassSpecialB = OpenSpe()
         ' A replace, B insert, C delete, D add, E multiply (then labour quantities rounded to 2 places)

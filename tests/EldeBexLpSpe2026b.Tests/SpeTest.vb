@@ -8,10 +8,12 @@ Friend Module SpeTest
     ''' <summary>The value code of the sample special 90410.</summary>
     Friend Const BASE As String = "904001000150"
     Private ReadOnly msDir As String = AppDomain.CurrentDomain.BaseDirectory
+    Private msTmp As String
 
     Friend Function OpenSpe() As ClassSpecialB
         Dim sTmp As String = IO.Path.Combine(IO.Path.GetTempPath(), "spetest" & Guid.NewGuid.ToString("N"))
         IO.Directory.CreateDirectory(sTmp)
+        msTmp = sTmp
         Dim sPaths As New List(Of String)
         For Each sDb As String In {"Val", "Cri", "Set", "Work"}
             Dim sPath As String = IO.Path.Combine(sTmp, sDb & ".mdb")
@@ -25,6 +27,14 @@ Friend Module SpeTest
         Next
         Return New ClassSpecialB(Nothing, 0, 2026, 1, sPaths(0), sPaths(1), sPaths(2), sPaths(3))
     End Function
+
+    ''' <summary>Closes the databases of the last OpenSpe and removes its folder.</summary>
+    Friend Sub CloseSpe()
+        For Each db As ClassHandleDatabase In {gclsDbVal, CriDatabase, gclsDbSet, gclsDbWork}
+            db.CloseDatabase()
+        Next
+        IO.Directory.Delete(msTmp, True)
+    End Sub
 
     ''' <summary>Runs act on the form of type sForm once it shows (from a timer, so a modal form returns).</summary>
     Friend Sub OnForm(ByVal sForm As String, ByVal act As Action(Of Form))

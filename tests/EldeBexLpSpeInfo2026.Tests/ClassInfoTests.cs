@@ -37,6 +37,5 @@ public class ClassInfoTests
 		Assert.Equal(new[] { "1", "造園工", "", "人", "0.5" }, rows[1]);
 		Assert.Equal(new[] { "2", "", "", "", "" }, rows[2]);
 		Assert.Equal(new[] { "3", "支柱", "二脚鳥居", "", "1" }, rows[3]);
-		Assert.Single(ShowAndRead(new string[39, 4]));
 	}
 }

@@ -28,4 +28,27 @@ Public Class XlsRuleTests
             "30|1|小計", "34|1| 運搬", "44|0|-"}).Skip(5))
     End Sub
 
+    ' Sheets of one kind: a later sheet with a new code starts the next table (next ReportNo, its
+    ' own header); one with the same code continues the table (lines go on, no second header).
+    <Fact> Public Sub ContinuationSheets()
+        Dim sItems As New List(Of String)
+        For Each s As String In {"1", "2", "2"}
+            sItems.AddRange({"内訳書" & sItems.Count, "5|4|掘削" & s, "6|2|内" & s & "号", "9|9|単位", "11|2|^項目" & s, "12|8|m3", "13|11|10", "14|2|^", "16|0|-"})
+        Next
+        Assert.Equal({"6/1/0/1", "6/1/1/1", "6/2/0/2", "6/2/1/2", "6/2/3/2"}, Convert("XlsDbConverter", ".xlsx", sItems.ToArray).Skip(3).Select(Function(r) r.Split(" "c)(0)))
+    End Sub
+
+    ' A blank record slot below the detail indent is not saved; a 施工Ｐ単価表 sheet fills eDaika5,
+    ' the type its "Ｐ N号" references carry; each further 単価表 sheet's table takes the next ReportNo.
+    <Fact> Public Sub EstimateSlotsAndTableSheets()
+        Assert.Equal({"4/1/1/1 0|||||掘削||m3|1|5|10", "4/1/3/1 0|||||盛土||m3|2|4|9",
+            "10/1/0/1 0|||||掘削||m3|1|5|10", "10/1/1/1 0|||||機械||式|1|0|0",
+            "9/1/0/1 0|||||盛土||m3|1|4|9", "9/1/1/1 0|||||運転||h|1|0|0",
+            "9/2/0/1 0|||||整地||m2|1|6|9", "9/2/1/1 0|||||作業員||人|1|0|0"}, Convert("XlsEstimateImporter", ".xlsx", {"本工事費内訳書",
+            "6|1|        掘削", "9|2|1", "9|3|m3", "8|6|Ｐ 5号", "14|1|        盛土", "17|2|2", "17|3|m3", "16|6|単 4号", "18|1|直接工事費計", "44|0|-",
+            "施工Ｐ単価表", "2|1|Ｐ 5号|掘削P", "3|7|1 m3", "6|1|機械", "9|2|1", "9|3|式", "10|1|計", "40|0|-",
+            "単価表(1)", "2|1|単 4号|盛土", "3|7|1 m3", "6|1|運転", "9|2|1", "9|3|h", "10|1|計", "40|0|-",
+            "単価表(2)", "2|1|単 6号|整地", "3|7|1 m2", "6|1|作業員", "9|2|1", "9|3|人", "10|1|計", "40|0|-"}).Skip(5))
+    End Sub
+
 End Class
