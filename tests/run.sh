@@ -5,7 +5,7 @@ set -u
 cd "$(dirname "$0")/.."
 export MONO_IOMAP=all
 dotnet build EldeBex.slnx -v q -nologo || exit 1
-runner=$(ls -d ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
+runner="$(dotnet nuget locals global-packages -l | sed "s/^global-packages: //")xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 # A dll that crashes or hangs (killed after 15 minutes) gives no result line and fails the run.
 run() { timeout -k 30 900 xvfb-run -a -s "-screen 0 1280x1024x24" mono "$runner" "$1" -noshadow -parallel none 2>&1; }
 result() { echo "$out" | grep -E '^ *=== TEST EXECUTION SUMMARY ===' -A 20 | grep -E 'Total: *[0-9]+' | tail -1; }
