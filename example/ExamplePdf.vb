@@ -10,9 +10,7 @@ Module ExamplePdf
             Console.WriteLine("usage: Example.exe pdf <def file> <work.mdb> <file.pdf> [more.pdf]")
             Return 2
         End If
-        Dim db As New ClassHandleDatabase
-        If Not IO.File.Exists(args(1)) Then db.CreateDatabase(args(1), IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sql", "Work.sql"))
-        db.CloseDatabase()
+        MakeWorkDb(args(1))
         Dim clsPdf As New EldeBex.LpPdf2026.ClassPdf(gfrmHost)
         AddHandler clsPdf.Progress, Sub(sMessage, sStep, nPercent) Console.WriteLine("progress " & sStep & " " & nPercent & "% " & sMessage)
         ' A PDF with two or more 内訳書 books shows the book dialog; an XML beside the first PDF
@@ -20,12 +18,7 @@ Module ExamplePdf
         clsPdf.DebugMultiBookAutoSelect = True
         Dim bConverted As Boolean = clsPdf.ConvertPdf(args.Skip(2).ToArray, args(0), args(1))
         Console.WriteLine("converted " & bConverted)
-        db.OpenDatabase(args(1))
-        Console.WriteLine(String.Join(vbTab, PrintCols))
-        For Each dr As DataRow In db.DataTable("SELECT * FROM PdfStreamHead ORDER BY ReportId, ReportNo, LineNo").Rows
-            Console.WriteLine(String.Join(vbTab, PrintCols.Select(Function(c) dr(c))))
-        Next
-        db.CloseDatabase()
+        PrintRows(args(1), PrintCols, "SELECT * FROM PdfStreamHead ORDER BY ReportId, ReportNo, LineNo")
         Return If(bConverted, 0, 1)
     End Function
 End Module

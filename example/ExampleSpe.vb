@@ -21,26 +21,9 @@ Module ExampleSpe
         Console.WriteLine("result " & nResult & " code " & sValCode)
         clsSpe.CloseSpeForm()
         If job = "spe-vals" AndAlso sValCode.Length > 3 Then
-            Using cn = AccessEngine.Jet.OpenDatabase(args(0))
-                PrintRows(cn, "SELECT * FROM Val" & Left(sValCode, 3) & " WHERE Code=@p0;", sValCode)
-                PrintRows(cn, "SELECT * FROM Val" & Left(sValCode, 3) & "s WHERE ValCode=@p0 ORDER BY ID;", sValCode)
-            End Using
+            PrintRows(args(0), Nothing, "SELECT * FROM Val" & Left(sValCode, 3) & " WHERE Code=@p0;", sValCode)
+            PrintRows(args(0), Nothing, "SELECT * FROM Val" & Left(sValCode, 3) & "s WHERE ValCode=@p0 ORDER BY ID;", sValCode)
         End If
         Return 0
     End Function
-
-    Private Sub PrintRows(ByVal cn As System.Data.Common.DbConnection, ByVal sSql As String, ByVal sValCode As String)
-        Using cmd = AccessEngine.Jet.CreateCommand(cn, sSql)
-            Dim p = cmd.CreateParameter()
-            p.ParameterName = "@p0"
-            p.Value = sValCode
-            cmd.Parameters.Add(p)
-            Dim dt As New DataTable
-            dt.Load(cmd.ExecuteReader())
-            Console.WriteLine(String.Join(vbTab, dt.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName)))
-            For Each dr As DataRow In dt.Rows
-                Console.WriteLine(String.Join(vbTab, dr.ItemArray))
-            Next
-        End Using
-    End Sub
 End Module

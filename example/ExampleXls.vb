@@ -22,11 +22,7 @@ Module ExampleXls
             Console.WriteLine("usage: Example.exe xls XlsBookToMdbImporter|XlsDbConverter|XlsEstimateImporter|XlsToMdbExporter <book.xlsx> <work.mdb>")
             Return 2
         End If
-        Dim db As New ClassHandleDatabase
-        If Not IO.File.Exists(args(2)) Then
-            db.CreateDatabase(args(2), IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sql", "Work.sql"))
-            db.CloseDatabase()
-        End If
+        MakeWorkDb(args(2))
 
         Dim sDocumentNames(1, 15) As String, sPackage As String = "", sSpecial As String = ""
         clsXls.GetDocumentNames(sDocumentNames)
@@ -38,12 +34,7 @@ Module ExampleXls
         Dim nErr As Integer = clsXls.XlsToMdb(args(1))
         Console.WriteLine("error number " & nErr)
 
-        db.OpenDatabase(args(2))
-        Console.WriteLine(String.Join(vbTab, PrintCols))
-        For Each dr As DataRow In db.DataTable("SELECT * FROM PdfStreamHead").Rows
-            Console.WriteLine(String.Join(vbTab, PrintCols.Select(Function(c) dr(c).ToString.Replace(vbCrLf, " / "))))
-        Next
-        db.CloseDatabase()
+        PrintRows(args(2), PrintCols, "SELECT * FROM PdfStreamHead")
         Return If(nErr = 0, 0, 1)
     End Function
 End Module

@@ -122,17 +122,11 @@ Friend Class ClassHandleDatabase
 
     ''' <summary>組み立てた行を INSERT する（値はパラメータで渡す）</summary>
     Public Sub AddUpdate()
-        Using cmd As DbCommand = GetCommand("INSERT INTO [" & msAddTable & "] ([" &
+        ' An enum goes in as its number.
+        Dim vValues() As Object = mlstAddData.Select(Function(kv) If(TypeOf kv.Value Is [Enum], Convert.ChangeType(kv.Value, [Enum].GetUnderlyingType(kv.Value.GetType)), kv.Value)).ToArray
+        Using cmd As DbCommand = AddParams(GetCommand("INSERT INTO [" & msAddTable & "] ([" &
                 String.Join("],[", mlstAddData.Select(Function(kv) kv.Key)) & "]) VALUES (" &
-                String.Join(",", mlstAddData.Select(Function(kv, i) "@p" & i)) & ")")
-            For i As Integer = 0 To mlstAddData.Count - 1
-                Dim v As Object = mlstAddData(i).Value
-                If TypeOf v Is [Enum] Then v = Convert.ChangeType(v, [Enum].GetUnderlyingType(v.GetType))
-                Dim p As DbParameter = cmd.CreateParameter()
-                p.ParameterName = "@p" & i
-                p.Value = If(v, DBNull.Value)
-                cmd.Parameters.Add(p)
-            Next
+                String.Join(",", mlstAddData.Select(Function(kv, i) "@p" & i)) & ")"), vValues)
             cmd.ExecuteNonQuery()
         End Using
         mlstAddData.Clear()
