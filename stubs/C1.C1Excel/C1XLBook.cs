@@ -4,6 +4,7 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using NPOI.SS.UserModel;
+using NPOI.XSSF.UserModel;
 
 namespace C1.C1Excel
 {
@@ -93,7 +94,12 @@ namespace C1.C1Excel
 
     public class XLStyle
     {
-        internal XLStyle(ICellStyle s) { BorderTop = (XLLineStyleEnum)(int)s.BorderTop; }
+        internal XLStyle(ICellStyle s)
+        {
+            // .xlsx: the border the file gives the cell, also where its format lacks applyBorder (NPOI then reports none).
+            if (s is XSSFCellStyle x) x.GetCoreXf().applyBorder = true;
+            BorderTop = (XLLineStyleEnum)(int)s.BorderTop;
+        }
         public XLLineStyleEnum BorderTop { get; }
     }
 }
