@@ -57,19 +57,24 @@ Friend Class ClassHandleDatabase
     End Sub
 
     Private Function ExecuteScalar(ByVal sSql As String) As Object
-        Using cmd As DbCommand = GetCommand(sSql)
-            Return cmd.ExecuteScalar()
-        End Using
+        ' A statement the database refuses (a missing table, say) answers as no row.
+        Try
+            Using cmd As DbCommand = GetCommand(sSql)
+                Return cmd.ExecuteScalar()
+            End Using
+        Catch ex As DbException
+            Return Nothing
+        End Try
     End Function
 
-    ''' <summary>先頭行の先頭列（行がない・NULLなら ""）</summary>
+    ''' <summary>先頭行の先頭列（行がない・NULL・拒まれた文なら ""）</summary>
     Public Function ExecuteScalarString(ByVal sSql As String) As String
         Dim v As Object = ExecuteScalar(sSql)
         If v Is Nothing OrElse IsDBNull(v) Then Return ""
         Return CStr(v)
     End Function
 
-    ''' <summary>先頭行の先頭列（行がない・NULLなら 0）</summary>
+    ''' <summary>先頭行の先頭列（行がない・NULL・拒まれた文なら 0）</summary>
     Public Function ExecuteScalarInteger(ByVal sSql As String) As Integer
         Dim v As Object = ExecuteScalar(sSql)
         If v Is Nothing OrElse IsDBNull(v) Then Return 0

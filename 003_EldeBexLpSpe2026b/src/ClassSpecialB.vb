@@ -115,9 +115,13 @@ Public Class ClassSpecialB
                 gdtValSave.Rows.Add(dr.ItemArray)
                 Dim sCode As String = ThatsNull(dr("Code"))
                 Dim cPrice1, cPrice2 As Decimal
-                Using dtCri As DataTable = GetCriCacheData("Cri", sCode)
-                    If dtCri.Rows.Count > 0 Then
-                        ModuleSpe.GetCriPrice(dtCri.Rows(0), cPrice1, cPrice2)
+                ' The table where the code lives, by GetCriPrice's rule: 15 characters are the other
+                ' book's (_KB); wood codes are in Woody, except under 土木.
+                Dim bSekisan As Boolean = sCode.Length <> 15
+                Dim sCriTable As String = If(GetUseCriKindIndex(sCode) <> genumUseCriKindIndex.eWood OrElse gtOyaInfo.ParentApp = ParentAppKind.eOyaDoboku, "Cri", "Woody") & If(bSekisan, "", "_KB")
+                Using dtCri As DataTable = GetCriCacheData(sCriTable, sCode)
+                    If dtCri IsNot Nothing AndAlso dtCri.Rows.Count > 0 Then
+                        ModuleSpe.GetCriPrice(dtCri.Rows(0), cPrice1, cPrice2, bSekisan)
                         ModuleSpe.AddUsedCri(sCode, ThatsNull(dtCri.Rows(0)("cName")), ThatsNull(dtCri.Rows(0)("cStand")), ThatsNull(dtCri.Rows(0)("cUnit")), cPrice1.ToString)
                     End If
                 End Using

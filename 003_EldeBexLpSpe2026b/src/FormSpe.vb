@@ -53,8 +53,10 @@ Friend Class FormSpe
         RefreshArgv(vArgv)
         ClassSpecialB.LoadValData(sValCode)
 
-        '代価表
-        For Each dr As DataRow In gdtValCode.Select("Code='" & Replace(sValCode, "'", "''") & "'")
+        '代価表 (a book calculation with no value record to calculate from is 帳票印刷時の計算エラー)
+        Dim drVal() As DataRow = gdtValCode.Select("Code='" & Replace(sValCode, "'", "''") & "'")
+        If sBookAutoCalcCondition <> "" AndAlso drVal.Length = 0 Then gbBookAutoCalcError = True
+        For Each dr As DataRow In drVal
             LabelVal.Text = sValCode & "  " & ThatsNull(dr("vName")) & "  " & ThatsNull(dr("vStand")) & " " & ThatsNull(dr("vStand2")) & vbCrLf &
                             ThatsNull(dr("vQuite")) & " " & ThatsNull(dr("vUnit")) & " 当り"
         Next

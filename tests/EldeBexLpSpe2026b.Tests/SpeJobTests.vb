@@ -9,7 +9,7 @@ Public Class SpeJobTests
         CloseSpe()
     End Sub
 
-    <Fact> Public Sub ShowSpecialForm_HiddenMakesTheValueAndNoBaseRowGivesMinus1()
+    <Fact> Public Sub ShowSpecialForm_HiddenMakesTheValueAndNoBaseRowIsACalcError()
         Dim spe As ClassSpecialB = OpenSpe()
         Dim nResult As Integer = -9
         Dim sCode As String = spe.ShowSpecialForm("90410", "", "", "", Nothing, False, False, "", "支柱あり", nResult)
@@ -19,7 +19,9 @@ Public Class SpeJobTests
         Assert.Equal("8100000001 0.5,8100000002 0.2,1405000001 10,0000000004 1,0000000003 1,0000000001 0,0000000100 0", ValLines(sCode))
         Dim sCount As String = "SELECT (SELECT COUNT(*) FROM Val904)+(SELECT COUNT(*) FROM Val904s);"
         Dim nRows As Object = gclsDbVal.DataTable(sCount).Rows(0)(0)
-        Assert.Equal("-1", spe.ShowSpecialForm("90420", "", "", "", Nothing, False, False, "", "支柱あり"))
+        ' No value row to calculate the book condition from: 帳票印刷時の計算エラー, no code.
+        Assert.Equal("", spe.ShowSpecialForm("90420", "", "", "", Nothing, False, False, "", "支柱あり", nResult))
+        Assert.Equal(-2, nResult)
         Assert.Equal(nRows, gclsDbVal.DataTable(sCount).Rows(0)(0))
         spe.CloseSpeForm()
     End Sub
@@ -29,11 +31,11 @@ Public Class SpeJobTests
         Dim sGrid As String = ""
         OnForm("FormSpe", Sub(f)
                               Dim g As C1FlexGrid = f.Controls.OfType(Of C1FlexGrid).Single
-                              sGrid = g(1, 2) & " " & g(1, 7) & "," & g(2, 2) & " " & g(2, 7)
+                              sGrid = g(1, 2) & " " & g(1, 7) & "," & g(2, 2) & " " & g(2, 7) & "," & g(3, 3) & " " & g(3, 7)
                               f.AcceptButton.PerformClick()
                           End Sub)
         Assert.Equal(BASE & New String("0"c, 22) & "6", spe.ShowSpecialForm("90410", "", "", "", Nothing, True, False, "", "客土支柱あり"))
-        Assert.Equal("8100000001 20000,1405000001 16000", sGrid)
+        Assert.Equal("8100000001 20000,1405000001 16000,クスノキ 9000", sGrid)
         spe.CloseSpeForm()
         Dim nResult As Integer
         OnForm("FormSpe", Sub(f) f.CancelButton.PerformClick())
@@ -48,6 +50,11 @@ Public Class SpeJobTests
         spe.GetSpeCodeValCode(sSpe, sVal, sHistory)
         Assert.Equal("904100000000|10000000000000000", sSpe & "|" & sVal)
         sSpe = "90410" : sVal = "" : sHistory = ""
+        spe.GetSpeCodeValCode(sSpe, sVal, sHistory)
+        Assert.Equal(BASE, sVal)
+        ' The special's own group table (Val910) is missing: the other VAL### tables are searched.
+        gclsDbVal.Execute("UPDATE Val904 SET Special='91011';")
+        sSpe = "91011" : sVal = ""
         spe.GetSpeCodeValCode(sSpe, sVal, sHistory)
         Assert.Equal(BASE, sVal)
     End Sub
@@ -87,7 +94,7 @@ Public Class SpeJobTests
                                       End Sub
         OnForm("FormBeforeVal", read)
         spe.ShowBeforeVal(BASE)
-        Assert.Equal("普通作業員 人 0.5,ケヤキ 本 10", sGrid)
+        Assert.Equal("普通作業員 人 0.5,ケヤキ 本 10,クスノキ 本 5", sGrid)
     End Sub
 
     <Fact> Public Sub Settings_KeepDatabaseMemoryAndXmlValues()

@@ -1,9 +1,10 @@
 -- Sample Val database rows (one statement a line): the plant special 90410 (高木植栽 H3.0m, scale 1.5)
--- with two saved breakdown lines and its Planttable rules (base lines, a misc rate, two conditions),
+-- with three saved breakdown lines and its Planttable rules (base lines, a misc rate, two conditions),
 -- and the rules of kind 0499 (one condition each: A replace, B insert, C delete, D add, E multiply).
 INSERT INTO Val904 (Code,Special,vName,vStand,vStand2,vQuite,vUnit,Zappi,OutLine,ReCode,UserCode,Reference,MakeDay,Search1,Search2,Search3,Message1,Message2,JPer) VALUES ('904001000150','90410','高木植栽','H3.0m','','10','本','0,0,0,0,0,0,0,0','','','','','','','','','','',0);
 INSERT INTO Val904s (ValCode,ID,Code,Zappi,Quantity,OutLine) VALUES ('904001000150',1,'8100000001','',0.5,'');
 INSERT INTO Val904s (ValCode,ID,Code,Zappi,Quantity,OutLine) VALUES ('904001000150',2,'1405000001','',10,'');
+INSERT INTO Val904s (ValCode,ID,Code,Zappi,Quantity,OutLine) VALUES ('904001000150',3,'1405000002','',5,'');
 INSERT INTO Planttable VALUES ('0410',1.5,0,'8100000001','0.5','1','');
 INSERT INTO Planttable VALUES ('0410',1.5,1,'1405000001','10','','');
 INSERT INTO Planttable VALUES ('0410',1.5,2,'5','3;0;2','','');
