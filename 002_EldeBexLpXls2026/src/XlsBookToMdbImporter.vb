@@ -283,7 +283,7 @@ Public Class XlsBookToMdbImporter
                 sUSP(UtiwakePos.Meisyou) = ThatsNull(.Item(1, 4).Text)         '名称
                 sUSP(UtiwakePos.Tekiyou) = ThatsNull(.Item(4, 4).Text)
                 sUSP(UtiwakePos.Suuryou) = "1"
-                sUSP(UtiwakePos.Koumoku) = "式"
+                sUSP(UtiwakePos.Tani) = "式"
 
                 Call SaveDBLineData(GEnumReport.eCover, 1, 0, 0, sUSP)
             End If

@@ -97,8 +97,13 @@ Public Class XlsDbConverter
 		gclsDbWork.AddData("hName", "単,号")
 		gclsDbWork.AddUpdate()
 		
-		' Re-enables design breakdown reading for a new conversion run.
+		' A new conversion run: design breakdown reading is re-enabled, and the cover, line numbers,
+		' previous user codes and condition texts of an earlier run are cleared.
 		mbUtiwakeGetLine = True
+		mbCoverMaked = False : msCoverAddress = "" : mnUtiwakeLineNo = 1
+		mnUtiwake2LineNo = 0 : mnUtiwake2BeforeUserCode = 0 : mbUtiwake2GetLine = True
+		mnDaikaLineNo = 0 : mnDaikaBeforeUserCode = 0 : mbDaikaGetLine = True : msDaikaStatus = ""
+		mnPackageLineNo = 0 : mnPackageBeforeUserCode = 0 : mbPackageGetLine = True : msPackageStatus = ""
 		
 		If Err.Number <> 0 Then Call Err.Clear()
 	End Function

@@ -112,6 +112,9 @@ Public Class XlsToMdbExporter
         gclsDbWork.AddData("hName", "Ｐ,号")
         gclsDbWork.AddUpdate()
 
+        ' A new conversion run builds its own cover.
+        mbMakedCover = False
+
         If Err.Number <> 0 Then
             Err.Clear()
         End If
@@ -165,7 +168,7 @@ Public Class XlsToMdbExporter
 
         On Error Resume Next
 
-        ' Only one cover is built per exporter. The flag is set before the 工事年度 check, so later
+        ' Only one cover is built per conversion run. The flag is set before the 工事年度 check, so later
         ' cover sheets are ignored even when the first one had no such cell.
         If mbMakedCover = True Then Exit Function
         mbMakedCover = True

@@ -38,8 +38,9 @@ Friend Module XlsBooks
     ''' PdfStreamHead rows as "ReportId/ReportNo/LineNo/PageNo BodyDelimiter|Level0..3|hName|hStand|
     ''' hUnit|Quantity1|UserCode|UserCodeType|Outline1|Temp2|IsPackage" (trailing empties dropped, line
     ''' breaks as " / "). The workbook stays in the test output folder, named after the calling test.
+    ''' With nRuns > 1 the same ClassXls converts it again after the table is emptied; the last run's rows return.
     ''' </summary>
-    Friend Function Convert(ByVal sPackage As String, ByVal sExt As String, ByVal sItems() As String, Optional ByVal lstProgress As List(Of String) = Nothing, <Runtime.CompilerServices.CallerMemberName> Optional ByVal sTest As String = "") As List(Of String)
+    Friend Function Convert(ByVal sPackage As String, ByVal sExt As String, ByVal sItems() As String, Optional ByVal lstProgress As List(Of String) = Nothing, Optional ByVal nRuns As Integer = 1, <Runtime.CompilerServices.CallerMemberName> Optional ByVal sTest As String = "") As List(Of String)
         Dim sDir As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString)
         Directory.CreateDirectory(sDir)
         Try
@@ -51,7 +52,10 @@ Friend Module XlsBooks
             Dim clsXls As New ClassXls(Nothing, AppDomain.CurrentDomain.BaseDirectory, False, sMdb)
             AddHandler clsXls.Progress, Sub(sMsg, sStep, nPercent) lstProgress?.Add(nPercent & " " & sMsg)
             Assert.True(clsXls.SetConvertPackage(sPackage))
-            Assert.Equal(0, clsXls.XlsToMdb(sBook))
+            For n As Integer = 1 To nRuns
+                If n > 1 Then gclsDbWork.OpenDatabase(sMdb) : gclsDbWork.Execute("DELETE FROM PdfStreamHead") : gclsDbWork.CloseDatabase()
+                Assert.Equal(0, clsXls.XlsToMdb(sBook))
+            Next
 
             gclsDbWork.OpenDatabase(sMdb)
             Dim dt As DataTable = gclsDbWork.DataTable("SELECT ReportId,ReportNo,LineNo,PageNo,BodyDelimiter,Level0,Level1,Level2,Level3,hName,hStand,hUnit,Quantity1,UserCode,UserCodeType,Outline1,Temp2,IsPackage FROM PdfStreamHead")

@@ -37,7 +37,7 @@ Public Class XlsJobTests
             "7/-1/-1/-1 ||||UserCodeFormat|単価表 SJ ,号",
             "8/-1/-1/-1 ||||UserCodeFormat|単価表 F ,号",
             "9/-1/-1/-1 ||||UserCodeFormat|施工P単価表 ,号",
-            "2/1/0/0 0|||||○○線道路改良工事|○○市○○町地内||1|0|0|式",
+            "2/1/0/0 0|||||○○線道路改良工事|○○市○○町地内|式|1|0|0",
             "4/1/1/1 0|道路改良||||||式|1|0|0",
             "4/1/2/1 0||道路土工|||||式|1|0|0",
             "4/1/3/1 0|||掘削工||||式|1|0|0",
@@ -62,6 +62,12 @@ Public Class XlsJobTests
             "90 3シート目を読込中...",
             "60 単価表（未登録代価）を読込中...",
             "100 XLSファイルの読込終了"}, lstProgress)
+    End Sub
+
+    ' A computed row (one leading space) first on a 内訳表 page is not saved, and the items after it are.
+    <Fact> Public Sub XlsBookToMdbImporterComputedRowFirst()
+        Assert.Equal({"4/1/1/0 0|道路改良||||||式|1|0|0"}, Convert("XlsBookToMdbImporter", ".xlsx",
+            {"内訳表", "2|1|名称", "4|2| 計", "8|2|道路改良", "12|2|直接工事費計", "15|0|-"}).Skip(4))
     End Sub
 
     ' 鏡(金抜き指定) (address) / 設計内訳書 (level by leading full-width spaces) / 内訳書 items
@@ -133,6 +139,7 @@ Public Class XlsJobTests
         "8|1|材料費|再生密粒度", "10|6|単1号",
         "11|1|【端数調整】", "15|1|[条件]|[施工規模] = 標準", "18|0|-"}
 
+    ' Converted twice by one ClassXls: the second run (after XlsToMdbInitType) gives the same rows.
     <Fact> Public Sub XlsDbConverterJob()
         Assert.Equal({
             "6/-1/-1/-1 ||||UserCodeFormat|内,号",
@@ -154,7 +161,7 @@ Public Class XlsJobTests
             "7/1/2/5 0|||||アスファルト混合物|再生密粒度|t|12|5|8",
             "8/1/0/6 0|||||アスファルト舗装|再生密粒度|m2|100|5|8||J01 施工規模 = 標準|1",
             "8/1/1/6 0|||||機械経費||％|12.5|0|0|賃料",
-            "8/1/2/6 0|||||労務費||％|30|0|0"}, Convert("XlsDbConverter", ".xlsx", DbConverterBook))
+            "8/1/2/6 0|||||労務費||％|30|0|0"}, Convert("XlsDbConverter", ".xlsx", DbConverterBook, nRuns:=2))
     End Sub
 
     <Fact> Public Sub XlsEstimateImporterJob()
@@ -181,6 +188,7 @@ Public Class XlsJobTests
             "9/1/2/1 0|||||普通作業員||人|0.01|0|0"}, Convert("XlsEstimateImporter", ".xlsx", EstimateBook))
     End Sub
 
+    ' Converted twice by one ClassXls: the second run (after XlsToMdbInitType) writes its cover too.
     <Fact> Public Sub XlsToMdbExporterJob()
         Assert.Equal({
             "6/-1/-1/-1 ||||UserCodeFormat|単,号",
@@ -201,7 +209,7 @@ Public Class XlsJobTests
             "7/1/2/4 0|||||モータグレーダ運転||h|0.02|0|0",
             "8/1/0/5 0|||||アスファルト舗装|表層|m2|100|3|8||[施工規模] = 標準|1",
             "8/1/1/5 0|||||機械経費|賃料|％|0|0|0|標準",
-            "8/1/2/5 0|||||材料費|再生密粒度|％|0|1|6"}, Convert("XlsToMdbExporter", ".xlsx", ExporterBook))
+            "8/1/2/5 0|||||材料費|再生密粒度|％|0|1|6"}, Convert("XlsToMdbExporter", ".xlsx", ExporterBook, nRuns:=2))
     End Sub
 
 End Class

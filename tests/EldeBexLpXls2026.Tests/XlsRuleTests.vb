@@ -28,14 +28,17 @@ Public Class XlsRuleTests
             "30|1|小計", "34|1| 運搬", "44|0|-"}).Skip(5))
     End Sub
 
-    ' Sheets of one kind: a later sheet with a new code starts the next table (next ReportNo, its
-    ' own header); one with the same code continues the table (lines go on, no second header).
+    ' Sheets of one kind (内訳書, 単価表, 施工パッケージ): a later sheet with a new code starts the next
+    ' table (next ReportNo, its own header); one with the same code continues the table (lines go on, no second header).
     <Fact> Public Sub ContinuationSheets()
         Dim sItems As New List(Of String)
         For Each s As String In {"1", "2", "2"}
             sItems.AddRange({"内訳書" & sItems.Count, "5|4|掘削" & s, "6|2|内" & s & "号", "9|9|単位", "11|2|^項目" & s, "12|8|m3", "13|11|10", "14|2|^", "16|0|-"})
+            sItems.AddRange({"単価表" & sItems.Count, "4|1|単-" & s, "16|2|^項目" & s, "18|0|-"})
+            sItems.AddRange({"単価表" & sItems.Count, "2|9|施工パッケージ", "4|1|単-" & s, "16|2|^項目" & s, "18|0|-"})
         Next
-        Assert.Equal({"6/1/0/1", "6/1/1/1", "6/2/0/2", "6/2/1/2", "6/2/3/2"}, Convert("XlsDbConverter", ".xlsx", sItems.ToArray).Skip(3).Select(Function(r) r.Split(" "c)(0)))
+        Assert.Equal({"6/1/0/1", "6/1/1/1", "7/1/0/2", "7/1/1/2", "8/1/0/3", "8/1/1/3", "6/2/0/4", "6/2/1/4", "7/2/0/5", "7/2/1/5", "8/2/0/6", "8/2/1/6",
+            "6/2/3/6", "7/2/2/7", "8/2/2/8"}, Convert("XlsDbConverter", ".xlsx", sItems.ToArray).Skip(3).Select(Function(r) r.Split(" "c)(0)))
     End Sub
 
     ' A blank record slot below the detail indent is not saved; a 施工Ｐ単価表 sheet fills eDaika5,
