@@ -114,6 +114,11 @@ Friend Class ClassHandleDatabase
         mtrDb = Nothing
     End Sub
 
+    Public Sub RollbackTrans()
+        mtrDb.Rollback()
+        mtrDb = Nothing
+    End Sub
+
     ''' <summary>追加する行を始める</summary>
     Public Sub AddNew(ByVal sTable As String)
         msAddTable = sTable

@@ -132,8 +132,8 @@ Public Class ClassSpecialB
 #Region "ジョブ"
     ''' <summary>
     ''' Shows the special-price form for sSpeCode (hidden when bVisible is False) and returns the
-    ''' value code it made ("" when none, "-1" when the base record is missing); nResult gets the
-    ''' form's result (0 = OK).
+    ''' value code it made ("" when none, "-1" when the base record is missing or the value could
+    ''' not be saved); nResult gets the form's result (0 = OK).
     ''' </summary>
     Public Function ShowSpecialForm(ByVal sSpeCode As String, ByVal sValCode As String, ByVal sParentCode As String, ByVal sHistory As String,
                                     ByVal vArgv As Object, ByVal bVisible As Boolean, ByVal bMakeVals As Boolean, ByVal sBookCondition As String,

@@ -7,7 +7,7 @@ Partial Module ModuleSpe
     ''' <summary>
     ''' Builds the breakdown for sValCode from the Planttable rules of the Kind taken from sSpeCode
     ''' and the tags in sAutoCalcCondition. It saves the result under a derived code and returns
-    ''' that code, or "-1" when the base record is missing.
+    ''' that code, or "-1" when the base record is missing or the result could not be saved.
     ''' </summary>
     Public Function MakePlantValData(ByVal sValCode As String, ByVal sSpeCode As String, ByVal sAutoCalcCondition As String) As String
         ' A failing statement is skipped and execution continues, so a failed read leaves the
@@ -946,11 +946,12 @@ EntryNextContinue:          '2018.2.14
                 Using aTable2 As DataTable = gclsDbVal.DataTable(wStr)
                     If Not aTable2 Is Nothing AndAlso aTable2.Rows.Count > 0 Then
                         For nCnt = 0 To aTable2.Rows.Count - 1
-                            ' Quantity2 values of the existing record are copied by row order.
-                            ' They are written back only when at least one is positive.
+                            ' Quantity2 values of the existing record go back to the line of
+                            ' their ID (position + 1). They are written back only when at least
+                            ' one is positive.
                             If ModuleProc.ThatsNullCur(aTable2.Rows(nCnt)("Quantity2"), 0) > 0 Then
                                 aQuantity2Flag = True
-                                aValWork.Quantity2(nCnt) = ModuleProc.ThatsNullCur(aTable2.Rows(nCnt)("Quantity2"), 0)
+                                aValWork.Quantity2(ModuleProc.ThatsNullInt(aTable2.Rows(nCnt)("ID"), 0) - 1) = ModuleProc.ThatsNullCur(aTable2.Rows(nCnt)("Quantity2"), 0)
                             End If
                         Next
                     End If
@@ -1017,7 +1018,9 @@ EntryNextContinue:          '2018.2.14
 
 
         ' The delete and the insert run in one transaction, so a rerun with the same inputs
-        ' replaces the record under the same code.
+        ' replaces the record under the same code. Errors skipped while building the lines
+        ' are cleared first, so only a failed write below rolls the record back.
+        Err.Clear()
         Call gclsDbVal.BeginTrans()
         Call gclsDbVal.Execute("DELETE * FROM " & sValTable & " WHERE Code = '" & Replace(BwkCode, "'", "''") & "';")
         Call gclsDbVal.AddNew(sValTable)
@@ -1061,6 +1064,11 @@ EntryNextContinue:          '2018.2.14
             End If
         Next
 
+        ' A failed delete or insert keeps the old record and returns "-1".
+        If Err.Number <> 0 Then
+            Call gclsDbVal.RollbackTrans()
+            GoTo ErrExit
+        End If
         Call gclsDbVal.CommitTrans()
         aVal.Code = BwkCode
         MakePlantValData = BwkCode

@@ -201,7 +201,7 @@ ErrorHandle:
                 Next i
             Else
                 If .Rows.Count >= 1 Then
-                    ModuleGridConvert.SetGridForeColor(gridCri, 0, 3, .Rows.Count - 1, 6, SystemColors.GrayText)
+                    ModuleGridConvert.SetGridForeColor(gridCri, 0, 2, .Rows.Count - 1, 6, SystemColors.GrayText)
                 End If
                 .HighLight = HighLightEnum.Never
             End If

@@ -206,8 +206,8 @@ Partial Module ModuleSpe
 
     ''' <summary>
     ''' Gives the digit position of the leading digit. At 1 or above it is the count of integer
-    ''' digits: 1250 gives 4 and 1 gives 1. Between 0 and 1 it is negative: 0.125 gives -1 and 0.05
-    ''' gives -2. The comparison uses Double powers of ten.
+    ''' digits: 1250 gives 4 and 1 gives 1. Between 0 and 1 it is that count less the zeros after
+    ''' the point: 0.125 and 0.1 give 0, 0.05 gives -1. The comparison uses Double powers of ten.
     ''' </summary>
     Friend Function GetPriceKeta(ByVal PriceT As Decimal) As Integer
         On Error Resume Next
@@ -219,11 +219,9 @@ Partial Module ModuleSpe
                     nPriceKeta = nPriceKeta + 1
                 Loop
 
-            ' The comparison is strict, so an exact power such as 0.1 moves one step further and
-            ' gives -2.
             Case Is > 0
-                nPriceKeta = -1
-                Do Until CDbl(PriceT) > (10 ^ nPriceKeta)
+                nPriceKeta = 0
+                Do Until CDbl(PriceT) >= (10 ^ (nPriceKeta - 1))
                     nPriceKeta = nPriceKeta - 1
                 Loop
 

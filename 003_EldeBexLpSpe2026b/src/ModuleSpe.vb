@@ -289,8 +289,8 @@ Partial Module ModuleSpe
         GetSpeCodeValCode = ""
 
         ' Mid takes the constants as position and length here: 12 characters starting at character
-        ' 18 of the value code.
-        If Len(sSpeCode) = 0 AndAlso Len(sValCode) >= 120 Then
+        ' 18 of the value code, so the value code needs at least 29 characters.
+        If Len(sSpeCode) = 0 AndAlso Len(sValCode) >= gnCodeKeta保存代価表 + gnCodeKeta保存単価 - 1 Then
             'Spe呼び出し
             'SpeCode が Nullで渡された時、ValCode と History から取得を試みる
             sSpeCode = Mid(sValCode, gnCodeKeta保存代価表, gnCodeKeta保存単価)

@@ -494,9 +494,9 @@ Module ModuleSpeProc ' ユーティリティ関数等をまとめたもの
     End Function
 
     Private Function GetLog10(ByRef wNum As Double) As Integer
-        ' Gives the floor of log10 for a positive wNum. A wNum of 0 returns 0 without calling
-        ' Log.
-        If wNum <> 0 Then GetLog10 = Int(Math.Log(wNum) / Math.Log(10))
+        ' Gives the floor of log10 of the size of wNum, so -12345 gives 4 as 12345 does. A wNum
+        ' of 0 returns 0 without calling Log.
+        If wNum <> 0 Then GetLog10 = Int(Math.Log(Math.Abs(wNum)) / Math.Log(10))
     End Function
 
     Public Function Effect(ByVal wNum As Double, ByVal nPos As Integer) As Decimal

@@ -18,6 +18,10 @@ Friend Class userOptionBox
         'InitializeComponent() 呼び出しの後で初期化処理を追加します。
         mnListIndex = -1
         mnItemCount = 0
+        ' Items are enabled until ItemEnabled says otherwise, as after Clear.
+        For i As Integer = 0 To mnMAXITEMS
+            mbItemEnabled(i) = True
+        Next
         Height = 0
         If Err.Number <> 0 Then Err.Clear()
     End Sub
@@ -183,7 +187,7 @@ Friend Class userOptionBox
     ''' Every button is compared by reference against the used slots, so the chosen index always
     ''' matches the position the button was added at.
     ''' </summary>
-    Private Sub opt_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles optTemp.Click
+    Private Sub opt_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Dim i As Integer
         For i = 0 To mnItemCount - 1
             If sender Is opt(i) Then

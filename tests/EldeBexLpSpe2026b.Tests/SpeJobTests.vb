@@ -44,11 +44,30 @@ Public Class SpeJobTests
         spe.CloseSpeForm()
     End Sub
 
+    <Fact> Public Sub UserOptionBox_ItemsAddedWithoutClearCanBeChosenOnce()
+        OpenSpe()
+        Using f As New Form, box As New userOptionBox
+            Dim nClicks As Integer
+            AddHandler box.ButtonClick, Sub(s, e) nClicks += 1
+            f.Controls.Add(box)
+            box.AddItem("なし")
+            box.AddItem("客土")
+            f.Show()
+            Dim opt As RadioButton = box.Controls.OfType(Of RadioButton).Single(Function(o) o.Text = "客土")
+            opt.PerformClick()
+            Assert.Equal("True 1 1", opt.Enabled & " " & nClicks & " " & box.ListIndex)
+        End Using
+    End Sub
+
     <Fact> Public Sub GetSpeCodeValCode_FillsFromHistoryOrDatabase()
         Dim spe As ClassSpecialB = OpenSpe()
         Dim sSpe As String = "", sVal As String = "", sHistory As String = "000000000000904100000000000000000000010000000000000000"
         spe.GetSpeCodeValCode(sSpe, sVal, sHistory)
         Assert.Equal("904100000000|10000000000000000", sSpe & "|" & sVal)
+        ' A value code of 29 characters or more holds the special code at 18 to 29.
+        sSpe = "" : sVal = "10000000000000000904100000000" : sHistory = ""
+        spe.GetSpeCodeValCode(sSpe, sVal, sHistory)
+        Assert.Equal("904100000000", sSpe)
         sSpe = "90410" : sVal = "" : sHistory = ""
         spe.GetSpeCodeValCode(sSpe, sVal, sHistory)
         Assert.Equal(BASE, sVal)
@@ -65,6 +84,10 @@ Public Class SpeJobTests
         Assert.Equal(BASE & New String("0"c, 22) & "4", sCode)
         Assert.Equal("高木植栽|客土|0,3.00,0,0,0,0,0,0", ValRow(sCode))
         Assert.Equal("-1", spe.MakePlantValData("904009999999", "90410", ""))
+        ' The lines cannot be written: "-1", and the record saved before stays.
+        gclsDbVal.Execute("DROP TABLE Val904s;")
+        Assert.Equal("-1", spe.MakePlantValData(BASE, "90410", "客土"))
+        Assert.Equal("高木植栽|客土|0,3.00,0,0,0,0,0,0", ValRow(sCode))
     End Sub
 
     <Fact> Public Sub GetCriPrice_ComparesTheTwoBooks()

@@ -20,6 +20,16 @@ Public Class SpeRuleTests
         Assert.Equal("8100000001 1,8100000002 2,1405000001 3,0000000003 1,0000000001 0,0000000100 0", ValLines(sCode))
     End Sub
 
+    <Fact> Public Sub MakePlantValData_KeepsEachLinesQuantity2()
+        Dim spe As ClassSpecialB = OpenSpe()
+        Dim sCode As String = spe.MakePlantValData(BASE, "90410", "支柱あり")
+        ' The saved record has no line 2 (its IDs have a gap) and 机積 quantities on the others.
+        gclsDbVal.Execute("DELETE FROM Val904s WHERE ID=2 AND length(ValCode)=35;")
+        gclsDbVal.Execute("UPDATE Val904s SET Quantity2=ID WHERE length(ValCode)=35;")
+        spe.MakePlantValData(BASE, "90410", "支柱あり")
+        Assert.Equal("1,0,3,4,5,6,7", String.Join(",", gclsDbVal.DataTable("SELECT Quantity2 FROM Val904s WHERE ValCode=@p0 ORDER BY ID;", sCode).Rows.Cast(Of DataRow).Select(Function(r) r(0))))
+    End Sub
+
     <Fact> Public Sub GetCriPriceCalc_FollowsCompareKindAndRounding()
         Dim spe As ClassSpecialB = OpenSpe()
         Dim sKinds As New List(Of String)
@@ -48,5 +58,10 @@ Public Class SpeRuleTests
         End With
         gbCriExistKensetu = False
         Assert.Equal("100", calc(genumCriUseHikaku.eKensetu, 100, 120))
+    End Sub
+
+    <Fact> Public Sub Fract_EffectCountsTheDigitsOfANegativeAmount()
+        OpenSpe()
+        Assert.Equal("12000 -12000", Fract(12345, "EFFECT2") & " " & Fract(-12345, "EFFECT2"))
     End Sub
 End Class
