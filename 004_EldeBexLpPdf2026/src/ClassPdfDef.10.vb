@@ -359,9 +359,10 @@ Partial Friend Class ClassPdfDef
         Dim lReportId As Integer
         Dim lReportNo As Integer
         Dim lMaxReportNo As Integer
+        Dim drDone As New HashSet(Of DataRow)
         ' Each LineNo 0 row, taken in UserCode order, gives its whole ReportId/ReportNo group the
         ' next report number from 1 upward under erepDaika3. For example, three headers get 1, 2
-        ' and 3.
+        ' and 3. A row renumbered once is not taken again by a later group that had that number.
         dr = gdtHead.Select("(ReportId=" & mlMUSI_ON_THIS_FIRST & " OR ReportId=" & EnumReport.erepDaika3 & ") AND LineNo=0", "UserCode")
         If Not dr Is Nothing AndAlso dr.Length > 0 Then
             For ix = 0 To dr.Length - 1
@@ -371,7 +372,8 @@ Partial Friend Class ClassPdfDef
                 Dim iy As Integer
                 For iy = 0 To gdtHead.Rows.Count - 1
                     If ThatsNullInt(gdtHead.Rows(iy).Item("ReportId"), 0) = lReportId _
-                        AndAlso ThatsNullInt(gdtHead.Rows(iy).Item("ReportNo"), 0) = lReportNo Then
+                        AndAlso ThatsNullInt(gdtHead.Rows(iy).Item("ReportNo"), 0) = lReportNo _
+                        AndAlso drDone.Add(gdtHead.Rows(iy)) Then
                         gdtHead.Rows(iy).Item("ReportId") = EnumReport.erepDaika3
                         gdtHead.Rows(iy).Item("ReportNo") = lMaxReportNo
                     End If
@@ -462,9 +464,9 @@ Partial Friend Class ClassPdfDef
                             templine = templine.Substring(4, templine.Length - 4)
                             msQuantity = ThatsNull(GetNumInText(templine))
                             If templine.IndexOf(".") > -1 Then
-                                ' The unit is the text starting four characters after the first
-                                ' "."; e.g. "2.500m2" yields "m2".
-                                msUnit = templine.Substring(templine.IndexOf(".") + 4, templine.Length - (templine.IndexOf(".") + 4))
+                                ' The unit is the text after the digits that follow the first
+                                ' "."; e.g. "2.500m2" and "2.5m2" yield "m2".
+                                msUnit = templine.Substring(templine.IndexOf(".") + 1).TrimStart("0123456789".ToCharArray())
                             Else
                                 msUnit = RegFind(templine, "\d+" & vbTab & ".*", 2)
                             End If

@@ -74,13 +74,13 @@ Partial Friend Class ClassPdfDef
 		Next 
 		
 		
-		' Fallback takes the first row whose hUnit is not 式 and picks the field the same way.
+		' Fallback takes the first row whose hUnit is 式 and picks the field the same way.
 		If sHeadLevelFld = "" Then
 			
 			For iCnt = 0 To UBound(tblHead)
 				'見出し行以外チェックしない
 				'2010/0106内訳単位 =="式" ならば見出し行とする
-				If ThatsNull(tblHead(iCnt).Item("hUnit")) <> "式" Then
+				If ThatsNull(tblHead(iCnt).Item("hUnit")) = "式" Then
 					If Len(ThatsNull(tblHead(iCnt).Item("Temp1"))) > 0 Then
 						sHeadLevelFld = "Temp1"
 						Exit For

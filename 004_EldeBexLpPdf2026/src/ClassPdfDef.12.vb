@@ -313,8 +313,11 @@ Partial Friend Class ClassPdfDef
                                 Dim hitCount As Integer = 1
                                 Dim subIndex As Integer = index + 1
                                 Dim subCount As Integer = 0
-                                Dim badNum As Boolean = False
+                                Dim badNum As Boolean = True
                                 For j As Integer = 1 To tempStr.Length - 1
+                                    ' Temp1's first character was hStand's last, so the quantity
+                                    ' starts right after it.
+                                    If subIndex >= quant.Length Then num = tempStr.Substring(hitCount) : badNum = False : Exit For
                                     Dim tmpSub As String = tempStr.Substring(j, 1)
                                     If tmpSub = quant.Substring(subIndex, 1) Then
                                         hitCount += 1
@@ -333,10 +336,10 @@ Partial Friend Class ClassPdfDef
                                     Else
                                         num &= tmpSub
                                         subCount += 1
-                                        ' More than five unmatched characters in a row reject this
-                                        ' starting point, and the scan retries at the next
-                                        ' occurrence of Temp1's first character. When none is
-                                        ' left, Quantity1 keeps its value.
+                                        ' More than five unmatched characters in a row, or Temp1
+                                        ' ending before hStand does, reject this starting point, and
+                                        ' the scan retries at the next occurrence of Temp1's first
+                                        ' character. When none is left, Quantity1 keeps its value.
                                         If subCount > 5 Then
                                             badNum = True
                                             Exit For

@@ -26,12 +26,12 @@ Partial Friend Class ClassPdfDef
                         iParentRow = i
                         ltFlag = True
                         ' Item scale factor. Example: Quantity1 10 and hUnit "千m2" gives 10 × 1000
-                        ' = 10000 and unit "m2". A 千/百 prefix sets the unit over hUnit. Quantity1 1
-                        ' with no prefix leaves everything as is.
-                        Dim lQuantity As Int32 = 1
+                        ' = 10000 and unit "m2". A 千/百 prefix sets the unit over hUnit. Quantity1 1,
+                        ' blank or 0 with no prefix leaves everything as is.
+                        Dim lQuantity As Decimal = 1
                         Dim tNewUnit As String = ""
-                        If ThatsNullNum(ltblRow(i)("Quantity1"), 0) <> 1 Then
-                            lQuantity *= ThatsNullInt(ltblRow(i)("Quantity1"), 0)
+                        If ThatsNullNum(ltblRow(i)("Quantity1"), 0) <> 1 AndAlso ThatsNullNum(ltblRow(i)("Quantity1"), 0) <> 0 Then
+                            lQuantity *= ThatsNullNum(ltblRow(i)("Quantity1"), 0)
                             tNewUnit = ThatsNull(ltblRow(i)("hUnit"))
                         End If
                         If ThatsNull(ltblRow(i)("hUnit")).StartsWith("千") Then
@@ -106,9 +106,9 @@ Partial Friend Class ClassPdfDef
                                 ' Drops one trailing unit character from each suffix unless it is
                                 ' a digit or a dot, so "10m" becomes "10" and matches the bare
                                 ' number in the level text.
-                                checkTempStr = SuffixCollection(z).Trim.Substring(SuffixCollection(z).Length - 1, 1)
+                                checkTempStr = SuffixCollection(z).Trim.Substring(SuffixCollection(z).Trim.Length - 1, 1)
                                 If Not IsNumeric(checkTempStr) AndAlso checkTempStr <> "." Then
-                                    SuffixCollection(z) = SuffixCollection(z).Substring(0, SuffixCollection(z).Length - 1)
+                                    SuffixCollection(z) = SuffixCollection(z).TrimEnd.Substring(0, SuffixCollection(z).TrimEnd.Length - 1)
                                 End If
                             End If
                         Next

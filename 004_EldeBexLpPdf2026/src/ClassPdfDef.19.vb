@@ -20,13 +20,14 @@ Partial Friend Class ClassPdfDef
                     If ThatsNullInt(drsHead(i)("LineNo"), 0) = 0 Then
                         lPackageRow = i
                         bPackageSection = True
-                        Dim iMul As Integer = 1
+                        Dim iMul As Decimal = 1
                         Dim sQUnit As String = ""
                         ' The header quantity and a 千 or 百 prefix on hUnit are folded into the
                         ' line quantities. For example, Quantity1 10 with hUnit "百m" gives iMul
-                        ' 1000 and unit "m", so a line quantity of 0.5 becomes 500.
-                        If ThatsNullNum(drsHead(i)("Quantity1"), 0) <> 1 Then
-                            iMul *= ThatsNullInt(drsHead(i)("Quantity1"), 0)
+                        ' 1000 and unit "m", so a line quantity of 0.5 becomes 500. A blank or 0
+                        ' quantity scales nothing.
+                        If ThatsNullNum(drsHead(i)("Quantity1"), 0) <> 1 AndAlso ThatsNullNum(drsHead(i)("Quantity1"), 0) <> 0 Then
+                            iMul *= ThatsNullNum(drsHead(i)("Quantity1"), 0)
                             sQUnit = ThatsNull(drsHead(i)("hUnit"))
                         End If
                         If ThatsNull(drsHead(i)("hUnit")).StartsWith("千") Then
@@ -102,9 +103,9 @@ Partial Friend Class ClassPdfDef
                                 ' A trailing character that is neither a digit nor "." is dropped.
                                 ' For example, "5.0m" becomes "5.0", so the value matches inside
                                 ' the Level texts below.
-                                Dim sLast As String = sCond2(j).Trim.Substring(sCond2(j).Length - 1, 1)
+                                Dim sLast As String = sCond2(j).Trim.Substring(sCond2(j).Trim.Length - 1, 1)
                                 If Not IsNumeric(sLast) AndAlso sLast <> "." Then
-                                    sCond2(j) = sCond2(j).Substring(0, sCond2(j).Length - 1)
+                                    sCond2(j) = sCond2(j).TrimEnd.Substring(0, sCond2(j).TrimEnd.Length - 1)
                                 End If
                             End If
                         Next

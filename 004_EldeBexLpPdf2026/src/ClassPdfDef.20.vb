@@ -92,6 +92,10 @@ Partial Friend Class ClassPdfDef
                                         End If
                                     Next j
                                     If bFlg Then
+                                        ' Level1 and Level3 are padded to Level0's line count, so a
+                                        ' line without its pair is still gathered.
+                                        ReDim Preserve s1(s.Length - 1)
+                                        ReDim Preserve s3(s.Length - 1)
                                         Dim strWork As String = ""
                                         For k As Integer = 0 To s.Length - 1
                                             strWork &= vbNewLine & s(k) & " " & s1(k)

@@ -133,8 +133,8 @@ Partial Class ClassPdfDef
                             sItem = vbCrLf & ThatsNull(.Item("hName")) & "=" & ThatsNull(.Item("Temp2")) & sItem
                         End If
                         If ThatsNull(.Item("hStand")) <> "" Then
-                            ' sMainItem is not reset between items. Only a row with a non-empty
-                            ' hStand replaces it, and it takes the lines gathered so far.
+                            ' Within an item, a row with a non-empty hStand replaces sMainItem,
+                            ' and it takes the lines gathered so far.
                             sMainItem = ThatsNull(.Item("hStand")) & sItem
                         End If
                         If ThatsNullInt(.Item("UserCode"), 0) > 0 Then
@@ -145,6 +145,7 @@ Partial Class ClassPdfDef
                             .Item("Temp2") = sItem
                             .Item("Level3") = ""
                             sItem = ""
+                            sMainItem = ""
                         Else
                             ' Rows without a positive UserCode survive only as text in the head
                             ' row above them.

@@ -236,9 +236,9 @@ Partial Friend Class ClassPdfDef
                                 If br1(i3).Length > 0 Then
                                     ' One trailing character is dropped unless it is a digit or
                                     ' ".". For example "5.0m" becomes "5.0", while "12" stays.
-                                    Dim sEnd As String = br1(i3).Trim.Substring(br1(i3).Length - 1, 1)
+                                    Dim sEnd As String = br1(i3).Trim.Substring(br1(i3).Trim.Length - 1, 1)
                                     If Not IsNumeric(sEnd) AndAlso sEnd <> "." Then
-                                        br1(i3) = br1(i3).Substring(0, br1(i3).Length - 1)
+                                        br1(i3) = br1(i3).TrimEnd.Substring(0, br1(i3).TrimEnd.Length - 1)
                                     End If
                                 End If
                             Next

@@ -59,9 +59,9 @@ Partial Friend Class ClassPdfDef
 										' Only one trailing character is cut, and only when it is
 										' neither a digit nor "."; for example "10m" becomes "10"
 										' while "2.5" is kept.
-										Dim s As String = aLevel2(i).Trim.Substring(aLevel2(i).Length - 1, 1)
+										Dim s As String = aLevel2(i).Trim.Substring(aLevel2(i).Trim.Length - 1, 1)
 										If IsNumeric(s) = False AndAlso s <> "." Then
-											aLevel2(i) = aLevel2(i).Substring(0, aLevel2(i).Length - 1)
+											aLevel2(i) = aLevel2(i).TrimEnd.Substring(0, aLevel2(i).TrimEnd.Length - 1)
 										End If
 									End If
 								Next
@@ -434,7 +434,7 @@ Partial Friend Class ClassPdfDef
 
 		'奈良 2025
 		'一式単価の場合
-		Dim nParentRowNo As Integer
+		Dim nParentRowNo As Integer = -1
 
 		Dim drHs() As DataRow
 
@@ -530,7 +530,7 @@ Partial Friend Class ClassPdfDef
 
 		'奈良 2025
 		'一式単価の場合
-		Dim nParentRowNo As Integer
+		Dim nParentRowNo As Integer = -1
 
 		Dim drHs() As DataRow
 		Dim rex As New System.Text.RegularExpressions.Regex("J\d\d .*", System.Text.RegularExpressions.RegexOptions.IgnoreCase)

@@ -93,6 +93,97 @@ Public Class SpecialTests
         Assert.Equal("1.1:仮設工|式|1 / 1.2:安全費|式|2", Dump(4, "hName,hUnit,Quantity1"))
     End Sub
 
+    ' With no UserCodeType row, the heading field is taken from the first 式 row, not a line.
+    <Fact>
+    Public Sub HeadingFieldFromTheLumpSumRow()
+        Row(4, 1, 1, "Level1", "土工", "hUnit", "式")
+        Row(4, 1, 2, "hName", "掘削", "hUnit", "m3", "Temp1", "土砂")
+        RunSpecial("UTIWAKE", "宮崎市内訳書工種名")
+        Assert.Equal("1.1:土工| / 1.2:掘削|土砂", Dump(4, "hName,Level3"))
+    End Sub
+
+    ' The quantity follows the linked heading's hStand end in Temp1; Temp1 without it keeps Quantity1.
+    <Fact>
+    Public Sub QuantityReadAfterTheHeadingStand()
+        Row(6, 1, 0, "hStand", "10m当り", "UserCode", 1, "UserCodeType", 6)
+        Row(6, 2, 0, "hStand", "式", "UserCode", 2, "UserCodeType", 6)
+        Row(4, 1, 1, "Quantity1", 7D, "Temp1", "12.5", "UserCode", 1, "UserCodeType", 6)
+        Row(4, 1, 2, "Quantity1", 7D, "Temp1", "式25", "UserCode", 2, "UserCodeType", 6)
+        Row(4, 1, 3, "Quantity1", 7D, "Temp1", "当り25.5", "UserCode", 1, "UserCodeType", 6)
+        RunSpecial("UTIWAKE", "久御山町数量補正")
+        Assert.Equal("1.1:7| / 1.2:25| / 1.3:25.5|", Dump(4, "Quantity1,Temp1"))
+    End Sub
+
+    ' A package head of quantity 0 scales nothing; one of 2.5 scales its linked lines by 2.5.
+    <Fact>
+    Public Sub PackageHeadQuantityZeroOrFractional()
+        Row(8, 1, 0, "hName", "A", "hUnit", "m", "Quantity1", 0D, "UserCode", 1, "UserCodeType", 8)
+        Row(8, 2, 0, "hName", "B", "hUnit", "m", "Quantity1", 2.5D, "UserCode", 2, "UserCodeType", 8)
+        Row(5, 1, 1, "hUnit", "m", "Quantity1", 3D, "UserCode", 1, "UserCodeType", 8)
+        Row(5, 1, 2, "hUnit", "m", "Quantity1", 3D, "UserCode", 2, "UserCodeType", 8)
+        RunSpecial("DAIKA3", "Package熊本市2025")
+        Assert.Equal("1.1:m|3 / 1.2:m|7.5", Dump(5, "hUnit,Quantity1"))
+    End Sub
+
+    ' A condition row's Level0 line without its Level1 line is gathered too.
+    <Fact>
+    Public Sub PackageConditionLineWithoutItsPair()
+        Row(8, 1, 0, "hName", "P")
+        Row(8, 1, 1, "hName", "積算単価")
+        Row(8, 1, 2, "Level0", "A=厚さ" & vbCrLf & "B=幅", "Level1", "5cm")
+        RunSpecial("DAIKA3", "Package富山2021")
+        Assert.Equal("1.0:A=厚さ 5cm\nB=幅 ", Dump(8, "Temp2").Split({" / "}, StringSplitOptions.None)(0))
+    End Sub
+
+    ' A package head without hStand takes no other item's text as its name.
+    <Fact>
+    Public Sub PackageHeadsNamedFromTheirOwnItem()
+        Row(8, 1, 0, "hName", "A", "UserCode", 1)
+        Row(8, 1, 1, "hName", "a1", "Temp2", "x")
+        Row(8, 2, 0, "hName", "B", "hStand", "B規格", "UserCode", 2)
+        RunSpecial("DAIKA3", "Package三重2021")
+        Assert.Equal("1.0:|A=\na1=x / 2.0:B規格\nB=|B=", Dump(8, "hName,Temp2"))
+    End Sub
+
+    ' A Temp2 condition line with a leading space keeps its last digit as a fragment of the level text.
+    <Fact>
+    Public Sub ConditionLineWithASpace()
+        Row(8, 1, 0, "hName", "P")
+        Row(8, 1, 1, "hName", "計")
+        Row(8, 1, 2, "Level0", "車線 12本", "Temp2", " 12")
+        RunSpecial("DAIKA3", "Condition京都2021")
+        Assert.Equal("1.0:車線 12 本", Dump(8, "Temp2"))
+    End Sub
+
+    ' Rows renumbered from 代価2 are not merged with a 代価3 report that had their new number.
+    <Fact>
+    Public Sub ReportsRenumberedWithoutMerging()
+        Row(7, 1, 0, "hName", "A", "UserCode", 1)
+        Row(7, 1, 1, "hName", "a1")
+        Row(8, 1, 0, "hName", "B", "UserCode", 2)
+        Row(8, 1, 1, "hName", "b1")
+        RunSpecial("DAIKA3", "福井県工事設計書")
+        Assert.Equal("1.0:A / 1.1:a1 / 2.0:B / 2.1:b1", Dump(8, "hName"))
+    End Sub
+
+    ' Handlers with no error trap of their own, run by themselves: through a keyword their
+    ' exception ends in SetMdbStreamHeadSpecial's error box. A 合計 line "2.5m" gives the head its
+    ' quantity; the Nara handlers pass a report with no rows.
+    <Fact>
+    Public Sub HandlersWithoutErrorTrap()
+        Row(7, 1, 0, "hUnit", "m")
+        Row(7, 1, 1, "hStand", "合計", "Outline1", "算出数量2.5m")
+        RunHandler("SetMdbStreamHeadSpecialMiyazakikenNouValUnit", 7)
+        RunHandler("SetMdbStreamHeadSpecialPackageNara2025", 8)
+        RunHandler("SetMdbStreamHeadSpecialConditionNara2025", 8)
+        Assert.Equal("1.0:0|2.5 / 1.1:1|0", Dump(7, "Musi,Quantity1"))
+    End Sub
+
+    Private Shared Sub RunHandler(sName As String, rep As Integer)
+        Dim f = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        GetType(ClassPdfDef).GetMethod(sName, f).Invoke(New ClassPdfDef(), {[Enum].ToObject(GetType(ClassPdfDef).GetNestedType("EnumReport", Reflection.BindingFlags.NonPublic), rep)})
+    End Sub
+
     <Fact>
     Public Sub CodesLinkedToBlocks()
         Row(4, 1, 1, "hName", "掘削", "hUnit", "１式", "Temp1", "土砂")
