@@ -16,7 +16,7 @@ Partial Friend Class ClassPdfDef
 
         ''[内訳書]行末の合計行のみ対応(数量が空なので手入力扱い（無限ループ）)
 
-        Dim mlPreReportNo As Integer
+        Dim mlPreReportNo As Integer = -1
         Dim mdQuantity As Decimal
         Dim msUnit As String
         Dim dr2() As DataRow

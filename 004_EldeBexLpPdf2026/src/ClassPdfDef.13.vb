@@ -274,12 +274,12 @@ Partial Friend Class ClassPdfDef
         On Error Resume Next
         Dim sRet As String = ""
 
-        Dim nHashCode As Integer
-        ' The cache key is the hash of the page and area bounds joined by tabs. The same page and
-        ' bounds read from the cache from then on, and an empty result is cached too.
-        nHashCode = String.Concat(lCurrentPage.ToString, vbTab, cAreaX1.ToString, vbTab, cAreaY1.ToString, vbTab, cAreaX2.ToString, vbTab, cAreaY2.ToString).GetHashCode
-        If areaTexts.ContainsKey(nHashCode) Then
-            sRet = ThatsNull(areaTexts(nHashCode))
+        Dim sKey As String
+        ' The cache key is the page and area bounds joined by tabs. The same page and bounds read
+        ' from the cache from then on, and an empty result is cached too.
+        sKey = String.Concat(lCurrentPage.ToString, vbTab, cAreaX1.ToString, vbTab, cAreaY1.ToString, vbTab, cAreaX2.ToString, vbTab, cAreaY2.ToString)
+        If areaTexts.ContainsKey(sKey) Then
+            sRet = ThatsNull(areaTexts(sKey))
         Else
             Dim daRows() As DataRow
             ' Only Tj text whose start point X1, Y1 lies inside the box, bounds included, is
@@ -296,7 +296,7 @@ Partial Friend Class ClassPdfDef
                     Next
                 End If
             End If
-            areaTexts.Add(nHashCode, sRet)
+            areaTexts.Add(sKey, sRet)
         End If
 
         If Err.Number Then Err.Clear()

@@ -505,9 +505,10 @@ Partial Friend Class ClassPdfDef
 								Next
 
 								If strEdit.Length > 0 Then
-									' Each Level0 match is preceded by vbCrLf, so Substring(2)
-									' drops that two-character prefix from the start.
-									rows(nKaisiLineNo).Item("TEMP2") = strEdit.Substring(2)
+									' Each Level0 match is preceded by vbCrLf. Substring(2) drops
+									' that prefix only where the text starts with one; a first
+									' line matched by Level1 or Level3 alone starts without it.
+									rows(nKaisiLineNo).Item("TEMP2") = If(strEdit.StartsWith(vbCrLf), strEdit.Substring(2), strEdit)
 								Else
 									rows(nKaisiLineNo).Item("TEMP2") = ""
 								End If

@@ -219,13 +219,14 @@ Partial Friend Class ClassPdfDef
                                             Dim other_temp As String = ""
                                             For ll As Int32 = 0 To PrefixCollection.Length - 1
                                                 ' Each Level0 line is paired with the Level1 line at
-                                                ' the same index, so Level1 needs a line for every
-                                                ' Level0 line.
-                                                other_temp &= vbCrLf & PrefixCollection(ll) & " " & temp1(ll)
+                                                ' the same index; a missing Level1 line counts as
+                                                ' empty.
+                                                other_temp &= vbCrLf & PrefixCollection(ll) & " " & If(temp1.Length > ll, temp1(ll), "")
                                                 ' A Level2/Level3 pair is added only where Level2
-                                                ' has text at that index.
+                                                ' has text at that index; a missing Level3 line
+                                                ' counts as empty.
                                                 If temp2.Length > ll AndAlso temp2(ll).Length > 0 Then
-                                                    other_temp &= vbCrLf & temp2(ll) & " " & temp3(ll)
+                                                    other_temp &= vbCrLf & temp2(ll) & " " & If(temp3.Length > ll, temp3(ll), "")
                                                 End If
                                             Next
                                             llRow(lRowIndex)("TEMP2") = ThatsNull(llRow(lRowIndex)("TEMP2")) & other_temp

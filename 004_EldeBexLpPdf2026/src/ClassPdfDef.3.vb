@@ -365,8 +365,11 @@ Partial Friend Class ClassPdfDef
                                                 Case EnumSection.esecBodyCol
                                                     If cRowHeight > Decimal.MinusOne Then
                                                         sInArea(eCol) = GetSoutaiXYToZettaiXY(sInArea(eCol), cBaseX(2), cBaseY(2), CDec((lRow - 1)) * cRowHeight)
-                                                    Else
+                                                    ElseIf cRowHeight = -1 Then
                                                         sInArea(eCol) = GetSoutaiXYToZettaiXY(sInArea(eCol), cBaseX(2), cBaseY(2), GetRowPosYSFromHorizontalLine(cY1, cBaseY(2), True))
+                                                    Else
+                                                        ' Grid rows (-2) leave YS relative to the body's top edge.
+                                                        sInArea(eCol) = GetSoutaiXYToZettaiXY(sInArea(eCol), cBaseX(2), cBaseY(2))
                                                     End If
                                             End Select
 

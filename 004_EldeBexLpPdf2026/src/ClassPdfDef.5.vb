@@ -10,7 +10,7 @@ Partial Friend Class ClassPdfDef
     Private Sub SetMdbStreamHeadSpecialKokudokoutuusyou(ByVal eTargetReport As EnumReport, ByVal bConvertVal As Boolean)
 
         ' Under On Error Resume Next, a failing statement is skipped and work carries on. The
-        ' error is cleared at the end, so callers see none.
+        ' last error is shown by ShowError at the end, as the caller would, and then cleared.
         On Error Resume Next
 
         Dim nUserCode As Integer
@@ -476,6 +476,7 @@ Partial Friend Class ClassPdfDef
             Next
         End If
 
+        If Err.Number <> 0 Then Call ShowError()
         If Err.Number <> 0 Then Err.Clear()
     End Sub
     Private Sub SetMdbStreamHeadSpecialKokudokoutuusyouT(ByVal eTargetReport As EnumReport)

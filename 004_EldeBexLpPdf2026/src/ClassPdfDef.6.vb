@@ -305,7 +305,8 @@ Partial Friend Class ClassPdfDef
 
                     ' Runs after the cleanup above, so labels that were split by CrLf or "_|_"
                     ' still match exactly. A row is deleted when Level1, Level2, Level3 or hName
-                    ' equals one of these labels. Level0 is not checked.
+                    ' equals one of these labels, and its line number goes to the next line.
+                    ' Level0 is not checked.
                     Dim arrLevel() As String = {"Level1", "Level2", "Level3", "hName"}
                     Dim arr項目コード() As String = {"工事費計", "消費税相当額", "工事価格", "一般管理費対象額", "一般管理費", "一般管理費等", "工事費（施工箇所点在工事）", "工事原価（合計）"}
                     Dim iLevel As Integer
@@ -313,6 +314,7 @@ Partial Friend Class ClassPdfDef
                         Dim j As Integer
                         For j = 0 To arr項目コード.Length - 1
                             If ThatsNull(dr(i)(arrLevel(iLevel))) = arr項目コード(j) Then
+                                If ThatsNullInt(dr(i)("LineNo"), 0) > 0 Then lineNo = lineNo - 1
                                 dr(i).Delete()
                                 Exit For
                             End If

@@ -232,8 +232,9 @@ Partial Friend Class ClassPdfDef
                     Dim gyo() As DataRow = gdtHead.Select("UserCode=" & UserCode & " AND UserCodeType=" & UserCodeType)
                     For J2 As Integer = 0 To gyo.Length - 1
                         ' A row matches when its name starts the recorded text and its spec ends
-                        ' it, so name "A" with spec "B" matches a recorded "AB".
-                        If TargetName.StartsWith(CStr(gyo(J2)("hName"))) Then
+                        ' it, so name "A" with spec "B" matches a recorded "AB". A row with no
+                        ' name (Null) does not match.
+                        If Not IsDBNull(gyo(J2)("hName")) AndAlso TargetName.StartsWith(CStr(gyo(J2)("hName"))) Then
                             If TargetName.EndsWith(ThatsNull(gyo(J2)("hStand"))) Then
                                 gyo(J2)("UserCode") = MaxUserCode
                             End If

@@ -112,9 +112,10 @@ Partial Friend Class ClassPdfDef
                 Dim PageNo As Integer = ThatsNullInt(MyRows(I).Item("PageNo"), 0)
                 ' Only the first row of each page is checked. A row there with no unit but with
                 ' Temp2 text is deleted. Its Temp2 goes to the previous row in ReportNo, LineNo
-                ' order, as hStand (cut by CarefulLeftB to 255) and as Temp1.
+                ' order, as hStand (cut by CarefulLeftB to 255) and as Temp1. The very first row
+                ' has no previous row and stays.
                 If PageNo <> bakPageNo Then
-                    If ThatsNull(MyRows(I).Item("hUnit")).Length = 0 AndAlso ThatsNull(MyRows(I).Item("Temp2")).Length > 0 Then
+                    If I > 0 AndAlso ThatsNull(MyRows(I).Item("hUnit")).Length = 0 AndAlso ThatsNull(MyRows(I).Item("Temp2")).Length > 0 Then
                         Inf1 = ThatsNull(MyRows(I).Item("Temp1"))
                         Inf2 = ThatsNull(MyRows(I).Item("Temp2"))
 

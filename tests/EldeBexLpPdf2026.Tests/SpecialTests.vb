@@ -235,4 +235,50 @@ Public Class SpecialTests
         RunSpecial("DAIKA3", "Package山梨2022")
         Assert.Equal("1.0:厚さ 5cm / 1.1: / 2.0:条件なし", Dump(8, "Temp2"))
     End Sub
+
+    ' Package and condition text of a block: a head's quantity scales its linked lines, condition
+    ' lines fold into the head's Temp2, same-code heads with other names get new codes.
+
+    ' 2.5 scales the linked lines by 2.5; a head with quantity 0 leaves its lines as they are.
+    <Fact>
+    Public Sub PackageHeadScalesByFractionAndNotByZero()
+        Row(8, 1, 0, "hName", "区画線P", "hUnit", "m", "Quantity1", 2.5D, "UserCode", 1, "UserCodeType", 8)
+        Row(8, 2, 0, "hName", "舗装P", "hUnit", "m2", "Quantity1", 0D, "UserCode", 2, "UserCodeType", 8)
+        Row(5, 1, 1, "Quantity1", 4D, "UserCode", 1, "UserCodeType", 8)
+        Row(5, 1, 2, "Quantity1", 3D, "UserCode", 2, "UserCodeType", 8)
+        RunSpecial("DAIKA3", "Package京都2019")
+        Assert.Equal("1.1:m|10.0 / 1.2:|3", Dump(5, "hUnit,Quantity1"))
+    End Sub
+
+    ' A condition line whose first Temp2 line holds Level1 and Level3 but not Level0 keeps its text.
+    <Fact>
+    Public Sub PackageConditionFirstLineWithoutLevel0()
+        Row(8, 1, 0, "Outline1", "施工P(機10%,労30%,材50%,市10%)")
+        Row(8, 1, 1, "Musi", 32, "Level0", "基礎", "Level1", "型枠", "Level3", "A", "Temp2", "型枠 A" & vbCrLf & "基礎")
+        RunSpecial("DAIKA3", "Package茨城2021")
+        Assert.Equal("1.0:型枠A\n基礎 / 1.1:", Dump(8, "Temp2"))
+    End Sub
+
+    ' A value read with a trailing space loses its unit as one without: "10m " as "10m".
+    <Fact>
+    Public Sub ConditionValueWithTrailingSpace()
+        Row(8, 1, 0, "hName", "舗装P")
+        Row(8, 1, 1, "hName", "計")
+        Row(8, 1, 2, "Level0", "延長10m", "Temp1", "延長", "Temp2", "10m ")
+        RunSpecial("DAIKA3", "Condition熊本市2025")
+        Assert.Equal("1.0:延長 10 m", Dump(8, "Temp2"))
+    End Sub
+
+    ' Code 5 has two names: 舗装A's rows get a new code; a linked row with no name keeps 5.
+    <Fact>
+    Public Sub SameCodeOtherNameGetsNewCode()
+        Row(6, 1, 0, "hName", "舗装A", "UserCode", 5, "UserCodeType", 6)
+        Row(6, 2, 0, "hName", "舗装B", "UserCode", 5, "UserCodeType", 6)
+        Row(6, 3, 0, "hName", "区画線", "UserCode", 6, "UserCodeType", 6)
+        Row(4, 1, 1, "hName", "舗装A", "UserCode", 5, "UserCodeType", 6)
+        Row(4, 1, 2, "UserCode", 5, "UserCodeType", 6)
+        RunSpecial("DAIKA1", "CONVERTSAMENUMBERBEFORE")
+        Assert.Equal("1.0:7 / 2.0:5 / 3.0:6", Dump(6, "UserCode"))
+        Assert.Equal("1.1:7 / 1.2:5", Dump(4, "UserCode"))
+    End Sub
 End Class
