@@ -28,7 +28,8 @@ Public Class ClassPdf
     ''' <summary>
     ''' Converts the PDF files (their pages numbered on from one file to the next) with the
     ''' definition file and writes the rows into PdfStreamHead of the work database. Returns False,
-    ''' leaving the database as it was, when no page is recognised as a report.
+    ''' leaving the database as it was, when no page is recognised as a report, or when the
+    ''' conversion met an error (left in Err).
     ''' </summary>
     Public Function ConvertPdf(ByVal sPdfFileNames() As String, ByVal sDefFileName As String, ByVal sWorkDbFileName As String) As Boolean
         gclsPdf = Me
@@ -46,6 +47,7 @@ Public Class ClassPdf
         ReadPdfToTj()
         If Not clsDef.SetMdbPdfStreamTjToReportId() Then Return False
         clsDef.SetMdbStreamTjToMdbStreamHead()
+        If Err.Number <> 0 Then Return False
         SaveHeadToDatabase(sWorkDbFileName)
         Return True
     End Function

@@ -47,7 +47,8 @@ Partial Friend Class ClassPdfDef
     Friend Sub LoadPdfDefFile(sDefFileName As String)
         ' Any failing line, such as a word missing from the lookup collection, is skipped and
         ' reading goes on, so the index for that level keeps its previous value. The error is
-        ' cleared at the end.
+        ' cleared at the end. A file that cannot be opened ends the reading at once, its error
+        ' left in Err.
         On Error Resume Next
 
         Dim iEnumReport As EnumReport
@@ -70,7 +71,9 @@ Partial Friend Class ClassPdfDef
         Call InitJokenValue(mtJokenValue)
 
         iFF = FreeFile()
+        Err.Clear()
         FileOpen(iFF, sDefFileName, OpenMode.Input)
+        If Err.Number <> 0 Then Exit Sub
 
         ' Each level 0 to 3 line sets the context for the lines below it. A level 4 pair goes to
         ' the report, section, column and kind named most recently.

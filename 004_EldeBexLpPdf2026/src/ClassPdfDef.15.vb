@@ -551,6 +551,7 @@ Partial Friend Class ClassPdfDef
                             lBackUpGStack = lBackUpGStack - (lIndex * 2)
                         Case "ISANALYZEPAGE"    '現在のページが解析対象ページかを評価
                             vOprStack(lBackUpGStack) = lCurrentPage >= glAnalyzePageBegin And lCurrentPage <= glAnalyzePageEnd
+                            lBackUpGStack = lBackUpGStack + 1
                         Case "GETAREATEXT"
                             ' Takes four area values and reads text from the current page.
                             vOprStack(lBackUpGStack - 4) = GetAreaText(lCurrentPage, vOprStack(lBackUpGStack - 4), vOprStack(lBackUpGStack - 3), vOprStack(lBackUpGStack - 2), vOprStack(lBackUpGStack - 1))

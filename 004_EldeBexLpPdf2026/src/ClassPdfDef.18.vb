@@ -194,11 +194,11 @@ Partial Friend Class ClassPdfDef
                     Else
                         If lRowIndex > -1 Then
                             ' Narrow conversion lets full-width codes such as "Ｋ１" match the
-                            ' half-width list.
+                            ' half-width list, and they are recorded half-width.
                             Select Case StrConv(ThatsNull(llRow(i)("Outline1")), VbStrConv.Narrow)
                                 Case "K1", "K2", "K3", "K4", "R1", "R2", "R3", "R4", "Z1", "Z2", "Z3", "Z4", "S1", "S2", "S3", "S4"
                                     llRow(lRowIndex)("Outline1") = ThatsNull(llRow(lRowIndex)("Outline1")) _
-                                    & ThatsNull(llRow(i)("Outline1")) & ":" & ThatsNull(llRow(i)("Quantity1")) & ","
+                                    & StrConv(ThatsNull(llRow(i)("Outline1")), VbStrConv.Narrow) & ":" & ThatsNull(llRow(i)("Quantity1")) & ","
                                 Case ""
                                     Dim PrefixCollection As String() = Split(ThatsNull(llRow(i)("Level0")), vbCrLf)
                                     Dim temp1 As String() = Split(ThatsNull(llRow(i)("Level1")), vbCrLf)

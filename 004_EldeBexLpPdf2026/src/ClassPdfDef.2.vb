@@ -8,9 +8,10 @@ Partial Friend Class ClassPdfDef
     Friend Sub SetMdbStreamTjToMdbStreamHead()
 
         ' Any statement that raises an error is skipped and the loop carries on with the next one,
-        ' so a bad coordinate or a failed lookup drops only that step. Err is cleared at the end,
-        ' so the caller never sees an error from this method.
-        On Error Resume Next
+        ' as under On Error Resume Next, so a bad coordinate or a failed lookup drops only that
+        ' step. The first such error is kept and left in Err for the caller at the end.
+        Dim lErrNumber As Integer, sErrDescription As String = ""
+        On Error GoTo ErrorResume
 
         Dim lPageMemory As Integer              '現在処理しているページ番号
         Dim lCheck As Boolean                   'ページ切替の判定
@@ -396,6 +397,8 @@ Partial Friend Class ClassPdfDef
                                 End If
                                 '出力処理(メモリーから)
                                 SetMdbStreamTjToMdbStreamHeadDetail(lReportId, lPageNo, lHx1, lHy1, lHTjYmin, lExcessBasePointStart, lExcessBasePointEnd, lRowHeight, lTjNextPageFr, lOutputNo, lObjOrderOutput, lValueOutput, lAreaNo, lDrawNo, lPrint, lHead3Key, lMusiDelKetaKey, lX1Y1ValueOutput, lMusiDelKetaValue, larrTj, larrSF)
+                                ' The block's body start, for the horizontal line rule below.
+                                Dim lBodyY1 As Decimal = lHy1(2)
 
                                 For lColX = 0 To 3
                                     'コラムをクリア
@@ -415,7 +418,7 @@ Partial Friend Class ClassPdfDef
                                 If gbInitValueGetLine = True OrElse gbOutputLine = True Then    '初期設定時のみ行スルー時
                                     'mtJokenValueから条件取得
                                     lLineJoken = ThatsNull(CalcStack(mtJokenValue, _
-                                                lReportId, EnumSection.esecBodyInfo, EnumCol.ecolRowAnalyzeHLineX, , , , , , , , , , , , -1, lHy1(2), , , lPageNo))
+                                                lReportId, EnumSection.esecBodyInfo, EnumCol.ecolRowAnalyzeHLineX, , , , , , , , , , , , -1, lBodyY1, , , lPageNo))
 
                                     If ThatsNull(lLineJoken).Length > 0 Then
                                         InitRowFromHorizontalLine(lLineJoken, 0, 9999, lReportId, lPageNo, larrSF)
@@ -515,8 +518,14 @@ Partial Friend Class ClassPdfDef
         '進捗表示終了
         gclsPdf.RaiseEventProgress("設計書ファイルを変換中...", "4/4", 100)
 
-        ' Clears any error left by On Error Resume Next before returning.
-        If Err.Number <> 0 Then Err.Clear()
+        ' Hands the first error on to the caller: raised under Resume Next, it stays in Err.
+        On Error Resume Next
+        If lErrNumber <> 0 Then Err.Raise(lErrNumber, , sErrDescription)
+        Exit Sub
+
+ErrorResume:
+        If lErrNumber = 0 Then lErrNumber = Err.Number : sErrDescription = Err.Description
+        Resume Next
 
     End Sub
 

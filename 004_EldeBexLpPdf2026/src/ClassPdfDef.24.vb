@@ -30,12 +30,13 @@ Partial Friend Class ClassPdfDef
                         bIsCnt = True
                         bIsJyoken = False
                         '単位重複
-                        Dim nC As Integer = 1, strU As String = ""
+                        Dim nC As Decimal = 1, strU As String = ""
                         ' The scale factor is the parent's quantity times 1000 or 100 from a 千 or
                         ' 百 prefix on hUnit. For example, Quantity1 5 with hUnit "千m" gives nC
-                        ' 5000 and hUnit "m". Quantity1 0 gives nC 0.
-                        If ThatsNullNum(rows(i)("Quantity1"), 0) <> 1 Then
-                            nC = nC * ThatsNullInt(rows(i)("Quantity1"), 0)
+                        ' 5000 and hUnit "m", and Quantity1 2.5 gives 2.5. A blank or zero quantity
+                        ' scales nothing.
+                        If ThatsNullNum(rows(i)("Quantity1"), 0) <> 1 AndAlso ThatsNullNum(rows(i)("Quantity1"), 0) <> 0 Then
+                            nC = nC * ThatsNullNum(rows(i)("Quantity1"), 0)
                             strU = ThatsNull(rows(i)("hUnit"))
                         End If
                         If ThatsNull(rows(i)("hUnit")).StartsWith("千") Then
@@ -112,8 +113,8 @@ Partial Friend Class ClassPdfDef
                                 If bIsJyoken Then
                                     rows(i)("Musi") = 1
                                     ' Split always returns at least one element, so v1(0) is
-                                    ' valid. A Temp1 holding only "[条件]" leaves s empty and
-                                    ' appends nothing.
+                                    ' valid. The lines left over in the longer of Temp1 and Temp2
+                                    ' are appended alone.
                                     Dim v1() As String = Split(ThatsNull(rows(i)("Temp1")), vbCrLf)
                                     If v1.Length > 0 Then
                                         Dim v2() As String = Split(ThatsNull(rows(i)("Temp2")), vbCrLf)
@@ -121,11 +122,12 @@ Partial Friend Class ClassPdfDef
                                         If v1(ii) = "[条件]" Then ii = ii + 1
 
                                         'TEMP1=[条件] TEMP2=条件文
-                                        Do While ii <= v1.Length - 1
+                                        Do While ii <= v1.Length - 1 OrElse i2 <= v2.Length - 1
                                             ' Temp2 line n is paired with Temp1 line n+1 when the
                                             ' first line was "[条件]". For example, Temp1 "[条件]",
-                                            ' "A" with Temp2 "x" gives CRLF "A" CRLF "x".
-                                            s = s & vbCrLf & v1(ii).Trim
+                                            ' "A" with Temp2 "x" gives CRLF "A" CRLF "x", and Temp1
+                                            ' "[条件]" alone with Temp2 "x" gives CRLF "x".
+                                            If ii <= v1.Length - 1 Then s = s & vbCrLf & v1(ii).Trim
                                             If i2 <= v2.Length - 1 Then s = s & vbCrLf & v2(i2).Trim
                                             ii = ii + 1
                                             i2 = i2 + 1

@@ -92,9 +92,13 @@ Partial Friend Class ClassPdfDef
                                 ' Rows are met in reverse, so this row's text goes before what was
                                 ' already gathered, which keeps the original top-to-bottom order.
                                 vRep(nCode) = vTemp(0) & vbCrLf & vTemp2(0)
-                                If vTemp2(1) <> "" Then
+                                ' The tagged parts of this row and of the rows gathered so far are
+                                ' joined in the same order, whichever of them has one.
+                                If vTemp(1) <> "" Then
                                     vTemp(1) = vTemp(1).Substring(0, vTemp(1).LastIndexOf(vbCr))
-                                    vRep(nCode) &= strDelimiter & vTemp(1).Replace(",", "," & nCount.ToString) & vbCrLf & vTemp2(1)
+                                    vRep(nCode) &= strDelimiter & vTemp(1).Replace(",", "," & nCount.ToString) & IIf(vTemp2(1) <> "", vbCrLf & vTemp2(1), "")
+                                ElseIf vTemp2(1) <> "" Then
+                                    vRep(nCode) &= strDelimiter & vTemp2(1)
                                 End If
                             End If
                         Next
@@ -104,7 +108,7 @@ Partial Friend Class ClassPdfDef
                 Else
                     ' A row with a level or name is the parent that absorbs the gathered text. It
                     ' then resets the accumulator and nCount so the next item starts fresh.
-                    If ThatsNull(vRep(0)) <> "" OrElse ThatsNull(vRep(1)) <> "" Then
+                    If ThatsNull(vRep(0)) <> "" OrElse ThatsNull(vRep(1)) <> "" OrElse ThatsNull(vRep(2)) <> "" OrElse ThatsNull(vRep(3)) <> "" Then
                         drParentHead(n)("hStand") = ThatsNull(drParentHead(n)("hStand")) & vRep(0)
                         If vRep(4) <> "" Then
                             drParentHead(n)("hUnit") = vRep(4)

@@ -14,7 +14,7 @@ Partial Friend Class ClassPdfDef
 
         ' Level3 moves into hName only when every line with LineNo above 0 in the report has
         ' Level3 text; one empty Level3 leaves the whole report unchanged. LineNo 0 rows are
-        ' neither tested nor moved.
+        ' neither tested nor moved, nor are the rows of ReportNo 0.
         Dim gyo() As DataRow = gdtHead.Select("ReportId=" & eTargetReport & " AND ReportNo>-1", "ReportNo,LineNo")
         If gyo IsNot Nothing Then
             If gyo.Length > 0 Then
@@ -22,7 +22,7 @@ Partial Friend Class ClassPdfDef
                 For I = 0 To gyo.Length - 1
                     If ThatsNullInt(gyo(I)("ReportNo"), 0) > 0 Then
                         If Start <> ThatsNullInt(gyo(I)("ReportNo"), 0) Then
-                            If All Then
+                            If All AndAlso Start > 0 Then
                                 Dim myGyo() As DataRow = gdtHead.Select("ReportId=" & eTargetReport & " AND ReportNo=" & Start & " AND LineNo>0")
                                 If myGyo IsNot Nothing Then
                                     If myGyo.Length > 0 Then
@@ -49,7 +49,7 @@ Partial Friend Class ClassPdfDef
 
         ' The loop handles a report only when the next one starts, so the last report is handled
         ' here.
-        If All Then
+        If All AndAlso Start > 0 Then
             Dim myGyo() As DataRow = gdtHead.Select("ReportId=" & eTargetReport & " AND ReportNo=" & Start & " AND LineNo>0")
             If myGyo IsNot Nothing Then
                 If myGyo.Length > 0 Then
@@ -139,7 +139,7 @@ Partial Friend Class ClassPdfDef
     Private Sub SetMdbStreamHeadSpecialNameToStandNoUnit(eTargetReport As EnumReport)
         On Error Resume Next
 
-        Dim Stand As String = ""
+        Dim Stand As String = "", StandRow As Integer
         Dim gyo() As DataRow = gdtHead.Select("ReportId=" & eTargetReport & " AND ReportNo>-1", "ReportNo,LineNo")
         If gyo IsNot Nothing Then
             If gyo.Length > 0 Then
@@ -155,15 +155,16 @@ Partial Friend Class ClassPdfDef
                         ' A further such row higher up replaces the pending text.
                         If Len(ThatsNull(gyo(I)("hName"))) > 0 AndAlso ThatsNullNum(gyo(I)("Quantity1"), 0) = 0 Then
                             Stand = ThatsNull(gyo(I)("hName")) & ThatsNull(gyo(I)("hStand"))
+                            StandRow = I
                         End If
                     Else
                         If Stand.Length > 0 Then
                             gyo(I)("hStand") = ThatsNull(gyo(I)("hStand")) & Stand
                             Stand = ""
-                            ' The row directly below loses its name and spec so the folded text
-                            ' does not print twice; the row itself stays in the table.
-                            gyo(I + 1)("hName") = ""
-                            gyo(I + 1)("hStand") = ""
+                            ' The row the text came from loses its name and spec so the folded
+                            ' text does not print twice; the row itself stays in the table.
+                            gyo(StandRow)("hName") = ""
+                            gyo(StandRow)("hStand") = ""
                         End If
                     End If
                 Next
@@ -188,7 +189,7 @@ Partial Friend Class ClassPdfDef
                 Dim UserCode As Integer
                 Dim MaxUserCode As Integer
                 Dim UserCodeType As Integer = ThatsNullInt(myGyo(0)("UserCodeType"), 0)
-                Dim TargetName As String = ThatsNullInt(myGyo(0)("hName"), 0)
+                Dim TargetName As String = ThatsNull(myGyo(0)("hName"))
                 ' Walking from the bottom, each change of UserCode scans every row above with the
                 ' new code. Each one whose name differs from TargetName is recorded once as
                 ' "code;name". The bottom-most group is not scanned because PrevUserCode is still

@@ -70,12 +70,14 @@ Friend Class FormCheckMultipleBook
                 Dim i_endPg_2 As Integer = 0
                 For i = 0 To drHead.Length - 1
                     Dim pg As Integer = CInt(ThatsNullInt(drHead(i)("PageNo"), 0))
-                    If iEndPageNo > 0 AndAlso (iEndPageNo <> pg) Then
-                        bDouble = True
-                    End If
                     ' A row with BodyDelimiter 2 forces a boundary on the row that follows it.
                     bDouble = ghost
                     ghost = False
+                    ' So does the first row on a page after the page of a BodyDelimiter 4 row.
+                    If iEndPageNo > 0 AndAlso (iEndPageNo <> pg) Then
+                        bDouble = True
+                        iEndPageNo = 0
+                    End If
                     ' A change of report id always starts a new book.
                     If ThatsNullInt(drHead(i)("ReportId"), 0) <> iTarget Then
                         bDouble = True

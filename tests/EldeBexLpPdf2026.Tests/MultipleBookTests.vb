@@ -63,6 +63,28 @@ Public Class MultipleBookTests
                       "3|5|0|盛土工|2|5", "3|5|1|路体盛土|0|0"}, rows.ToArray)
     End Sub
 
+    ' A 内訳書 whose last row is BodyDelimiter 4 (内訳書終了) on page 1 ends its book: the next row,
+    ' on page 2, starts a second book with no other signal.
+    <Fact>
+    Public Sub CheckMultipleBook_SplitsAfterTheEndPage()
+        ModuleDataBase.InitDataTables()
+        Dim v As Object(,) = {{1, 1, 0, "掘削"}, {1, 2, 4, "合計"}, {2, 1, 0, "盛土"}}
+        For r As Integer = 0 To 2
+            Dim dr As DataRow = ModuleDataBase.gdtHead.NewRow()
+            dr("PageNo") = v(r, 0) : dr("ReportId") = 4 : dr("ReportNo") = v(r, 0) : dr("LineNo") = v(r, 1) : dr("BodyDelimiter") = v(r, 2) : dr("hName") = v(r, 3)
+            ModuleDataBase.gdtHead.Rows.Add(dr)
+        Next
+        mdlPdf.gsPdfFileNameOriginal = Path.Combine(Dir, "endpage.pdf")
+        mdlPdf.gbDebugMultiBookAutoSelect = True
+        WriteAutoSelect(mdlPdf.gsPdfFileNameOriginal, "内訳書 - 1つ目", "内訳書 - 2つ目")
+        Dim names(1, 15) As String
+        names(0, 4) = "内訳書"
+        Using frm As New FormCheckMultipleBook
+            Assert.Equal("4;2.1;9999.10000", frm.CheckMultipleBook(names))
+            Assert.Equal("P.1|内訳書 - 1つ目|P.2|内訳書 - 2つ目", String.Join("|", From r In {1, 2} From c In {1, 2} Select CStr(frm.GridHead(r, c))))
+        End Using
+    End Sub
+
     ' Books split at a report change, at BodyDelimiter 1 (a 内訳書 starting on page 2) and where
     ' sub-document numbers restart (page 5); 第1号明細書 in both 明細書 books is a duplicate.
     ' Unticking one sub-document greys its book.

@@ -38,6 +38,54 @@ Public Class PdfCoreTests
         db.CloseDatabase()
     End Sub
 
+    ' A definition file that cannot be opened ends the reading (no endless loop): no report, False.
+    <Fact>
+    Public Sub ConvertPdf_MissingDefinition_GivesFalse()
+        Dim sPdf As String = SamplePdf.Build(Path.Combine(Dir, "nodef.pdf"))
+        Dim bConverted As Boolean = True
+        Assert.True(Task.Run(Sub() bConverted = New ClassPdf(Nothing).ConvertPdf({sPdf}, Path.Combine(Dir, "missing.def"), Path.Combine(Dir, "nodef.mdb"))).Wait(60000))
+        Assert.False(bConverted)
+    End Sub
+
+    ' A row that cannot be written (a USERCODEFORMAT longer than hName's 255 characters) fails the
+    ' conversion: False, and the database keeps its rows.
+    <Fact>
+    Public Sub ConvertPdf_FailedRowWrite_GivesFalse()
+        Dim sDb As String = Path.Combine(Dir, "failed.mdb")
+        Dim db As New ClassHandleDatabase
+        db.CreateDatabase(sDb, Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sql", "Work.sql"))
+        db.AddNew("PdfStreamHead") : db.AddData("hName", "old") : db.AddUpdate()
+        Dim sDef As String = WriteDef(File.ReadAllLines(SampleDef).Concat({"MEISAI", ">REPORT", ">>USERCODEFORMAT", ">>>VALUE", ">>>>STR_'" & New String("x"c, 300) & "'"}).ToArray)
+        Assert.False(New ClassPdf(Nothing).ConvertPdf({SamplePdf.Build(Path.Combine(Dir, "failed.pdf"))}, sDef, sDb))
+        Assert.Equal("old", db.ExecuteScalarString("SELECT hName FROM PdfStreamHead"))
+        db.CloseDatabase()
+    End Sub
+
+    ' ISANALYZEPAGE takes its own slot: pages before AnalyzePageBegin are no 明細書.
+    <Fact>
+    Public Sub SetMdbPdfStreamTjToReportId_AnalyzePageOperatorInAnExpression()
+        Dim def As ClassPdfDef = Run(WriteDef("MEISAI", ">REPORT", ">>ISREPORT", ">>>VALUE", ">>>>PROC_ISANALYZEPAGE", ">>>>VALUE_TEXT", ">>>>STR_'明細書'", ">>>>PROC_=", ">>>>PROC_AND"),
+                                     Tj(1, "明細書", 50, 40), Tj(2, "明細書", 50, 40))
+        mdlPdf.glAnalyzePageBegin = 2 : mdlPdf.glAnalyzePageEnd = 9999
+        Assert.True(def.SetMdbPdfStreamTjToReportId())
+        Assert.Equal({0, 5}, From r As DataRow In ModuleDataBase.gdtTj.Select("", "PageNo") Select ThatsNullInt(r("ReportId")))
+    End Sub
+
+    ' After a block, the page's horizontal lines are looked up (GetLine) with the block's body
+    ' start: there the row height from the lines is 0, so the rule gives X 60, not its fallback 450.
+    <Fact>
+    Public Sub SetMdbStreamTjToMdbStreamHead_LineRuleAfterABlockSeesItsBodyStart()
+        Dim def As ClassPdfDef = Run(TableDef("NUM_-1", ">BODYINFO", ">>ROWANALYZEHLINEX", ">>>JOKEN", ">>>>VALUE_ROWHEIGHT", ">>>>NUM_0", ">>>>PROC_=", ">>>JOKEN2", ">>>>BOOL_True", ">>>VALUE2", ">>>>NUM_450"),
+                                     Tj(1, "明細書", 50, 40), Tj(1, "名称", 50, 105), Tj(1, "a", 60, 110), Tj(1, "合計", 50, 200), HLine(110), HLine(140))
+        mdlPdf.gbInitValueGetLine = True
+        Try
+            Assert.Equal("a1", Convert(def))
+        Finally
+            mdlPdf.gbInitValueGetLine = False
+        End Try
+        Assert.Equal(60D, GetType(ClassPdfDef).GetField("mcRowFromHorizontalLineX", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(def))
+    End Sub
+
     ' One TAB per level; comments, blank and too deep lines are skipped; an unknown keyword keeps
     ' the context above it; a token splits at its first "_" only.
     <Fact>

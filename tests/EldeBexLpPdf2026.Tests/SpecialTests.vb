@@ -211,6 +211,66 @@ Public Class SpecialTests
         Assert.Equal("1.0:既存||0|3 / 2.0:標示工|式|1|4 / 2.1:矢印|式|1|4 / 2.2:文字|m|100|4", Dump(7, "hName,hUnit,Quantity1,UserCode"))
     End Sub
 
+    ' Continuation rows join their own item: the tagged part (after ;sep;) of the lower row is kept
+    ' when the upper one has none (report 3); a row with text only in Temp2 goes to the item right
+    ' above it, not to an earlier one (report 4).
+    <Fact>
+    Public Sub KokudoContinuationRowsJoinTheirItem()
+        Row(3, 1, 1, "Level1", "工種")
+        Row(3, 1, 2, "Temp1", "a")
+        Row(3, 1, 3, "Temp1", "b;sep;1,2" & vbCrLf)
+        Row(4, 1, 1, "Level1", "A")
+        Row(4, 1, 2, "Temp1", "a2")
+        Row(4, 1, 3, "Level1", "B")
+        Row(4, 1, 4, "Temp2", "本")
+        RunSpecial("KUTIWAKE", "KOKUDOKOUSTUUSYOU", "UTIWAKE", "KOKUDOKOUSTUUSYOU")
+        Assert.Equal("1.1:a\nb;sep;1,92", Dump(3, "Temp1"))
+        Assert.Equal("1.1:a2| / 1.3:|本", Dump(4, "Temp1,Temp2"))
+    End Sub
+
+    ' LEVEL3TONAME leaves ReportNo 0; NAMETOSTANDNOUNIT empties the row whose text it folded up,
+    ' not the quantity row between; CONVERTSAMENUMBERBEFORE keeps the code of a same-named head.
+    <Fact>
+    Public Sub NamesAndCodesRewrittenOnlyWhereMeant()
+        Row(5, 0, 1, "hName", "総括")
+        Row(5, 1, 1, "Level3", "掘削")
+        Row(4, 1, 1, "Level1", "土工", "hUnit", "式")
+        Row(4, 1, 2, "hName", "掘削", "Quantity1", 10D)
+        Row(4, 1, 3, "hName", "B", "hStand", "C")
+        Row(6, 1, 0, "hName", "A", "UserCode", 1, "UserCodeType", 6)
+        Row(6, 2, 0, "hName", "B", "UserCode", 2, "UserCodeType", 6)
+        Row(6, 3, 0, "hName", "A", "UserCode", 1, "UserCodeType", 6)
+        Row(6, 4, 0, "hName", "C", "UserCode", 3, "UserCodeType", 6)
+        RunSpecial("MEISAI", "LEVEL3TONAME", "UTIWAKE", "NAMETOSTANDNOUNIT", "DAIKA1", "CONVERTSAMENUMBERBEFORE")
+        Assert.Equal("0.1:総括 / 1.1:掘削", Dump(5, "hName"))
+        Assert.Equal("1.1:|BC / 1.2:掘削| / 1.3:|", Dump(4, "hName,hStand"))
+        Assert.Equal("1.0:1 / 2.0:2 / 3.0:1 / 4.0:3", Dump(6, "UserCode"))
+    End Sub
+
+    ' Package宮崎市2025: a head of 2.5 scales its lines by 2.5, a head with no quantity leaves them;
+    ' after 【端数調整】 a [条件] row whose text is all in Temp2 still reaches the head's Temp2.
+    <Fact>
+    Public Sub PackageMiyazakisiScalesLinesAndGathersConditions()
+        Row(8, 1, 0, "hName", "舗装P", "hUnit", "m2", "Quantity1", 2.5D, "UserCode", 1, "UserCodeType", 8)
+        Row(8, 1, 1, "hName", "【端数調整】")
+        Row(8, 1, 2, "Temp1", "[条件]", "Temp2", "厚さ 5cm")
+        Row(8, 2, 0, "hName", "区画線P", "hUnit", "m", "UserCode", 2, "UserCodeType", 8)
+        Row(5, 1, 1, "Quantity1", 3D, "UserCode", 1, "UserCodeType", 8)
+        Row(5, 1, 2, "Quantity1", 4D, "UserCode", 2, "UserCodeType", 8)
+        RunSpecial("DAIKA3", "Package宮崎市2025")
+        Assert.Equal("1.1:7.5 / 1.2:4", Dump(5, "Quantity1"))
+        Assert.Equal("1.0:厚さ 5cm / 1.1: / 1.2: / 2.0:", Dump(8, "Temp2"))
+    End Sub
+
+    ' Package熊本H28 records a full-width line code such as Ｋ１ half-width in the head's Outline1.
+    <Fact>
+    Public Sub PackageKumamotoH28RecordsCodesHalfWidth()
+        Row(8, 1, 0, "Outline1", "［構成比］機械：10%労務：90%")
+        Row(8, 1, 1, "Outline1", "Ｋ１", "Quantity1", 5D)
+        RunSpecial("DAIKA3", "Package熊本H28")
+        Assert.EndsWith("K1:5,", CStr(ModuleDataBase.gdtHead.Select("ReportId=8 AND LineNo=0")(0)("Outline1")))
+    End Sub
+
     ' A package head for 10 units scales its linked lines (by UserCode/UserCodeType) and keeps its unit.
     <Fact>
     Public Sub PackageHeadScalesLinkedLines()
