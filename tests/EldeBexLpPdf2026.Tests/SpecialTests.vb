@@ -329,16 +329,18 @@ Public Class SpecialTests
         Assert.Equal("1.0:延長 10 m", Dump(8, "Temp2"))
     End Sub
 
-    ' Code 5 has two names: 舗装A's rows get a new code; a linked row with no name keeps 5.
+    ' Code 5 has two names: 舗装A's rows (not named as the first head) get a new code; a linked
+    ' row with no name keeps 5.
     <Fact>
     Public Sub SameCodeOtherNameGetsNewCode()
-        Row(6, 1, 0, "hName", "舗装A", "UserCode", 5, "UserCodeType", 6)
-        Row(6, 2, 0, "hName", "舗装B", "UserCode", 5, "UserCodeType", 6)
-        Row(6, 3, 0, "hName", "区画線", "UserCode", 6, "UserCodeType", 6)
+        Row(6, 1, 0, "hName", "区画線", "UserCode", 6, "UserCodeType", 6)
+        Row(6, 2, 0, "hName", "舗装A", "UserCode", 5, "UserCodeType", 6)
+        Row(6, 3, 0, "hName", "舗装B", "UserCode", 5, "UserCodeType", 6)
+        Row(6, 4, 0, "hName", "側溝", "UserCode", 7, "UserCodeType", 6)
         Row(4, 1, 1, "hName", "舗装A", "UserCode", 5, "UserCodeType", 6)
         Row(4, 1, 2, "UserCode", 5, "UserCodeType", 6)
         RunSpecial("DAIKA1", "CONVERTSAMENUMBERBEFORE")
-        Assert.Equal("1.0:7 / 2.0:5 / 3.0:6", Dump(6, "UserCode"))
-        Assert.Equal("1.1:7 / 1.2:5", Dump(4, "UserCode"))
+        Assert.Equal("1.0:6 / 2.0:8 / 3.0:5 / 4.0:7", Dump(6, "UserCode"))
+        Assert.Equal("1.1:8 / 1.2:5", Dump(4, "UserCode"))
     End Sub
 End Class
