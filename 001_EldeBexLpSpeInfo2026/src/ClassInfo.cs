@@ -3,8 +3,8 @@ using System.Windows.Forms;
 namespace EldeBex.LpSpeInfo2026
 {
 	/// <summary>
-	/// Entry class of this part: shows the breakdown of a previous composite unit price for part 003
-	/// (ShowBeforeVal).
+	/// Shows the breakdown of a previous composite unit price, for ModuleSpe.ShowBeforeVal of
+	/// EldeBex.LpSpe2026b.
 	/// </summary>
 	public class ClassInfo
 	{
