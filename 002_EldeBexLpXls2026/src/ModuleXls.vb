@@ -284,7 +284,7 @@ Module ModuleXls
         ' ReportId runs from 11 down to 1, which is eOther through eInfo. Only the source side is
         ' filtered, so a later pass overwrites what an earlier one wrote. The lowest report with a
         ' match therefore wins, e.g. a name from eCover (2) replaces one taken from eOther (11).
-        For i As Integer = 11 To 1 Step -1
+        For i As Integer = GEnumReport.eOther To GEnumReport.eInfo Step -1
             Dim strSql As String
             strSql = "UPDATE PdfStreamHead AS PdfTarget INNER JOIN PdfStreamHead AS PdfSource "
             strSql = strSql + "ON (PdfTarget.UserCode     = PdfSource.UserCode) AND "

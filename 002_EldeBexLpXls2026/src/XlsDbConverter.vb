@@ -47,13 +47,13 @@ Public Class XlsDbConverter
         On Error Resume Next
         ' The column index matches the code type stored in vDoc(34): 6 for 内訳書, 7 for 単価表 and 8
         ' for 施工パッケージ tables. Row 1 holds the reference prefix for that type.
-        sDocumentNames(0, 4) = "設計内訳書"
-        sDocumentNames(0, 6) = "内訳書"
-        sDocumentNames(1, 6) = "内,号"
-        sDocumentNames(0, 7) = "単価表"
-        sDocumentNames(1, 7) = "単,号"
-        sDocumentNames(0, 8) = "単価表（施工パッケージ）"
-        sDocumentNames(1, 8) = "単,号"
+        sDocumentNames(0, GEnumReport.eUtiwake) = "設計内訳書"
+        sDocumentNames(0, GEnumReport.eDaika1) = "内訳書"
+        sDocumentNames(1, GEnumReport.eDaika1) = "内,号"
+        sDocumentNames(0, GEnumReport.eDaika2) = "単価表"
+        sDocumentNames(1, GEnumReport.eDaika2) = "単,号"
+        sDocumentNames(0, GEnumReport.eDaika3) = "単価表（施工パッケージ）"
+        sDocumentNames(1, GEnumReport.eDaika3) = "単,号"
         If Err.Number <> 0 Then Call Err.Clear()
 	End Sub
 
@@ -248,9 +248,9 @@ Public Class XlsDbConverter
                             If lBuff <> 0 Then
                                 vDoc(33) = lBuff
                                 If ThatsNull(.Item(lRow + 1, 37).Text).StartsWith("内") Then
-                                    vDoc(34) = 6
+                                    vDoc(34) = GEnumReport.eDaika1
                                 Else
-                                    vDoc(34) = 7
+                                    vDoc(34) = GEnumReport.eDaika2
                                 End If
                             End If
                         ElseIf sBuff.StartsWith("　　") Then
@@ -315,7 +315,7 @@ Public Class XlsDbConverter
             vDoc(25) = ModuleProc.ThatsNull(.Item(7, 4).Text).Trim()
             vDoc(26) = "式"
             vDoc(27) = "1"
-            vDoc(34) = ModuleProc.ThatsNull(6)
+            vDoc(34) = GEnumReport.eDaika1
             vDoc(33) = ModuleProc.GetNumInTextStr(ModuleProc.ThatsNull(.Item(6, 2).Text))
             ' A new header is written only when the user code differs from the previous sheet's. A
             ' sheet with the same code is treated as a continuation of the same table.
@@ -395,7 +395,7 @@ Public Class XlsDbConverter
                     If ModuleProc.ThatsNull(.Item(lRow + 2, 28 + lColCount).Text).StartsWith("単") Then
                         Dim lBuff As Integer = ModuleProc.GetNumInTextInt(ModuleProc.ThatsNull(.Item(lRow + 2, 28 + lColCount).Text).Replace("-", ""))
                         vDoc(33) = lBuff
-                        vDoc(34) = 7
+                        vDoc(34) = GEnumReport.eDaika2
                     End If
                     vDoc(35) = (ModuleProc.ThatsNull(.Item(lRow, 28 + lColCount).Text) & " " & ModuleProc.ThatsNull(.Item(lRow + 1, 28 + lColCount).Text)).Trim()
                     SaveDBLineData(GEnumReport.eDaika1, lReportNo, lLineNo, lSheetNumberDb, vDoc)
@@ -455,7 +455,7 @@ Public Class XlsDbConverter
             Else
                 vDoc(27) = ModuleProc.ThatsNull(.Item(12, 25).Text).Trim()
             End If
-            vDoc(34) = ModuleProc.ThatsNull(7)
+            vDoc(34) = GEnumReport.eDaika2
             vDoc(33) = ModuleProc.GetNumInTextStr(ModuleProc.ThatsNull(.Item(4, 1).Text).Replace("-", ""))
             If mnDaikaBeforeUserCode = ModuleProc.ThatsNullInt(vDoc(33)) Then
                 lLineNo = mnDaikaLineNo
@@ -567,7 +567,7 @@ Public Class XlsDbConverter
                         If ModuleProc.ThatsNull(.Item(lRow + 2, lColTekiyo).Text).StartsWith("単") Then
                             Dim lBuff As Integer = ModuleProc.GetNumInTextInt(ModuleProc.ThatsNull(.Item(lRow + 2, lColTekiyo).Text).Replace("-", ""))
                             vDoc(33) = lBuff
-                            vDoc(34) = 7
+                            vDoc(34) = GEnumReport.eDaika2
                         End If
                     End If
                     SaveDBLineData(GEnumReport.eDaika2, lReportNo, lLineNo, lSheetNumberDb, vDoc)
@@ -631,7 +631,7 @@ Public Class XlsDbConverter
             Else
                 vDoc(27) = ModuleProc.ThatsNull(.Item(12, 25).Text).Trim()
             End If
-            vDoc(34) = ModuleProc.ThatsNull(8)
+            vDoc(34) = GEnumReport.eDaika3
             vDoc(33) = ModuleProc.GetNumInTextStr(ModuleProc.ThatsNull(.Item(4, 1).Text).Replace("-", ""))
             ' Marks this header as a package table header.
             vDoc(40) = "1"

@@ -355,19 +355,19 @@ Public Class XlsEstimateImporter
                     ' 6 to 10 for 第, 明, 施, 単, Ｐ. XlsToMdbMeisai looks for 6 and 7 in UserCodeType.
                     If dbnKijyun Like "第 *号" Then
                         sLineData(33) = GetNumInText(dbnKijyun)
-                        sLineData(34) = 6
+                        sLineData(34) = GEnumReport.eDaika1
                     ElseIf dbnKijyun Like "明 *号" Then
                         sLineData(33) = GetNumInText(dbnKijyun)
-                        sLineData(34) = 7
+                        sLineData(34) = GEnumReport.eDaika2
                     ElseIf dbnKijyun Like "施 *号" Then
                         sLineData(33) = GetNumInText(dbnKijyun)
-                        sLineData(34) = 8
+                        sLineData(34) = GEnumReport.eDaika3
                     ElseIf dbnKijyun Like "単 *号" Then
                         sLineData(33) = GetNumInText(dbnKijyun)
-                        sLineData(34) = 9
+                        sLineData(34) = GEnumReport.eDaika4
                     ElseIf dbnKijyun Like "Ｐ *号" Then
                         sLineData(33) = GetNumInText(dbnKijyun)
-                        sLineData(34) = 10
+                        sLineData(34) = GEnumReport.eDaika5
                     End If
 
                     sLineData(35) = ThatsNull(.Item(lXlsY + 3, 7).Text).Trim
@@ -422,11 +422,11 @@ Public Class XlsEstimateImporter
         ' zero value.
         For i = 0 To s大項目規格参照.Rows.Count - 1
             Dim iKijyun As Integer = ThatsNullInt(s大項目規格参照.Rows(i)(0))
-            If iKijyun = 6 Then
+            If iKijyun = GEnumReport.eDaika1 Then
                 eRpt = GEnumReport.eDaika1
                 Exit For
             End If
-            If iKijyun = 7 Then
+            If iKijyun = GEnumReport.eDaika2 Then
                 eRpt = GEnumReport.eDaika2
                 Exit For
             End If
@@ -505,19 +505,19 @@ Public Class XlsEstimateImporter
                 ' Same reference-number mapping as in XlsToMdbUtiwake.
                 If dbnKijyun Like "第 *号" Then
                     sLineData(33) = GetNumInText(dbnKijyun)
-                    sLineData(34) = 6
+                    sLineData(34) = GEnumReport.eDaika1
                 ElseIf dbnKijyun Like "明 *号" Then
                     sLineData(33) = GetNumInText(dbnKijyun)
-                    sLineData(34) = 7
+                    sLineData(34) = GEnumReport.eDaika2
                 ElseIf dbnKijyun Like "施 *号" Then
                     sLineData(33) = GetNumInText(dbnKijyun)
-                    sLineData(34) = 8
+                    sLineData(34) = GEnumReport.eDaika3
                 ElseIf dbnKijyun Like "単 *号" Then
                     sLineData(33) = GetNumInText(dbnKijyun)
-                    sLineData(34) = 9
+                    sLineData(34) = GEnumReport.eDaika4
                 ElseIf dbnKijyun Like "Ｐ *号" Then
                     sLineData(33) = GetNumInText(dbnKijyun)
-                    sLineData(34) = 10
+                    sLineData(34) = GEnumReport.eDaika5
                 End If
 
                 sLineData(35) = (ThatsNull(.Item(lCelly + 2, 7).Text).Trim + " " + ThatsNull(.Item(lCelly + 3, 7).Text).Trim).Trim
@@ -664,19 +664,19 @@ Public Class XlsEstimateImporter
                     ' Same reference-number mapping as in XlsToMdbUtiwake.
                     If dbnKijyun Like "第 *号" Then
                         sLineData(33) = GetNumInText(dbnKijyun)
-                        sLineData(34) = 6
+                        sLineData(34) = GEnumReport.eDaika1
                     ElseIf dbnKijyun Like "明 *号" Then
                         sLineData(33) = GetNumInText(dbnKijyun)
-                        sLineData(34) = 7
+                        sLineData(34) = GEnumReport.eDaika2
                     ElseIf dbnKijyun Like "施 *号" Then
                         sLineData(33) = GetNumInText(dbnKijyun)
-                        sLineData(34) = 8
+                        sLineData(34) = GEnumReport.eDaika3
                     ElseIf dbnKijyun Like "単 *号" Then
                         sLineData(33) = GetNumInText(dbnKijyun)
-                        sLineData(34) = 9
+                        sLineData(34) = GEnumReport.eDaika4
                     ElseIf dbnKijyun Like "Ｐ *号" Then
                         sLineData(33) = GetNumInText(dbnKijyun)
-                        sLineData(34) = 10
+                        sLineData(34) = GEnumReport.eDaika5
                     End If
 
                     sLineData(35) = (ThatsNull(.Item(lCelly + 2, 7).Text).Trim + " " + ThatsNull(.Item(lCelly + 3, 7).Text).Trim).Trim

@@ -49,13 +49,13 @@ Public Class XlsToMdbExporter
 
         On Error Resume Next
 
-        sDocumentNames(0, 4) = "本工事費内訳書"
-        sDocumentNames(0, 6) = "単価表"
-        sDocumentNames(1, 6) = "単,号"
-        sDocumentNames(0, 7) = "施工単価表"
-        sDocumentNames(1, 7) = "施,号"
-        sDocumentNames(0, 8) = "施工パッケージ"
-        sDocumentNames(1, 8) = "Ｐ,号"
+        sDocumentNames(0, GEnumReport.eUtiwake) = "本工事費内訳書"
+        sDocumentNames(0, GEnumReport.eDaika1) = "単価表"
+        sDocumentNames(1, GEnumReport.eDaika1) = "単,号"
+        sDocumentNames(0, GEnumReport.eDaika2) = "施工単価表"
+        sDocumentNames(1, GEnumReport.eDaika2) = "施,号"
+        sDocumentNames(0, GEnumReport.eDaika3) = "施工パッケージ"
+        sDocumentNames(1, GEnumReport.eDaika3) = "Ｐ,号"
 
         If Err.Number <> 0 Then
             Err.Clear()
