@@ -110,7 +110,7 @@ Public Class XlsDbConverter
 	
 	Public Function XlsToMdb(ByRef xlsBook As C1XLBook, ByRef sSheetName As String) As Integer
         On Error Resume Next
-        Dim i, iSheetNumber As Integer
+        Dim iRet, iSheetNumber As Integer
         Dim lSheetCount As Integer = xlsBook.Sheets.Count - 1
 		For iSheetNumber = 0 To lSheetCount
 			If xlsBook.Sheets(iSheetNumber).Name = sSheetName Then Exit For
@@ -128,23 +128,23 @@ Public Class XlsDbConverter
             ' skipped. Only XlsToMdbInitType sets it back to True.
             If mbUtiwakeGetLine Then
                 If mbCoverMaked = False Then
-                    i = XlsToMdbHyousi(xlsBook, sSheetName)
+                    iRet = XlsToMdbHyousi(xlsBook, sSheetName)
                 End If
-                i = XlsToMdbUtiwake(xlsBook, sSheetName, iSheetNumber)
+                iRet = XlsToMdbUtiwake(xlsBook, sSheetName, iSheetNumber)
             End If
         ElseIf sSheetName.StartsWith("内訳書") Then
-            i = XlsToMdbUtiwake2(xlsBook, sSheetName, iSheetNumber, GEnumReport.eDaika1)
+            iRet = XlsToMdbUtiwake2(xlsBook, sSheetName, iSheetNumber, GEnumReport.eDaika1)
         ElseIf sSheetName.StartsWith("単価表") Then
             ' Cell (2, 9) containing 施工パッケージ selects the package reader; any other text selects
             ' the ordinary unit price table reader.
             If ThatsNull(xlsBook.Sheets(sSheetName)(2, 9).Text).IndexOf("施工パッケージ") = -1 Then
-                i = XlsToMdbDaika(xlsBook, sSheetName, iSheetNumber, GEnumReport.eDaika2)
+                iRet = XlsToMdbDaika(xlsBook, sSheetName, iSheetNumber, GEnumReport.eDaika2)
             Else
-                i = XlsToMdbDaikaPackage(xlsBook, sSheetName, iSheetNumber, GEnumReport.eDaika3)
+                iRet = XlsToMdbDaikaPackage(xlsBook, sSheetName, iSheetNumber, GEnumReport.eDaika3)
             End If
         End If
 		
-		XlsToMdb = i
+		XlsToMdb = iRet
 		If Err.Number <> 0 Then
 			Call ShowError()
 			Call Err.Clear()
@@ -299,7 +299,6 @@ Public Class XlsDbConverter
             Dim lSheetNumberDb As Integer = lSheetNumber
             Dim lLineNo As Integer = 1
             Dim lRow As Integer = 11
-            Dim re As Regex = New Regex("J\d\d .*", RegexOptions.IgnoreCase)
             
             Array.Clear(vDoc, 0, vDoc.Length)
             vDoc(18) = "0"
@@ -393,8 +392,7 @@ Public Class XlsDbConverter
                     ' A remarks reference starting with 単 in the third row links the item to a
                     ' unit price table (type 7).
                     If ModuleProc.ThatsNull(.Item(lRow + 2, 28 + lColCount).Text).StartsWith("単") Then
-                        Dim lBuff As Integer = ModuleProc.GetNumInTextInt(ModuleProc.ThatsNull(.Item(lRow + 2, 28 + lColCount).Text).Replace("-", ""))
-                        vDoc(33) = lBuff
+                        vDoc(33) = ModuleProc.GetNumInTextInt(ModuleProc.ThatsNull(.Item(lRow + 2, 28 + lColCount).Text).Replace("-", ""))
                         vDoc(34) = GEnumReport.eDaika2
                     End If
                     vDoc(35) = (ModuleProc.ThatsNull(.Item(lRow, 28 + lColCount).Text) & " " & ModuleProc.ThatsNull(.Item(lRow + 1, 28 + lColCount).Text)).Trim()
@@ -565,8 +563,7 @@ Public Class XlsDbConverter
                     If nRow - lRow > 2 Then
                         vDoc(27) = ModuleProc.ThatsNullNum(.Item(lRow + 2, 13 + lColTani).Text)
                         If ModuleProc.ThatsNull(.Item(lRow + 2, lColTekiyo).Text).StartsWith("単") Then
-                            Dim lBuff As Integer = ModuleProc.GetNumInTextInt(ModuleProc.ThatsNull(.Item(lRow + 2, lColTekiyo).Text).Replace("-", ""))
-                            vDoc(33) = lBuff
+                            vDoc(33) = ModuleProc.GetNumInTextInt(ModuleProc.ThatsNull(.Item(lRow + 2, lColTekiyo).Text).Replace("-", ""))
                             vDoc(34) = GEnumReport.eDaika2
                         End If
                     End If
