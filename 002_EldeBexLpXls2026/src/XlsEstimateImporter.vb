@@ -161,7 +161,7 @@ Public Class XlsEstimateImporter
     ''' Saves eUtiwake lines, all under report number 1. Headings fill fields 20 to 23 by level,
     ''' detail rows fill 24 to 27. Only rows with level 0 to 4 are saved.
     ''' </summary>
-    Private Function XlsToMdbUtiwake(ByRef xlsBook As C1.C1Excel.C1XLBook, ByVal sSheetName As String, ByVal sMsg1 As String, ByVal sMsg2 As String, ByVal lMsgStart As Integer, ByVal lMsgEnd As Integer) As Integer
+    Private Function XlsToMdbUtiwake(ByRef xlsBook As C1.C1Excel.C1XLBook, ByVal sSheetName As String, ByVal sMessage As String, ByVal sStep As String, ByVal lMsgStart As Integer, ByVal lMsgEnd As Integer) As Integer
         On Error Resume Next
 
         Dim sh As C1.C1Excel.XLSheet, lRowCount As Integer, lXlsY As Integer
@@ -170,7 +170,7 @@ Public Class XlsEstimateImporter
         Dim bValid As Boolean, bHold As Boolean
         Dim bKsagyou As Boolean
 
-        gclsXls.RaiseEventProgress(sMsg1, sMsg2, lMsgStart)
+        gclsXls.RaiseEventProgress(sMessage, sStep, lMsgStart)
 
         sh = xlsBook.Sheets(sSheetName)
 
@@ -194,9 +194,9 @@ Public Class XlsEstimateImporter
                 End If
                 If ThatsNull(.Item(lCelly + 2, 6).Text).Trim <> "" Then
                     ' 左のスペース数を取得
-                    Dim tmp As String = ThatsNull(.Item(lCelly, 1).Text)
+                    Dim sRawName As String = ThatsNull(.Item(lCelly, 1).Text)
                     ' TrimStart counts half- and full-width leading spaces alike.
-                    lCellHoldLv = tmp.Length - tmp.TrimStart.Length
+                    lCellHoldLv = sRawName.Length - sRawName.TrimStart.Length
                     Exit Do
                 End If
                 lCelly += 4
@@ -240,23 +240,23 @@ Public Class XlsEstimateImporter
 
                     Dim dbnDanItem As String '段
                     Dim dbnKName As String '工事区分
-                    Dim dbnUCode As String    '大項目（第？号）
+                    Dim dbnStand As String    '大項目（第？号）
                     dbnDanItem = ThatsNull(.Item(lXlsY, 6).Text)
                     dbnKName = ThatsNull(.Item(lXlsY, 1).Text).Trim
-                    dbnUCode = (ThatsNull(.Item(lXlsY + 1, 1).Text).Trim + " " + ThatsNull(.Item(lXlsY + 2, 1).Text).Trim).Trim
+                    dbnStand = (ThatsNull(.Item(lXlsY + 1, 1).Text).Trim + " " + ThatsNull(.Item(lXlsY + 2, 1).Text).Trim).Trim
                     If bGrid Then
                         Select Case dbnDanItem
                             Case "Lv1"
-                                sLineData(20) = (dbnKName + " " + dbnUCode).Trim
+                                sLineData(20) = (dbnKName + " " + dbnStand).Trim
                                 lCellLv = 0
                             Case "Lv2"
-                                sLineData(21) = (dbnKName + " " + dbnUCode).Trim
+                                sLineData(21) = (dbnKName + " " + dbnStand).Trim
                                 lCellLv = 1
                             Case "Lv3"
-                                sLineData(22) = (dbnKName + " " + dbnUCode).Trim
+                                sLineData(22) = (dbnKName + " " + dbnStand).Trim
                                 lCellLv = 2
                             Case "Lv4"
-                                sLineData(23) = (dbnKName + " " + dbnUCode).Trim
+                                sLineData(23) = (dbnKName + " " + dbnStand).Trim
                                 ' Kept across records as the fallback unit and quantity for detail
                                 ' rows under this heading. Any non-indented row that is not a
                                 ' heading clears them.
@@ -273,13 +273,13 @@ Public Class XlsEstimateImporter
                                 If ThatsNull(.Item(lXlsY, 1).Text).StartsWith(" ") Or _
                                    ThatsNull(.Item(lXlsY, 1).Text).StartsWith("　") Then
                                     sLineData(24) = dbnKName
-                                    sLineData(25) = dbnUCode
+                                    sLineData(25) = dbnStand
                                     ' A 1 式 lump-sum heading yields to the detail row's own unit
                                     ' and quantity when the detail has both: 1 式 over 3 m gives 3
                                     ' m. Any other heading overrides the detail: 5 m over 3 m
                                     ' gives 5 m.
                                     If dbnCellUnit = "式" AndAlso decCellNum = 1 Then
-                                        If CStr(dbnCellUnit2) = "" OrElse decCellNum2 = 0 Then
+                                        If dbnCellUnit2 = "" OrElse decCellNum2 = 0 Then
                                             sLineData(26) = dbnCellUnit
                                             sLineData(27) = ThatsNull(decCellNum)
                                         Else
@@ -298,8 +298,8 @@ Public Class XlsEstimateImporter
                                 End If
                         End Select
                     Else
-                        Dim tmp As String = ThatsNull(.Item(lXlsY, 1).Text)
-                        Dim lVal As Integer = tmp.Length - tmp.TrimStart.Length
+                        Dim sRawName As String = ThatsNull(.Item(lXlsY, 1).Text)
+                        Dim lVal As Integer = sRawName.Length - sRawName.TrimStart.Length
                         Select Case lVal
                             ' This case is tested before 2, 4, 6 and 8, so any indent at or above
                             ' lCellHoldLv counts as a detail row. With lCellHoldLv 6, indents 6
@@ -311,11 +311,11 @@ Public Class XlsEstimateImporter
                                 If ThatsNull(.Item(lXlsY, 1).Text).StartsWith(" ") Or _
                                    ThatsNull(.Item(lXlsY, 1).Text).StartsWith("　") Then
                                     sLineData(24) = dbnKName
-                                    sLineData(25) = dbnUCode
+                                    sLineData(25) = dbnStand
                                     ' Without level markers the detail's own unit and quantity
                                     ' win. The heading's values are used only when the detail unit
                                     ' is blank or its quantity is 0.
-                                    If CStr(dbnCellUnit2) = "" OrElse decCellNum2 = 0 Then
+                                    If dbnCellUnit2 = "" OrElse decCellNum2 = 0 Then
                                         sLineData(26) = dbnCellUnit
                                         sLineData(27) = ThatsNull(decCellNum)
                                     Else
@@ -329,16 +329,16 @@ Public Class XlsEstimateImporter
                                     lCellLv = -1
                                 End If
                             Case 2
-                                sLineData(20) = (dbnKName + " " + dbnUCode).Trim
+                                sLineData(20) = (dbnKName + " " + dbnStand).Trim
                                 lCellLv = 0
                             Case 4
-                                sLineData(21) = (dbnKName + " " + dbnUCode).Trim
+                                sLineData(21) = (dbnKName + " " + dbnStand).Trim
                                 lCellLv = 1
                             Case 6
-                                sLineData(22) = (dbnKName + " " + dbnUCode).Trim
+                                sLineData(22) = (dbnKName + " " + dbnStand).Trim
                                 lCellLv = 2
                             Case 8
-                                sLineData(23) = (dbnKName + " " + dbnUCode).Trim
+                                sLineData(23) = (dbnKName + " " + dbnStand).Trim
                                 dbnCellUnit = ThatsNull(.Item(lXlsY + 3, 3).Text).Trim
                                 decCellNum = ThatsNullNum(.Item(lXlsY + 3, 2).Text)
                                 lCellLv = 3
@@ -406,15 +406,15 @@ Public Class XlsEstimateImporter
         End If
     End Function
 
-    Private Function XlsToMdbMeisai(ByRef xlsBook As C1.C1Excel.C1XLBook, ByVal sSheetName As String, ByVal sMsg1 As String, ByVal sMsg2 As String, ByVal lMsgStart As Integer, ByVal lMsgEnd As Integer) As Integer
+    Private Function XlsToMdbMeisai(ByRef xlsBook As C1.C1Excel.C1XLBook, ByVal sSheetName As String, ByVal sMessage As String, ByVal sStep As String, ByVal lMsgStart As Integer, ByVal lMsgEnd As Integer) As Integer
         On Error Resume Next
 
-        Dim sh As C1.C1Excel.XLSheet, lXlsY As Integer, i As Integer
+        Dim sh As C1.C1Excel.XLSheet, lRowCount As Integer, i As Integer
         Dim sLineData(41) As String
         Dim sCode As String, lRow As Integer, lCol As Integer, lKijyun As Integer
 
 
-        gclsXls.RaiseEventProgress(sMsg1, sMsg2, lMsgStart)
+        gclsXls.RaiseEventProgress(sMessage, sStep, lMsgStart)
         Dim s大項目規格参照 As System.Data.DataTable = gclsDbWork.DataTable("SELECT UserCodeType FROM PdfStreamHead WHERE ReportId=" & ThatsNull(ThatsNullNum(GEnumReport.eUtiwake)))
         Dim eRpt As GEnumReport
         ' The first UserCodeType of 6 or 7 among the eUtiwake rows decides whether detail
@@ -433,14 +433,14 @@ Public Class XlsEstimateImporter
         Next
         sh = xlsBook.Sheets(sSheetName)
         With sh
-            lXlsY = .Rows.Count
+            lRowCount = .Rows.Count
             lRow = 0
             lCol = 1
             Dim lCelly As Integer = 6
             sCode = ""
             lKijyun = ThatsNullInt(gclsDbWork.DataTable("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE LineNo=0 AND ReportId=@p0", CInt(eRpt)).Rows(0)(0))
             Dim lCelly2 As Integer = 1
-            Do While lCelly < lXlsY - 1
+            Do While lCelly < lRowCount - 1
                 If lCelly2 = 1 Then
                     ' lIdx points into the page header above the first record. Its column 1 holds
                     ' the reference number, the next row holds the name, and column 7 holds
@@ -448,7 +448,7 @@ Public Class XlsEstimateImporter
                     Dim lIdx As Integer = lCelly - 4
                     ' / is floating-point division here. Row 300 of 600 with a 40 to 70 range
                     ' reports Int(0.5 * 30) + 40 = 55.
-                    gclsXls.RaiseEventProgress(sMsg1, sMsg2, Int(lCelly / lXlsY * (lMsgEnd - lMsgStart)) + lMsgStart)
+                    gclsXls.RaiseEventProgress(sMessage, sStep, Int(lCelly / lRowCount * (lMsgEnd - lMsgStart)) + lMsgStart)
 
                     System.Array.Clear(sLineData, 0, sLineData.Length)
                     sLineData(18) = "0"  '上段制御
@@ -562,19 +562,19 @@ Public Class XlsEstimateImporter
     ''' <summary>
     ''' Groups lines by the reference number in each page header, as XlsToMdbMeisai does.
     ''' </summary>
-    Private Function XlsToMdbDaika(ByRef xlsBook As C1.C1Excel.C1XLBook, ByVal sSheetName As String, ByVal eReport As GEnumReport, ByVal sMsg1 As String, ByVal sMsg2 As String, ByVal lMsgStart As Integer, ByVal lMsgEnd As Integer) As Integer
+    Private Function XlsToMdbDaika(ByRef xlsBook As C1.C1Excel.C1XLBook, ByVal sSheetName As String, ByVal eReport As GEnumReport, ByVal sMessage As String, ByVal sStep As String, ByVal lMsgStart As Integer, ByVal lMsgEnd As Integer) As Integer
         On Error Resume Next
 
-        Dim sh As C1.C1Excel.XLSheet, lXlsY As Integer
+        Dim sh As C1.C1Excel.XLSheet, lRowCount As Integer
         Dim sLineData(41) As String
         Dim sCode As String, lRow As Integer, lCol As Integer, lKijyun As Integer
 
-        gclsXls.RaiseEventProgress(sMsg1, sMsg2, lMsgStart)
+        gclsXls.RaiseEventProgress(sMessage, sStep, lMsgStart)
 
         sh = xlsBook.Sheets(sSheetName)
 
         With sh
-            lXlsY = .Rows.Count
+            lRowCount = .Rows.Count
             lRow = 0
             lCol = 1
             Dim lCelly As Integer = 6
@@ -582,10 +582,10 @@ Public Class XlsEstimateImporter
             lKijyun = ThatsNullInt(gclsDbWork.DataTable("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE LineNo=0 AND ReportId=@p0", CInt(eReport)).Rows(0)(0))
             Dim lCelly2 As Integer = 1
             Dim bValid As Boolean = True
-            Do While lCelly < lXlsY - 1
+            Do While lCelly < lRowCount - 1
                 If lCelly2 = 1 Then
                     Dim lIdx As Integer = lCelly - 4
-                    gclsXls.RaiseEventProgress(sMsg1, sMsg2, Int(lCelly / lXlsY * (lMsgEnd - lMsgStart)) + lMsgStart)
+                    gclsXls.RaiseEventProgress(sMessage, sStep, Int(lCelly / lRowCount * (lMsgEnd - lMsgStart)) + lMsgStart)
 
                     System.Array.Clear(sLineData, 0, sLineData.Length)
                     sLineData(18) = "0"  '上段制御
