@@ -251,7 +251,7 @@ Public Class XlsToMdbExporter
                 ' 直接工事費計 ends the list; rows below it are not read.
                 If sName = "直接工事費計" Then Exit Do
 
-                Dim ColumnNo As Integer
+                Dim iLevel As Integer
                 ' Indents are tested longest first because a name with six leading spaces also
                 ' starts with four and two. Six spaces or a code in column 6 of the third row make
                 ' a level-4 line (工事区分), four a 種別, two a 細目, and none a 工種. A single leading
@@ -259,25 +259,25 @@ Public Class XlsToMdbExporter
                 ' so it is saved as a 工種.
                 If sCodeName <> "" Then
                     sHeader(GColumn2内訳書.工事区分) = sName.Trim
-                    ColumnNo = 4
+                    iLevel = 4
                 ElseIf sName.StartsWith("      ") Then
                     sHeader(GColumn2内訳書.工事区分) = sName.Trim
-                    ColumnNo = 4
+                    iLevel = 4
                 ElseIf sName.StartsWith("    ") Then
                     sHeader(GColumn2内訳書.種別) = (sName & " " & sNameNext).Trim
-                    ColumnNo = 3
+                    iLevel = 3
                 ElseIf sName.StartsWith("  ") Then
                     sHeader(GColumn2内訳書.細目) = (sName & " " & sNameNext).Trim
-                    ColumnNo = 2
+                    iLevel = 2
                 ElseIf Strings.Left(sName, 1) <> " " Then
                     sHeader(GColumn2内訳書.工種) = (sName & " " & sNameNext).Trim
-                    ColumnNo = 1
+                    iLevel = 1
                 Else
-                    ColumnNo = -1
+                    iLevel = -1
                 End If
 
-                If ColumnNo >= 0 Then
-                    If ColumnNo < 4 Then
+                If iLevel >= 0 Then
+                    If iLevel < 4 Then
                         sHeader(GColumn2内訳書.単位) = "式"
                         sHeader(GColumn2内訳書.単位数量) = "1"
                     Else
@@ -304,7 +304,7 @@ Public Class XlsToMdbExporter
                 ' Every 12 saved lines the page ends and the scan skips to the next header row.
                 ' Only saved lines advance iInsertCount, so a skipped block does not count toward
                 ' the 12.
-                If ColumnNo >= 0 AndAlso (iInsertCount - 1) Mod 12 = 0 Then
+                If iLevel >= 0 AndAlso (iInsertCount - 1) Mod 12 = 0 Then
                     Do While iRowCount < iTotalRowcount - 1
                         If ThatsNull(.Item(iRowCount, 1).Text).Replace("　", "").Replace(" ", "") = "費目・工種・種別・細目" Then
                             iRowCount = iRowCount + 1
@@ -380,10 +380,9 @@ Public Class XlsToMdbExporter
             ' The sentinel never equals a numeric code, so the first header found always starts a
             ' new report.
             Dim sUserCodeOld As String = "TEMP"
-            Dim sName As String
             Dim bBodyNow As Boolean
             Dim iUserCode As Integer
-            Dim sTest As String
+            Dim sPerUnit As String
             Dim eType As GEnumReport
             Do While iRowCount < iTotalRowcount
                 If bBodyNow = False Then
@@ -417,10 +416,10 @@ Public Class XlsToMdbExporter
                             ' For per-unit text such as "10m当り", 当り is removed. Cutting the text
                             ' at the length of the extracted number assumes the number leads it,
                             ' e.g. "10m" gives 単価 "10" and 単位 "m".
-                            sTest = ThatsNull(.Item(iRowCount - 2, 9).Text).Trim.Replace("当り", "")
-                            If sTest <> "" Then
-                                sHeader(GColumn2単価表.単価) = ThatsNull(GetNumInText(sTest))
-                                sHeader(GColumn2単価表.単位) = sTest.Substring(sHeader(GColumn2単価表.単価).Length)
+                            sPerUnit = ThatsNull(.Item(iRowCount - 2, 9).Text).Trim.Replace("当り", "")
+                            If sPerUnit <> "" Then
+                                sHeader(GColumn2単価表.単価) = ThatsNull(GetNumInText(sPerUnit))
+                                sHeader(GColumn2単価表.単位) = sPerUnit.Substring(sHeader(GColumn2単価表.単価).Length)
                             End If
 
                             ' A missing number defaults to 1 and a missing unit to "？", so neither
@@ -538,10 +537,9 @@ Public Class XlsToMdbExporter
             Dim iInsertCount As Integer = 1
             Dim iRowCount As Integer = 1
             Dim sUserCodeOld As String = "TEMP"
-            Dim sName As String
             Dim bBodyNow As Boolean
             Dim iUserCode As Integer
-            Dim sTest As String
+            Dim sPerUnit As String
             Dim eType As GEnumReport
             Do While iRowCount < iTotalRowcount
                 If bBodyNow = False Then
@@ -569,10 +567,10 @@ Public Class XlsToMdbExporter
                             sHeader(GColumn2積算.工種) = ThatsNull(.Item(iRowCount - 1, 1).Text).Trim
                             ' Unlike the unit price table, the per-unit text here is read from
                             ' column 8.
-                            sTest = ThatsNull(.Item(iRowCount - 2, 8).Text).Trim.Replace("当り", "")
-                            If sTest <> "" Then
-                                sHeader(GColumn2積算.単価) = ThatsNull(GetNumInText(sTest))
-                                sHeader(GColumn2積算.単位) = sTest.Substring(sHeader(GColumn2積算.単価).Length)
+                            sPerUnit = ThatsNull(.Item(iRowCount - 2, 8).Text).Trim.Replace("当り", "")
+                            If sPerUnit <> "" Then
+                                sHeader(GColumn2積算.単価) = ThatsNull(GetNumInText(sPerUnit))
+                                sHeader(GColumn2積算.単位) = sPerUnit.Substring(sHeader(GColumn2積算.単価).Length)
                             End If
 
 
