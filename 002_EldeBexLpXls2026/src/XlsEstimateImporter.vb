@@ -175,8 +175,8 @@ Public Class XlsEstimateImporter
         sh = xlsBook.Sheets(sSheetName)
 
         lXlsY = 6
-        Dim lRow As Integer = 1
-        Dim lCol As Integer = 1
+        Dim lLineNo As Integer = 1
+        Dim lPageNo As Integer = 1
         With sh
             lRowCount = .Rows.Count
             Dim lCelly As Integer = 6
@@ -376,18 +376,18 @@ Public Class XlsEstimateImporter
                             sLineData(19) = "1"
                             bKsagyou = False
                         End If
-                        SaveDBLineData(GEnumReport.eUtiwake, 1, lRow, lCol, sLineData)
+                        SaveDBLineData(GEnumReport.eUtiwake, 1, lLineNo, lPageNo, sLineData)
                     End If
                 End If
-                lRow += 1
+                lLineNo += 1
 
                 ' After 9 four-row records, 9 more rows are skipped to reach the next page, so
-                ' pages start at rows 6, 51, 96. lRow counts every record slot, saved or not, and
-                ' lCol numbers the page.
+                ' pages start at rows 6, 51, 96. lLineNo counts every record slot, saved or not, and
+                ' lPageNo numbers the page.
                 lXlsY = lXlsY + 4
                 lCelly2 = lCelly2 + 1
                 If lCelly2 >= 10 Then
-                    lCol += 1
+                    lPageNo += 1
                     lXlsY = lXlsY + 9
                     lCelly2 = 1
                 End If
@@ -411,7 +411,7 @@ Public Class XlsEstimateImporter
 
         Dim sh As C1.C1Excel.XLSheet, lRowCount As Integer, i As Integer
         Dim sLineData(41) As String
-        Dim sCode As String, lRow As Integer, lCol As Integer, lKijyun As Integer
+        Dim sCode As String, lPageNo As Integer, lLineNo As Integer, lKijyun As Integer
 
 
         gclsXls.RaiseEventProgress(sMessage, sStep, lMsgStart)
@@ -434,8 +434,8 @@ Public Class XlsEstimateImporter
         sh = xlsBook.Sheets(sSheetName)
         With sh
             lRowCount = .Rows.Count
-            lRow = 0
-            lCol = 1
+            lPageNo = 0
+            lLineNo = 1
             Dim lCelly As Integer = 6
             sCode = ""
             lKijyun = ThatsNullInt(gclsDbWork.DataTable("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE LineNo=0 AND ReportId=@p0", CInt(eRpt)).Rows(0)(0))
@@ -471,16 +471,16 @@ Public Class XlsEstimateImporter
                     sLineData(27) = aryMsg(0)
                     sLineData(33) = ThatsNull(GetNumInText(ThatsNull(.Item(lIdx, 1).Text)))
                     ' A page with the same reference number as the previous page continues that
-                    ' group, so lCol keeps counting. A new number starts a group, stores the
-                    ' header with column 0 and restarts lCol at 1.
+                    ' group, so lLineNo keeps counting. A new number starts a group, stores the
+                    ' header with line 0 and restarts lLineNo at 1.
                     If (sCode = sLineData(33)) Then
-                        lRow = lRow + 1
+                        lPageNo = lPageNo + 1
                     Else
-                        lRow = lRow + 1
+                        lPageNo = lPageNo + 1
                         lKijyun = lKijyun + 1
-                        lCol = 1
+                        lLineNo = 1
 
-                        SaveDBLineData(eRpt, lKijyun, 0, lRow, sLineData)
+                        SaveDBLineData(eRpt, lKijyun, 0, lPageNo, sLineData)
                         sCode = sLineData(33)
                     End If
                 End If
@@ -523,21 +523,21 @@ Public Class XlsEstimateImporter
                 sLineData(35) = (ThatsNull(.Item(lCelly + 2, 7).Text).Trim + " " + ThatsNull(.Item(lCelly + 3, 7).Text).Trim).Trim
 
 
-                ' Summary and per-unit lines are not stored, but lCol still advances, so stored
-                ' column numbers can have gaps.
+                ' Summary and per-unit lines are not stored, but lLineNo still advances, so stored
+                ' line numbers can have gaps.
                 Select Case sLineData(24)
                     Case "計", "", "単位当たり", "単位当り"
                     Case Else
-                        SaveDBLineData(eRpt, lKijyun, lCol, lRow, sLineData)
+                        SaveDBLineData(eRpt, lKijyun, lLineNo, lPageNo, sLineData)
                 End Select
-                lCol = lCol + 1
+                lLineNo = lLineNo + 1
 
-                ' lRow advances at each page end as well as at the next page start, so it grows by
+                ' lPageNo advances at each page end as well as at the next page start, so it grows by
                 ' 2 per page.
                 lCelly = lCelly + 4
                 lCelly2 = lCelly2 + 1
                 If lCelly2 >= 10 Then
-                    lRow += 1
+                    lPageNo += 1
                     lCelly = lCelly + 9
                     lCelly2 = 1
                 End If
@@ -567,7 +567,7 @@ Public Class XlsEstimateImporter
 
         Dim sh As C1.C1Excel.XLSheet, lRowCount As Integer
         Dim sLineData(41) As String
-        Dim sCode As String, lRow As Integer, lCol As Integer, lKijyun As Integer
+        Dim sCode As String, lPageNo As Integer, lLineNo As Integer, lKijyun As Integer
 
         gclsXls.RaiseEventProgress(sMessage, sStep, lMsgStart)
 
@@ -575,8 +575,8 @@ Public Class XlsEstimateImporter
 
         With sh
             lRowCount = .Rows.Count
-            lRow = 0
-            lCol = 1
+            lPageNo = 0
+            lLineNo = 1
             Dim lCelly As Integer = 6
             sCode = ""
             lKijyun = ThatsNullInt(gclsDbWork.DataTable("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE LineNo=0 AND ReportId=@p0", CInt(eReport)).Rows(0)(0))
@@ -628,14 +628,14 @@ Public Class XlsEstimateImporter
                     sLineData(27) = aryMsg(0)
 
                     If (sCode = sLineData(33)) Then
-                        lRow = lRow + 1
+                        lPageNo = lPageNo + 1
                     Else
-                        lRow = lRow + 1
+                        lPageNo = lPageNo + 1
                         lKijyun = lKijyun + 1
-                        lCol = 1
+                        lLineNo = 1
                         bValid = True
 
-                        SaveDBLineData(eReport, lKijyun, 0, lRow, sLineData)
+                        SaveDBLineData(eReport, lKijyun, 0, lPageNo, sLineData)
                         sCode = sLineData(33)
                     End If
                 End If
@@ -685,17 +685,17 @@ Public Class XlsEstimateImporter
                         Case "計", "", "単位当たり", "単位当り"
                             bValid = False
                         Case Else
-                            SaveDBLineData(eReport, lKijyun, lCol, lRow, sLineData)
+                            SaveDBLineData(eReport, lKijyun, lLineNo, lPageNo, sLineData)
                     End Select
                 End If
-                lCol = lCol + 1
+                lLineNo = lLineNo + 1
 
-                ' lRow advances at each page end as well as at the next page start, so it grows by
+                ' lPageNo advances at each page end as well as at the next page start, so it grows by
                 ' 2 per page.
                 lCelly = lCelly + 4
                 lCelly2 = lCelly2 + 1
                 If lCelly2 >= 10 Then
-                    lRow += 1
+                    lPageNo += 1
                     lCelly = lCelly + 9
                     lCelly2 = 1
                 End If
