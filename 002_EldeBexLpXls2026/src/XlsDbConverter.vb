@@ -330,16 +330,16 @@ Public Class XlsDbConverter
                 mnUtiwake2BeforeUserCode = ModuleProc.ThatsNullInt(vDoc(33))
             End If
 
-            Dim lColCount As Integer
+            Dim lColTani As Integer
             ' The column layout shifts by the position of 単位 in row 9. Found at column 9 the
             ' offset is 0, and at column 8 it is -1. If it is not found the loop ends at 6, giving
             ' offset 5.
-            For lColCount = 0 To 5
-                If ModuleProc.ThatsNull(.Item(9, 8 + lColCount).Text).Trim() = "単位" Then
+            For lColTani = 0 To 5
+                If ModuleProc.ThatsNull(.Item(9, 8 + lColTani).Text).Trim() = "単位" Then
                     Exit For
                 End If
             Next
-            lColCount -= 1
+            lColTani -= 1
             Dim sGiketsu As String = ModuleProc.ThatsNull(.Item(lRow, 2).Value) & ModuleProc.ThatsNull(.Item(lRow + 1, 2).Value)
             sGiketsu = sGiketsu.Trim()
             While lRow < lRows
@@ -385,17 +385,17 @@ Public Class XlsDbConverter
                     Next
                     vDoc(24) = sGiketsu
                     vDoc(25) = sWork
-                    vDoc(26) = ModuleProc.ThatsNull(.Item(lRow + 1, 8 + lColCount).Text)
+                    vDoc(26) = ModuleProc.ThatsNull(.Item(lRow + 1, 8 + lColTani).Text)
                     ' The quantity is taken from the last row of the item block, column 11 plus
                     ' the offset.
-                    vDoc(27) = ModuleProc.ThatsNull(ModuleProc.ThatsNullNum(.Item(nRow - 1, 11 + lColCount).Text))
+                    vDoc(27) = ModuleProc.ThatsNull(ModuleProc.ThatsNullNum(.Item(nRow - 1, 11 + lColTani).Text))
                     ' A remarks reference starting with 単 in the third row links the item to a
                     ' unit price table (type 7).
-                    If ModuleProc.ThatsNull(.Item(lRow + 2, 28 + lColCount).Text).StartsWith("単") Then
-                        vDoc(33) = ModuleProc.GetNumInTextInt(ModuleProc.ThatsNull(.Item(lRow + 2, 28 + lColCount).Text).Replace("-", ""))
+                    If ModuleProc.ThatsNull(.Item(lRow + 2, 28 + lColTani).Text).StartsWith("単") Then
+                        vDoc(33) = ModuleProc.GetNumInTextInt(ModuleProc.ThatsNull(.Item(lRow + 2, 28 + lColTani).Text).Replace("-", ""))
                         vDoc(34) = GEnumReport.eDaika2
                     End If
-                    vDoc(35) = (ModuleProc.ThatsNull(.Item(lRow, 28 + lColCount).Text) & " " & ModuleProc.ThatsNull(.Item(lRow + 1, 28 + lColCount).Text)).Trim()
+                    vDoc(35) = (ModuleProc.ThatsNull(.Item(lRow, 28 + lColTani).Text) & " " & ModuleProc.ThatsNull(.Item(lRow + 1, 28 + lColTani).Text)).Trim()
                     SaveDBLineData(GEnumReport.eDaika1, lReportNo, lLineNo, lSheetNumberDb, vDoc)
                 End If
                 lLineNo += 1

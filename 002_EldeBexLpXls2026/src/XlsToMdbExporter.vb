@@ -246,7 +246,7 @@ Public Class XlsToMdbExporter
                 sHeader(34) = "0"
 
                 Dim sName As String = ThatsNull(.Item(iRowCount, 1).Text).Replace(ControlChars.Lf, "").Replace(ControlChars.Cr, "")
-                Dim sNameNext As String = (ThatsNull((.Item(iRowCount + 1, 1).Text)).Replace(ControlChars.Lf, "").Replace(ControlChars.Cr, "") & " " & ThatsNull((.Item(iRowCount + 2, 1).Text)).Replace(ControlChars.Lf, "").Replace(ControlChars.Cr, "")).Trim()
+                Dim sNameNext As String = (ThatsNull(.Item(iRowCount + 1, 1).Text).Replace(ControlChars.Lf, "").Replace(ControlChars.Cr, "") & " " & ThatsNull(.Item(iRowCount + 2, 1).Text).Replace(ControlChars.Lf, "").Replace(ControlChars.Cr, "")).Trim()
                 Dim sCodeName As String = ThatsNull(.Item(iRowCount + 2, 6).Text).Replace(ControlChars.Lf, "").Replace(ControlChars.Cr, "")
                 ' 直接工事費計 ends the list; rows below it are not read.
                 If sName = "直接工事費計" Then Exit Do
