@@ -47,13 +47,13 @@ Public Class XlsDbConverter
         On Error Resume Next
         ' The column index matches the code type stored in vDoc(34): 6 for 内訳書, 7 for 単価表 and 8
         ' for 施工パッケージ tables. Row 1 holds the reference prefix for that type.
-        sDocumentNames(0, 4) = "設計内訳書"
-        sDocumentNames(0, 6) = "内訳書"
-        sDocumentNames(1, 6) = "内,号"
-        sDocumentNames(0, 7) = "単価表"
-        sDocumentNames(1, 7) = "単,号"
-        sDocumentNames(0, 8) = "単価表（施工パッケージ）"
-        sDocumentNames(1, 8) = "単,号"
+        sDocumentNames(0, GEnumReport.eUtiwake) = "設計内訳書"
+        sDocumentNames(0, GEnumReport.eDaika1) = "内訳書"
+        sDocumentNames(1, GEnumReport.eDaika1) = "内,号"
+        sDocumentNames(0, GEnumReport.eDaika2) = "単価表"
+        sDocumentNames(1, GEnumReport.eDaika2) = "単,号"
+        sDocumentNames(0, GEnumReport.eDaika3) = "単価表（施工パッケージ）"
+        sDocumentNames(1, GEnumReport.eDaika3) = "単,号"
         If Err.Number <> 0 Then Call Err.Clear()
 	End Sub
 
@@ -110,7 +110,7 @@ Public Class XlsDbConverter
 	
 	Public Function XlsToMdb(ByRef xlsBook As C1XLBook, ByRef sSheetName As String) As Integer
         On Error Resume Next
-        Dim i, iSheetNumber As Integer
+        Dim iRet, iSheetNumber As Integer
         Dim lSheetCount As Integer = xlsBook.Sheets.Count - 1
 		For iSheetNumber = 0 To lSheetCount
 			If xlsBook.Sheets(iSheetNumber).Name = sSheetName Then Exit For
@@ -128,23 +128,23 @@ Public Class XlsDbConverter
             ' skipped. Only XlsToMdbInitType sets it back to True.
             If mbUtiwakeGetLine Then
                 If mbCoverMaked = False Then
-                    i = XlsToMdbHyousi(xlsBook, sSheetName)
+                    iRet = XlsToMdbHyousi(xlsBook, sSheetName)
                 End If
-                i = XlsToMdbUtiwake(xlsBook, sSheetName, iSheetNumber)
+                iRet = XlsToMdbUtiwake(xlsBook, sSheetName, iSheetNumber)
             End If
         ElseIf sSheetName.StartsWith("内訳書") Then
-            i = XlsToMdbUtiwake2(xlsBook, sSheetName, iSheetNumber, GEnumReport.eDaika1)
+            iRet = XlsToMdbUtiwake2(xlsBook, sSheetName, iSheetNumber, GEnumReport.eDaika1)
         ElseIf sSheetName.StartsWith("単価表") Then
             ' Cell (2, 9) containing 施工パッケージ selects the package reader; any other text selects
             ' the ordinary unit price table reader.
             If ThatsNull(xlsBook.Sheets(sSheetName)(2, 9).Text).IndexOf("施工パッケージ") = -1 Then
-                i = XlsToMdbDaika(xlsBook, sSheetName, iSheetNumber, GEnumReport.eDaika2)
+                iRet = XlsToMdbDaika(xlsBook, sSheetName, iSheetNumber, GEnumReport.eDaika2)
             Else
-                i = XlsToMdbDaikaPackage(xlsBook, sSheetName, iSheetNumber, GEnumReport.eDaika3)
+                iRet = XlsToMdbDaikaPackage(xlsBook, sSheetName, iSheetNumber, GEnumReport.eDaika3)
             End If
         End If
 		
-		XlsToMdb = i
+		XlsToMdb = iRet
 		If Err.Number <> 0 Then
 			Call ShowError()
 			Call Err.Clear()
@@ -248,9 +248,9 @@ Public Class XlsDbConverter
                             If lBuff <> 0 Then
                                 vDoc(33) = lBuff
                                 If ThatsNull(.Item(lRow + 1, 37).Text).StartsWith("内") Then
-                                    vDoc(34) = 6
+                                    vDoc(34) = GEnumReport.eDaika1
                                 Else
-                                    vDoc(34) = 7
+                                    vDoc(34) = GEnumReport.eDaika2
                                 End If
                             End If
                         ElseIf sBuff.StartsWith("　　") Then
@@ -299,7 +299,6 @@ Public Class XlsDbConverter
             Dim lSheetNumberDb As Integer = lSheetNumber
             Dim lLineNo As Integer = 1
             Dim lRow As Integer = 11
-            Dim re As Regex = New Regex("J\d\d .*", RegexOptions.IgnoreCase)
             
             Array.Clear(vDoc, 0, vDoc.Length)
             vDoc(18) = "0"
@@ -315,7 +314,7 @@ Public Class XlsDbConverter
             vDoc(25) = ModuleProc.ThatsNull(.Item(7, 4).Text).Trim()
             vDoc(26) = "式"
             vDoc(27) = "1"
-            vDoc(34) = ModuleProc.ThatsNull(6)
+            vDoc(34) = GEnumReport.eDaika1
             vDoc(33) = ModuleProc.GetNumInTextStr(ModuleProc.ThatsNull(.Item(6, 2).Text))
             ' A new header is written only when the user code differs from the previous sheet's. A
             ' sheet with the same code is treated as a continuation of the same table.
@@ -331,16 +330,16 @@ Public Class XlsDbConverter
                 mnUtiwake2BeforeUserCode = ModuleProc.ThatsNullInt(vDoc(33))
             End If
 
-            Dim lColCount As Integer
+            Dim lColTani As Integer
             ' The column layout shifts by the position of 単位 in row 9. Found at column 9 the
             ' offset is 0, and at column 8 it is -1. If it is not found the loop ends at 6, giving
             ' offset 5.
-            For lColCount = 0 To 5
-                If ModuleProc.ThatsNull(.Item(9, 8 + lColCount).Text).Trim() = "単位" Then
+            For lColTani = 0 To 5
+                If ModuleProc.ThatsNull(.Item(9, 8 + lColTani).Text).Trim() = "単位" Then
                     Exit For
                 End If
             Next
-            lColCount -= 1
+            lColTani -= 1
             Dim sGiketsu As String = ModuleProc.ThatsNull(.Item(lRow, 2).Value) & ModuleProc.ThatsNull(.Item(lRow + 1, 2).Value)
             sGiketsu = sGiketsu.Trim()
             While lRow < lRows
@@ -386,18 +385,17 @@ Public Class XlsDbConverter
                     Next
                     vDoc(24) = sGiketsu
                     vDoc(25) = sWork
-                    vDoc(26) = ModuleProc.ThatsNull(.Item(lRow + 1, 8 + lColCount).Text)
+                    vDoc(26) = ModuleProc.ThatsNull(.Item(lRow + 1, 8 + lColTani).Text)
                     ' The quantity is taken from the last row of the item block, column 11 plus
                     ' the offset.
-                    vDoc(27) = ModuleProc.ThatsNull(ModuleProc.ThatsNullNum(.Item(nRow - 1, 11 + lColCount).Text))
+                    vDoc(27) = ModuleProc.ThatsNull(ModuleProc.ThatsNullNum(.Item(nRow - 1, 11 + lColTani).Text))
                     ' A remarks reference starting with 単 in the third row links the item to a
                     ' unit price table (type 7).
-                    If ModuleProc.ThatsNull(.Item(lRow + 2, 28 + lColCount).Text).StartsWith("単") Then
-                        Dim lBuff As Integer = ModuleProc.GetNumInTextInt(ModuleProc.ThatsNull(.Item(lRow + 2, 28 + lColCount).Text).Replace("-", ""))
-                        vDoc(33) = lBuff
-                        vDoc(34) = 7
+                    If ModuleProc.ThatsNull(.Item(lRow + 2, 28 + lColTani).Text).StartsWith("単") Then
+                        vDoc(33) = ModuleProc.GetNumInTextInt(ModuleProc.ThatsNull(.Item(lRow + 2, 28 + lColTani).Text).Replace("-", ""))
+                        vDoc(34) = GEnumReport.eDaika2
                     End If
-                    vDoc(35) = (ModuleProc.ThatsNull(.Item(lRow, 28 + lColCount).Text) & " " & ModuleProc.ThatsNull(.Item(lRow + 1, 28 + lColCount).Text)).Trim()
+                    vDoc(35) = (ModuleProc.ThatsNull(.Item(lRow, 28 + lColTani).Text) & " " & ModuleProc.ThatsNull(.Item(lRow + 1, 28 + lColTani).Text)).Trim()
                     SaveDBLineData(GEnumReport.eDaika1, lReportNo, lLineNo, lSheetNumberDb, vDoc)
                 End If
                 lLineNo += 1
@@ -455,7 +453,7 @@ Public Class XlsDbConverter
             Else
                 vDoc(27) = ModuleProc.ThatsNull(.Item(12, 25).Text).Trim()
             End If
-            vDoc(34) = ModuleProc.ThatsNull(7)
+            vDoc(34) = GEnumReport.eDaika2
             vDoc(33) = ModuleProc.GetNumInTextStr(ModuleProc.ThatsNull(.Item(4, 1).Text).Replace("-", ""))
             If mnDaikaBeforeUserCode = ModuleProc.ThatsNullInt(vDoc(33)) Then
                 lLineNo = mnDaikaLineNo
@@ -565,9 +563,8 @@ Public Class XlsDbConverter
                     If nRow - lRow > 2 Then
                         vDoc(27) = ModuleProc.ThatsNullNum(.Item(lRow + 2, 13 + lColTani).Text)
                         If ModuleProc.ThatsNull(.Item(lRow + 2, lColTekiyo).Text).StartsWith("単") Then
-                            Dim lBuff As Integer = ModuleProc.GetNumInTextInt(ModuleProc.ThatsNull(.Item(lRow + 2, lColTekiyo).Text).Replace("-", ""))
-                            vDoc(33) = lBuff
-                            vDoc(34) = 7
+                            vDoc(33) = ModuleProc.GetNumInTextInt(ModuleProc.ThatsNull(.Item(lRow + 2, lColTekiyo).Text).Replace("-", ""))
+                            vDoc(34) = GEnumReport.eDaika2
                         End If
                     End If
                     SaveDBLineData(GEnumReport.eDaika2, lReportNo, lLineNo, lSheetNumberDb, vDoc)
@@ -631,7 +628,7 @@ Public Class XlsDbConverter
             Else
                 vDoc(27) = ModuleProc.ThatsNull(.Item(12, 25).Text).Trim()
             End If
-            vDoc(34) = ModuleProc.ThatsNull(8)
+            vDoc(34) = GEnumReport.eDaika3
             vDoc(33) = ModuleProc.GetNumInTextStr(ModuleProc.ThatsNull(.Item(4, 1).Text).Replace("-", ""))
             ' Marks this header as a package table header.
             vDoc(40) = "1"

@@ -161,7 +161,7 @@ Public Class XlsEstimateImporter
     ''' Saves eUtiwake lines, all under report number 1. Headings fill fields 20 to 23 by level,
     ''' detail rows fill 24 to 27. Only rows with level 0 to 4 are saved.
     ''' </summary>
-    Private Function XlsToMdbUtiwake(ByRef xlsBook As C1.C1Excel.C1XLBook, ByVal sSheetName As String, ByVal sMsg1 As String, ByVal sMsg2 As String, ByVal lMsgStart As Integer, ByVal lMsgEnd As Integer) As Integer
+    Private Function XlsToMdbUtiwake(ByRef xlsBook As C1.C1Excel.C1XLBook, ByVal sSheetName As String, ByVal sMessage As String, ByVal sStep As String, ByVal lMsgStart As Integer, ByVal lMsgEnd As Integer) As Integer
         On Error Resume Next
 
         Dim sh As C1.C1Excel.XLSheet, lRowCount As Integer, lXlsY As Integer
@@ -170,13 +170,13 @@ Public Class XlsEstimateImporter
         Dim bValid As Boolean, bHold As Boolean
         Dim bKsagyou As Boolean
 
-        gclsXls.RaiseEventProgress(sMsg1, sMsg2, lMsgStart)
+        gclsXls.RaiseEventProgress(sMessage, sStep, lMsgStart)
 
         sh = xlsBook.Sheets(sSheetName)
 
         lXlsY = 6
-        Dim lRow As Integer = 1
-        Dim lCol As Integer = 1
+        Dim lLineNo As Integer = 1
+        Dim lPageNo As Integer = 1
         With sh
             lRowCount = .Rows.Count
             Dim lCelly As Integer = 6
@@ -194,9 +194,9 @@ Public Class XlsEstimateImporter
                 End If
                 If ThatsNull(.Item(lCelly + 2, 6).Text).Trim <> "" Then
                     ' 左のスペース数を取得
-                    Dim tmp As String = ThatsNull(.Item(lCelly, 1).Text)
+                    Dim sRawName As String = ThatsNull(.Item(lCelly, 1).Text)
                     ' TrimStart counts half- and full-width leading spaces alike.
-                    lCellHoldLv = tmp.Length - tmp.TrimStart.Length
+                    lCellHoldLv = sRawName.Length - sRawName.TrimStart.Length
                     Exit Do
                 End If
                 lCelly += 4
@@ -240,23 +240,23 @@ Public Class XlsEstimateImporter
 
                     Dim dbnDanItem As String '段
                     Dim dbnKName As String '工事区分
-                    Dim dbnUCode As String    '大項目（第？号）
+                    Dim dbnStand As String    '大項目（第？号）
                     dbnDanItem = ThatsNull(.Item(lXlsY, 6).Text)
                     dbnKName = ThatsNull(.Item(lXlsY, 1).Text).Trim
-                    dbnUCode = (ThatsNull(.Item(lXlsY + 1, 1).Text).Trim + " " + ThatsNull(.Item(lXlsY + 2, 1).Text).Trim).Trim
+                    dbnStand = (ThatsNull(.Item(lXlsY + 1, 1).Text).Trim + " " + ThatsNull(.Item(lXlsY + 2, 1).Text).Trim).Trim
                     If bGrid Then
                         Select Case dbnDanItem
                             Case "Lv1"
-                                sLineData(20) = (dbnKName + " " + dbnUCode).Trim
+                                sLineData(20) = (dbnKName + " " + dbnStand).Trim
                                 lCellLv = 0
                             Case "Lv2"
-                                sLineData(21) = (dbnKName + " " + dbnUCode).Trim
+                                sLineData(21) = (dbnKName + " " + dbnStand).Trim
                                 lCellLv = 1
                             Case "Lv3"
-                                sLineData(22) = (dbnKName + " " + dbnUCode).Trim
+                                sLineData(22) = (dbnKName + " " + dbnStand).Trim
                                 lCellLv = 2
                             Case "Lv4"
-                                sLineData(23) = (dbnKName + " " + dbnUCode).Trim
+                                sLineData(23) = (dbnKName + " " + dbnStand).Trim
                                 ' Kept across records as the fallback unit and quantity for detail
                                 ' rows under this heading. Any non-indented row that is not a
                                 ' heading clears them.
@@ -273,13 +273,13 @@ Public Class XlsEstimateImporter
                                 If ThatsNull(.Item(lXlsY, 1).Text).StartsWith(" ") Or _
                                    ThatsNull(.Item(lXlsY, 1).Text).StartsWith("　") Then
                                     sLineData(24) = dbnKName
-                                    sLineData(25) = dbnUCode
+                                    sLineData(25) = dbnStand
                                     ' A 1 式 lump-sum heading yields to the detail row's own unit
                                     ' and quantity when the detail has both: 1 式 over 3 m gives 3
                                     ' m. Any other heading overrides the detail: 5 m over 3 m
                                     ' gives 5 m.
                                     If dbnCellUnit = "式" AndAlso decCellNum = 1 Then
-                                        If CStr(dbnCellUnit2) = "" OrElse decCellNum2 = 0 Then
+                                        If dbnCellUnit2 = "" OrElse decCellNum2 = 0 Then
                                             sLineData(26) = dbnCellUnit
                                             sLineData(27) = ThatsNull(decCellNum)
                                         Else
@@ -298,8 +298,8 @@ Public Class XlsEstimateImporter
                                 End If
                         End Select
                     Else
-                        Dim tmp As String = ThatsNull(.Item(lXlsY, 1).Text)
-                        Dim lVal As Integer = tmp.Length - tmp.TrimStart.Length
+                        Dim sRawName As String = ThatsNull(.Item(lXlsY, 1).Text)
+                        Dim lVal As Integer = sRawName.Length - sRawName.TrimStart.Length
                         Select Case lVal
                             ' This case is tested before 2, 4, 6 and 8, so any indent at or above
                             ' lCellHoldLv counts as a detail row. With lCellHoldLv 6, indents 6
@@ -311,11 +311,11 @@ Public Class XlsEstimateImporter
                                 If ThatsNull(.Item(lXlsY, 1).Text).StartsWith(" ") Or _
                                    ThatsNull(.Item(lXlsY, 1).Text).StartsWith("　") Then
                                     sLineData(24) = dbnKName
-                                    sLineData(25) = dbnUCode
+                                    sLineData(25) = dbnStand
                                     ' Without level markers the detail's own unit and quantity
                                     ' win. The heading's values are used only when the detail unit
                                     ' is blank or its quantity is 0.
-                                    If CStr(dbnCellUnit2) = "" OrElse decCellNum2 = 0 Then
+                                    If dbnCellUnit2 = "" OrElse decCellNum2 = 0 Then
                                         sLineData(26) = dbnCellUnit
                                         sLineData(27) = ThatsNull(decCellNum)
                                     Else
@@ -329,16 +329,16 @@ Public Class XlsEstimateImporter
                                     lCellLv = -1
                                 End If
                             Case 2
-                                sLineData(20) = (dbnKName + " " + dbnUCode).Trim
+                                sLineData(20) = (dbnKName + " " + dbnStand).Trim
                                 lCellLv = 0
                             Case 4
-                                sLineData(21) = (dbnKName + " " + dbnUCode).Trim
+                                sLineData(21) = (dbnKName + " " + dbnStand).Trim
                                 lCellLv = 1
                             Case 6
-                                sLineData(22) = (dbnKName + " " + dbnUCode).Trim
+                                sLineData(22) = (dbnKName + " " + dbnStand).Trim
                                 lCellLv = 2
                             Case 8
-                                sLineData(23) = (dbnKName + " " + dbnUCode).Trim
+                                sLineData(23) = (dbnKName + " " + dbnStand).Trim
                                 dbnCellUnit = ThatsNull(.Item(lXlsY + 3, 3).Text).Trim
                                 decCellNum = ThatsNullNum(.Item(lXlsY + 3, 2).Text)
                                 lCellLv = 3
@@ -355,19 +355,19 @@ Public Class XlsEstimateImporter
                     ' 6 to 10 for 第, 明, 施, 単, Ｐ. XlsToMdbMeisai looks for 6 and 7 in UserCodeType.
                     If dbnKijyun Like "第 *号" Then
                         sLineData(33) = GetNumInText(dbnKijyun)
-                        sLineData(34) = 6
+                        sLineData(34) = GEnumReport.eDaika1
                     ElseIf dbnKijyun Like "明 *号" Then
                         sLineData(33) = GetNumInText(dbnKijyun)
-                        sLineData(34) = 7
+                        sLineData(34) = GEnumReport.eDaika2
                     ElseIf dbnKijyun Like "施 *号" Then
                         sLineData(33) = GetNumInText(dbnKijyun)
-                        sLineData(34) = 8
+                        sLineData(34) = GEnumReport.eDaika3
                     ElseIf dbnKijyun Like "単 *号" Then
                         sLineData(33) = GetNumInText(dbnKijyun)
-                        sLineData(34) = 9
+                        sLineData(34) = GEnumReport.eDaika4
                     ElseIf dbnKijyun Like "Ｐ *号" Then
                         sLineData(33) = GetNumInText(dbnKijyun)
-                        sLineData(34) = 10
+                        sLineData(34) = GEnumReport.eDaika5
                     End If
 
                     sLineData(35) = ThatsNull(.Item(lXlsY + 3, 7).Text).Trim
@@ -376,18 +376,18 @@ Public Class XlsEstimateImporter
                             sLineData(19) = "1"
                             bKsagyou = False
                         End If
-                        SaveDBLineData(GEnumReport.eUtiwake, 1, lRow, lCol, sLineData)
+                        SaveDBLineData(GEnumReport.eUtiwake, 1, lLineNo, lPageNo, sLineData)
                     End If
                 End If
-                lRow += 1
+                lLineNo += 1
 
                 ' After 9 four-row records, 9 more rows are skipped to reach the next page, so
-                ' pages start at rows 6, 51, 96. lRow counts every record slot, saved or not, and
-                ' lCol numbers the page.
+                ' pages start at rows 6, 51, 96. lLineNo counts every record slot, saved or not, and
+                ' lPageNo numbers the page.
                 lXlsY = lXlsY + 4
                 lCelly2 = lCelly2 + 1
                 If lCelly2 >= 10 Then
-                    lCol += 1
+                    lPageNo += 1
                     lXlsY = lXlsY + 9
                     lCelly2 = 1
                 End If
@@ -406,15 +406,15 @@ Public Class XlsEstimateImporter
         End If
     End Function
 
-    Private Function XlsToMdbMeisai(ByRef xlsBook As C1.C1Excel.C1XLBook, ByVal sSheetName As String, ByVal sMsg1 As String, ByVal sMsg2 As String, ByVal lMsgStart As Integer, ByVal lMsgEnd As Integer) As Integer
+    Private Function XlsToMdbMeisai(ByRef xlsBook As C1.C1Excel.C1XLBook, ByVal sSheetName As String, ByVal sMessage As String, ByVal sStep As String, ByVal lMsgStart As Integer, ByVal lMsgEnd As Integer) As Integer
         On Error Resume Next
 
-        Dim sh As C1.C1Excel.XLSheet, lXlsY As Integer, i As Integer
+        Dim sh As C1.C1Excel.XLSheet, lRowCount As Integer, i As Integer
         Dim sLineData(41) As String
-        Dim sCode As String, lRow As Integer, lCol As Integer, lKijyun As Integer
+        Dim sCode As String, lPageNo As Integer, lLineNo As Integer, lKijyun As Integer
 
 
-        gclsXls.RaiseEventProgress(sMsg1, sMsg2, lMsgStart)
+        gclsXls.RaiseEventProgress(sMessage, sStep, lMsgStart)
         Dim s大項目規格参照 As System.Data.DataTable = gclsDbWork.DataTable("SELECT UserCodeType FROM PdfStreamHead WHERE ReportId=" & ThatsNull(ThatsNullNum(GEnumReport.eUtiwake)))
         Dim eRpt As GEnumReport
         ' The first UserCodeType of 6 or 7 among the eUtiwake rows decides whether detail
@@ -422,25 +422,25 @@ Public Class XlsEstimateImporter
         ' zero value.
         For i = 0 To s大項目規格参照.Rows.Count - 1
             Dim iKijyun As Integer = ThatsNullInt(s大項目規格参照.Rows(i)(0))
-            If iKijyun = 6 Then
+            If iKijyun = GEnumReport.eDaika1 Then
                 eRpt = GEnumReport.eDaika1
                 Exit For
             End If
-            If iKijyun = 7 Then
+            If iKijyun = GEnumReport.eDaika2 Then
                 eRpt = GEnumReport.eDaika2
                 Exit For
             End If
         Next
         sh = xlsBook.Sheets(sSheetName)
         With sh
-            lXlsY = .Rows.Count
-            lRow = 0
-            lCol = 1
+            lRowCount = .Rows.Count
+            lPageNo = 0
+            lLineNo = 1
             Dim lCelly As Integer = 6
             sCode = ""
             lKijyun = ThatsNullInt(gclsDbWork.DataTable("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE LineNo=0 AND ReportId=@p0", CInt(eRpt)).Rows(0)(0))
             Dim lCelly2 As Integer = 1
-            Do While lCelly < lXlsY - 1
+            Do While lCelly < lRowCount - 1
                 If lCelly2 = 1 Then
                     ' lIdx points into the page header above the first record. Its column 1 holds
                     ' the reference number, the next row holds the name, and column 7 holds
@@ -448,7 +448,7 @@ Public Class XlsEstimateImporter
                     Dim lIdx As Integer = lCelly - 4
                     ' / is floating-point division here. Row 300 of 600 with a 40 to 70 range
                     ' reports Int(0.5 * 30) + 40 = 55.
-                    gclsXls.RaiseEventProgress(sMsg1, sMsg2, Int(lCelly / lXlsY * (lMsgEnd - lMsgStart)) + lMsgStart)
+                    gclsXls.RaiseEventProgress(sMessage, sStep, Int(lCelly / lRowCount * (lMsgEnd - lMsgStart)) + lMsgStart)
 
                     System.Array.Clear(sLineData, 0, sLineData.Length)
                     sLineData(18) = "0"  '上段制御
@@ -471,16 +471,16 @@ Public Class XlsEstimateImporter
                     sLineData(27) = aryMsg(0)
                     sLineData(33) = ThatsNull(GetNumInText(ThatsNull(.Item(lIdx, 1).Text)))
                     ' A page with the same reference number as the previous page continues that
-                    ' group, so lCol keeps counting. A new number starts a group, stores the
-                    ' header with column 0 and restarts lCol at 1.
+                    ' group, so lLineNo keeps counting. A new number starts a group, stores the
+                    ' header with line 0 and restarts lLineNo at 1.
                     If (sCode = sLineData(33)) Then
-                        lRow = lRow + 1
+                        lPageNo = lPageNo + 1
                     Else
-                        lRow = lRow + 1
+                        lPageNo = lPageNo + 1
                         lKijyun = lKijyun + 1
-                        lCol = 1
+                        lLineNo = 1
 
-                        SaveDBLineData(eRpt, lKijyun, 0, lRow, sLineData)
+                        SaveDBLineData(eRpt, lKijyun, 0, lPageNo, sLineData)
                         sCode = sLineData(33)
                     End If
                 End If
@@ -505,39 +505,39 @@ Public Class XlsEstimateImporter
                 ' Same reference-number mapping as in XlsToMdbUtiwake.
                 If dbnKijyun Like "第 *号" Then
                     sLineData(33) = GetNumInText(dbnKijyun)
-                    sLineData(34) = 6
+                    sLineData(34) = GEnumReport.eDaika1
                 ElseIf dbnKijyun Like "明 *号" Then
                     sLineData(33) = GetNumInText(dbnKijyun)
-                    sLineData(34) = 7
+                    sLineData(34) = GEnumReport.eDaika2
                 ElseIf dbnKijyun Like "施 *号" Then
                     sLineData(33) = GetNumInText(dbnKijyun)
-                    sLineData(34) = 8
+                    sLineData(34) = GEnumReport.eDaika3
                 ElseIf dbnKijyun Like "単 *号" Then
                     sLineData(33) = GetNumInText(dbnKijyun)
-                    sLineData(34) = 9
+                    sLineData(34) = GEnumReport.eDaika4
                 ElseIf dbnKijyun Like "Ｐ *号" Then
                     sLineData(33) = GetNumInText(dbnKijyun)
-                    sLineData(34) = 10
+                    sLineData(34) = GEnumReport.eDaika5
                 End If
 
                 sLineData(35) = (ThatsNull(.Item(lCelly + 2, 7).Text).Trim + " " + ThatsNull(.Item(lCelly + 3, 7).Text).Trim).Trim
 
 
-                ' Summary and per-unit lines are not stored, but lCol still advances, so stored
-                ' column numbers can have gaps.
+                ' Summary and per-unit lines are not stored, but lLineNo still advances, so stored
+                ' line numbers can have gaps.
                 Select Case sLineData(24)
                     Case "計", "", "単位当たり", "単位当り"
                     Case Else
-                        SaveDBLineData(eRpt, lKijyun, lCol, lRow, sLineData)
+                        SaveDBLineData(eRpt, lKijyun, lLineNo, lPageNo, sLineData)
                 End Select
-                lCol = lCol + 1
+                lLineNo = lLineNo + 1
 
-                ' lRow advances at each page end as well as at the next page start, so it grows by
+                ' lPageNo advances at each page end as well as at the next page start, so it grows by
                 ' 2 per page.
                 lCelly = lCelly + 4
                 lCelly2 = lCelly2 + 1
                 If lCelly2 >= 10 Then
-                    lRow += 1
+                    lPageNo += 1
                     lCelly = lCelly + 9
                     lCelly2 = 1
                 End If
@@ -562,30 +562,30 @@ Public Class XlsEstimateImporter
     ''' <summary>
     ''' Groups lines by the reference number in each page header, as XlsToMdbMeisai does.
     ''' </summary>
-    Private Function XlsToMdbDaika(ByRef xlsBook As C1.C1Excel.C1XLBook, ByVal sSheetName As String, ByVal eReport As GEnumReport, ByVal sMsg1 As String, ByVal sMsg2 As String, ByVal lMsgStart As Integer, ByVal lMsgEnd As Integer) As Integer
+    Private Function XlsToMdbDaika(ByRef xlsBook As C1.C1Excel.C1XLBook, ByVal sSheetName As String, ByVal eReport As GEnumReport, ByVal sMessage As String, ByVal sStep As String, ByVal lMsgStart As Integer, ByVal lMsgEnd As Integer) As Integer
         On Error Resume Next
 
-        Dim sh As C1.C1Excel.XLSheet, lXlsY As Integer
+        Dim sh As C1.C1Excel.XLSheet, lRowCount As Integer
         Dim sLineData(41) As String
-        Dim sCode As String, lRow As Integer, lCol As Integer, lKijyun As Integer
+        Dim sCode As String, lPageNo As Integer, lLineNo As Integer, lKijyun As Integer
 
-        gclsXls.RaiseEventProgress(sMsg1, sMsg2, lMsgStart)
+        gclsXls.RaiseEventProgress(sMessage, sStep, lMsgStart)
 
         sh = xlsBook.Sheets(sSheetName)
 
         With sh
-            lXlsY = .Rows.Count
-            lRow = 0
-            lCol = 1
+            lRowCount = .Rows.Count
+            lPageNo = 0
+            lLineNo = 1
             Dim lCelly As Integer = 6
             sCode = ""
             lKijyun = ThatsNullInt(gclsDbWork.DataTable("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE LineNo=0 AND ReportId=@p0", CInt(eReport)).Rows(0)(0))
             Dim lCelly2 As Integer = 1
             Dim bValid As Boolean = True
-            Do While lCelly < lXlsY - 1
+            Do While lCelly < lRowCount - 1
                 If lCelly2 = 1 Then
                     Dim lIdx As Integer = lCelly - 4
-                    gclsXls.RaiseEventProgress(sMsg1, sMsg2, Int(lCelly / lXlsY * (lMsgEnd - lMsgStart)) + lMsgStart)
+                    gclsXls.RaiseEventProgress(sMessage, sStep, Int(lCelly / lRowCount * (lMsgEnd - lMsgStart)) + lMsgStart)
 
                     System.Array.Clear(sLineData, 0, sLineData.Length)
                     sLineData(18) = "0"  '上段制御
@@ -628,14 +628,14 @@ Public Class XlsEstimateImporter
                     sLineData(27) = aryMsg(0)
 
                     If (sCode = sLineData(33)) Then
-                        lRow = lRow + 1
+                        lPageNo = lPageNo + 1
                     Else
-                        lRow = lRow + 1
+                        lPageNo = lPageNo + 1
                         lKijyun = lKijyun + 1
-                        lCol = 1
+                        lLineNo = 1
                         bValid = True
 
-                        SaveDBLineData(eReport, lKijyun, 0, lRow, sLineData)
+                        SaveDBLineData(eReport, lKijyun, 0, lPageNo, sLineData)
                         sCode = sLineData(33)
                     End If
                 End If
@@ -664,19 +664,19 @@ Public Class XlsEstimateImporter
                     ' Same reference-number mapping as in XlsToMdbUtiwake.
                     If dbnKijyun Like "第 *号" Then
                         sLineData(33) = GetNumInText(dbnKijyun)
-                        sLineData(34) = 6
+                        sLineData(34) = GEnumReport.eDaika1
                     ElseIf dbnKijyun Like "明 *号" Then
                         sLineData(33) = GetNumInText(dbnKijyun)
-                        sLineData(34) = 7
+                        sLineData(34) = GEnumReport.eDaika2
                     ElseIf dbnKijyun Like "施 *号" Then
                         sLineData(33) = GetNumInText(dbnKijyun)
-                        sLineData(34) = 8
+                        sLineData(34) = GEnumReport.eDaika3
                     ElseIf dbnKijyun Like "単 *号" Then
                         sLineData(33) = GetNumInText(dbnKijyun)
-                        sLineData(34) = 9
+                        sLineData(34) = GEnumReport.eDaika4
                     ElseIf dbnKijyun Like "Ｐ *号" Then
                         sLineData(33) = GetNumInText(dbnKijyun)
-                        sLineData(34) = 10
+                        sLineData(34) = GEnumReport.eDaika5
                     End If
 
                     sLineData(35) = (ThatsNull(.Item(lCelly + 2, 7).Text).Trim + " " + ThatsNull(.Item(lCelly + 3, 7).Text).Trim).Trim
@@ -685,17 +685,17 @@ Public Class XlsEstimateImporter
                         Case "計", "", "単位当たり", "単位当り"
                             bValid = False
                         Case Else
-                            SaveDBLineData(eReport, lKijyun, lCol, lRow, sLineData)
+                            SaveDBLineData(eReport, lKijyun, lLineNo, lPageNo, sLineData)
                     End Select
                 End If
-                lCol = lCol + 1
+                lLineNo = lLineNo + 1
 
-                ' lRow advances at each page end as well as at the next page start, so it grows by
+                ' lPageNo advances at each page end as well as at the next page start, so it grows by
                 ' 2 per page.
                 lCelly = lCelly + 4
                 lCelly2 = lCelly2 + 1
                 If lCelly2 >= 10 Then
-                    lRow += 1
+                    lPageNo += 1
                     lCelly = lCelly + 9
                     lCelly2 = 1
                 End If
