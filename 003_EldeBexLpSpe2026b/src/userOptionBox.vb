@@ -64,8 +64,7 @@ Friend Class userOptionBox
 
         mnItemCount = mnItemCount + 1
 
-        optTemp = New System.Windows.Forms.RadioButton
-        opt(mnItemCount - 1) = optTemp
+        opt(mnItemCount - 1) = New System.Windows.Forms.RadioButton
         ' The name suffix is 1-based, so the button at index 0 is named opt_1.
         opt(mnItemCount - 1).Name = "opt_" + mnItemCount.ToString
 
@@ -140,7 +139,7 @@ Friend Class userOptionBox
     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
     Public ReadOnly Property ItemText(ByVal nListIndex As Integer) As String
         Get
-            Return opt(nListIndex).Text.ToString()
+            Return opt(nListIndex).Text
         End Get
     End Property
 
@@ -180,8 +179,7 @@ Friend Class userOptionBox
     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
     '  optClick イベント
     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
-    Private opt(99) As System.Windows.Forms.RadioButton
-    Private WithEvents optTemp As System.Windows.Forms.RadioButton
+    Private opt(mnMAXITEMS) As System.Windows.Forms.RadioButton
 
     ''' <summary>
     ''' Every button is compared by reference against the used slots, so the chosen index always
