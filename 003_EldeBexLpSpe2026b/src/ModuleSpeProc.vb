@@ -5,7 +5,7 @@ Module ModuleSpeProc ' ユーティリティ関数等をまとめたもの
     ''' </summary>
     ''' <param name="Source">設定するcontrol</param>
     ''' <param name="lLimitTextBytes">最大バイト数</param>
-    Public Sub SetControlnputMaxLength(ByVal Source As System.Windows.Forms.Control, ByVal lLimitTextBytes As Integer)
+    Public Sub SetControlInputMaxLength(ByVal Source As System.Windows.Forms.Control, ByVal lLimitTextBytes As Integer)
 
         ' Controls of any other type are left unchanged.
         If TypeOf Source Is System.Windows.Forms.TextBox Then
@@ -608,10 +608,10 @@ ErrorHandler:
                 ' Price1..Price12 in that order the count is 12. This depends on the
                 ' highest-numbered column coming last.
                 For i As Integer = dt.Columns.Count - 1 To 0 Step -1
-                    Dim cname As String = dt.Columns.Item(i).ColumnName
-                    If UCase(Microsoft.VisualBasic.Left(cname, 5)) = "PRICE" Then
+                    Dim sColName As String = dt.Columns.Item(i).ColumnName
+                    If UCase(Microsoft.VisualBasic.Left(sColName, 5)) = "PRICE" Then
 
-                        nRtnVal = ThatsNullInt(Microsoft.VisualBasic.Right(cname, Len(cname) - 5))
+                        nRtnVal = ThatsNullInt(Microsoft.VisualBasic.Right(sColName, Len(sColName) - 5))
                         Exit For
                     End If
                 Next
@@ -911,11 +911,11 @@ ErrorHandler:
             End If
 
         Else
-            Dim sName_DB As String = gclsDbSet.ExecuteScalarString("SELECT StrValue FROM Setting WHERE [Type]=" & eSettingType & " AND [Name]='" & Replace(sName, "'", "''") & "'")
+            Dim sDbValue As String = gclsDbSet.ExecuteScalarString("SELECT StrValue FROM Setting WHERE [Type]=" & eSettingType & " AND [Name]='" & Replace(sName, "'", "''") & "'")
             ' An empty or NULL StrValue in the database is treated as not set, and sInitValue
             ' is kept.
-            If ThatsNull(sName_DB) <> "" Then
-                sValue = sName_DB
+            If sDbValue <> "" Then
+                sValue = sDbValue
             End If
         End If
 
@@ -929,23 +929,23 @@ ErrorHandler:
     Friend Function GetDBSettingNumValue(ByVal eSettingType As ModuleSpe.genumSettingType, ByVal sName As String, Optional ByRef bWorkFile As Boolean = True, Optional ByVal cInitValue As Decimal = 0) As Decimal
 
         On Error Resume Next
-        Dim cValue As String = ThatsNull(cInitValue)
+        Dim sValue As String = ThatsNull(cInitValue)
 
         If bWorkFile Then
             Dim rs As DataRow() = gdtWorkSetting.Select("[Type]=" & eSettingType & " AND [Name]='" & Replace(sName, "'", "''") & "'")
             If Not rs Is Nothing AndAlso rs.Length > 0 Then
                 ' A matching row with a DBNull NumValue gives "" here, and ThatsNullNum turns
                 ' that into 0, not cInitValue. Non-numeric text also ends up as 0.
-                cValue = ThatsNull(rs(0).Item("NumValue"))
+                sValue = ThatsNull(rs(0).Item("NumValue"))
             End If
 
         Else
-            Dim sName_DB As String = gclsDbSet.ExecuteScalarString("SELECT NumValue FROM Setting WHERE [Type]=" & eSettingType & " AND [Name]='" & Replace(sName, "'", "''") & "'")
-            If sName_DB <> "" Then
-                cValue = ThatsNull(sName_DB)
+            Dim sDbValue As String = gclsDbSet.ExecuteScalarString("SELECT NumValue FROM Setting WHERE [Type]=" & eSettingType & " AND [Name]='" & Replace(sName, "'", "''") & "'")
+            If sDbValue <> "" Then
+                sValue = sDbValue
             End If
         End If
-        Return ThatsNullNum(cValue)
+        Return ThatsNullNum(sValue)
 
     End Function
 
@@ -1221,15 +1221,15 @@ ErrorHandler:
 
         rtnStr = ""
         If IsNumeric(sValue) Then
-            Dim dbl As Integer
+            Dim nValue As Integer
             ' CInt rounds half to even and only fits the Integer range. Text beyond that range
             ' raises an error, which becomes the "数値を入力してください。" message below. The limit
             ' checks use the rounded value, so "100000000.4" passes as 100000000.
-            dbl = CInt(sValue)
-            If dbl > 100000000 Then
+            nValue = CInt(sValue)
+            If nValue > 100000000 Then
                 rtnStr = "金額が大きすぎます。"
             End If
-            If dbl < 0 Then
+            If nValue < 0 Then
                 rtnStr = "０以上の値を入力してください。"
             End If
 
@@ -1240,9 +1240,9 @@ ErrorHandler:
             If Len(rtnStr) = 0 Then
                 ' Counts the characters after the first ".". In "12.345" the "." is at
                 ' position 3 of 6, leaving 3 decimals, so it is rejected; "12.34" passes.
-                dbl = InStr(sValue, ".")
-                If dbl Then
-                    If Len(sValue) - dbl > 2 Then
+                nValue = InStr(sValue, ".")
+                If nValue Then
+                    If Len(sValue) - nValue > 2 Then
                         rtnStr = "小数点以下は２桁までで入力してください。"
                     End If
                 End If
