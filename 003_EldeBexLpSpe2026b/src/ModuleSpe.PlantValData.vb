@@ -148,16 +148,16 @@ Partial Module ModuleSpe
             If aTable IsNot Nothing AndAlso aTable.Rows.Count > 0 Then
                 For nCnt = 0 To aTable.Rows.Count - 1
                     '配植データ用
-                    Dim svalcol As Decimal = ModuleProc.ThatsNullNum(aTable.Rows(nCnt)("Col"), 0)
+                    Dim cCol As Decimal = ModuleProc.ThatsNullNum(aTable.Rows(nCnt)("Col"), 0)
                     ' Col 0 to 49 build the base list in order, Col 50 to 98 edit that list when
                     ' conditions match, and other Col values are ignored.
-                    If svalcol >= 0 AndAlso svalcol <= 49 Then
+                    If cCol >= 0 AndAlso cCol <= 49 Then
                         If Len(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Code"))) > 0 Then
                             Select Case ModuleProc.ThatsNull(aTable.Rows(nCnt)("Code"))
                                 ' A misc-cost row changes one Zappi percentage slot instead of
                                 ' adding a line.
                                 Case "5"    '雑費
-                                    Dim n5 As Integer = 1
+                                    Dim nSlot As Integer = 1
                                     Dim nArch As Integer = ModuleProc.ThatsNullInt(ModuleSpeProc.ChooseData(ModuleProc.ThatsNull(aTable.Rows(nCnt)("Number")), 3), 0)
                                     SearchWork = ""
                                     sSearch1 = ""
@@ -172,7 +172,7 @@ Partial Module ModuleSpe
                                     aPaternFlag(nArch) = True
                                     For nCnt2 = 1 To Len(aVal.Zappi)
                                         If Mid(aVal.Zappi, nCnt2, 1) = "," Then
-                                            If n5 = nArch Then
+                                            If nSlot = nArch Then
                                                 If Val(SearchWork) <> 0 Then
                                                     ' The stored percentage and the row's percentage
                                                     ' compound instead of adding: (stored + 100) × (row
@@ -186,7 +186,7 @@ Partial Module ModuleSpe
                                             Else
                                                 sSearch1 = sSearch1 & SearchWork & ","
                                             End If
-                                            n5 = n5 + 1
+                                            nSlot = nSlot + 1
                                             SearchWork = ""
                                         Else
                                             SearchWork = SearchWork & Mid(aVal.Zappi, nCnt2, 1)
@@ -272,7 +272,7 @@ Partial Module ModuleSpe
                             End Select
                             nMakeFlag = nMakeFlag + 1
                         End If
-                    ElseIf svalcol >= 50 AndAlso svalcol <= 98 Then          '構造物
+                    ElseIf cCol >= 50 AndAlso cCol <= 98 Then          '構造物
                         ' nWorkFlag counts every structure row from 1, applied or not. A row's bit
                         ' therefore depends on how many structure rows come before it in Col
                         ' order.

@@ -124,7 +124,7 @@ ErrorHandle:
     Private Sub CheckValWorkQuant(ByRef ValWork As ValWorkType)
         '　機能　：　処理された内訳書によるランドと単価更歩ー・を四捨五入する処理
         Dim Kais As Integer
-        Dim Str7 As String
+        Dim sCode As String
         Dim iLen As Integer
 
         'ランド１連で二重三重の加減はしないこと
@@ -132,12 +132,12 @@ ErrorHandle:
         Kais = 0
         Do
             '# 2018/01/17 Change 計１＝1  計２＝2未満
-            Str7 = ValWork.Code(Kais)
+            sCode = ValWork.Code(Kais)
             ' Stops at the first row whose code equals gtCriCodeRange.計1. Otherwise rows 0 to 40
             ' are scanned, so the ValWork arrays must reach index 40.
-            If Str7 = gtCriCodeRange.計1 Then Exit Do
+            If sCode = gtCriCodeRange.計1 Then Exit Do
 
-            iLen = Len(Str7)
+            iLen = Len(sCode)
             ' Codes shorter than 9 characters count as blank rows and are left unrounded.
             If iLen < 9 Then
                 'ブランク行のとき
@@ -145,17 +145,17 @@ ErrorHandle:
                 ' The range test below compares strings, not numbers, so codes are brought to a
                 ' fixed width first. A 9-character code gains one trailing zero, and a longer code
                 ' keeps only its first 10 characters.
-                Str7 = Left(Str7 & "00000", gnCodeKeta積算資料)
-                'Str7が文字列の場合、NULL値でエラーとならない値を指定
-                If Str7 >= "8100000000" AndAlso Str7 < "8200000000" Then
+                sCode = Left(sCode & "00000", gnCodeKeta積算資料)
+                'sCodeが文字列の場合、NULL値でエラーとならない値を指定
+                If sCode >= "8100000000" AndAlso sCode < "8200000000" Then
                     ValWork.Quantity(Kais) = RoundCur2(ValWork.Quantity(Kais), 2)
                 End If
             Else                  '建設物価のとき
                 ' Codes of 15 or more characters keep only their first 15, for the same string
                 ' comparison.
-                Str7 = Left(Str7 & "000000", 15) '2016.12.21 000000を追加
-                'Str7が文字列の場合、NULL値でエラーとならない値を指定
-                If Str7 >= "150000000000000" AndAlso Str7 < "160000000000000" Then
+                sCode = Left(sCode & "000000", 15) '2016.12.21 000000を追加
+                'sCodeが文字列の場合、NULL値でエラーとならない値を指定
+                If sCode >= "150000000000000" AndAlso sCode < "160000000000000" Then
                     ValWork.Quantity(Kais) = RoundCur2(ValWork.Quantity(Kais), 2)
                 End If
             End If

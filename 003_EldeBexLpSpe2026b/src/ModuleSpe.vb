@@ -440,15 +440,15 @@ Partial Module ModuleSpe
                     bAppend = True
                 End If
             End If
-            Dim rdr As New StreamWriter(sInfFile, bAppend, Encoding.GetEncoding("shift_jis"))
-            rdr.Write(wMsg)
-            rdr.Close()
+            Dim oFile As New StreamWriter(sInfFile, bAppend, Encoding.GetEncoding("shift_jis"))
+            oFile.Write(wMsg)
+            oFile.Close()
 
-            Dim dd As Integer
+            Dim nLoop As Integer
             ' All open special forms are hidden after the report. Err is then cleared so the same
             ' error is not reported twice.
-            For dd = 1 To gnSpeCount
-                frmSpecials(dd).Hide()
+            For nLoop = 1 To gnSpeCount
+                frmSpecials(nLoop).Hide()
             Next
 
             If Err.Number <> 0 Then
