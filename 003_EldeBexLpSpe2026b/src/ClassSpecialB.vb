@@ -117,7 +117,7 @@ Public Class ClassSpecialB
                 Dim cPrice1, cPrice2 As Decimal
                 ' The table where the code lives, by GetCriPrice's rule: 15 characters are the other
                 ' book's (_KB); wood codes are in Woody, except under 土木.
-                Dim bSekisan As Boolean = sCode.Length <> 15
+                Dim bSekisan As Boolean = sCode.Length <> gnCodeKeta建設物価
                 Dim sCriTable As String = If(GetUseCriKindIndex(sCode) <> genumUseCriKindIndex.eWood OrElse gtOyaInfo.ParentApp = ParentAppKind.eOyaDoboku, "Cri", "Woody") & If(bSekisan, "", "_KB")
                 Using dtCri As DataTable = GetCriCacheData(sCriTable, sCode)
                     If dtCri IsNot Nothing AndAlso dtCri.Rows.Count > 0 Then

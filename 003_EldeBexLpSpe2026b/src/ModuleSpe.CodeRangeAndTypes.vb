@@ -311,7 +311,7 @@ Partial Module ModuleSpe
 				Dim sOtherCode As String = GetCriKijyunOtherCode(sCode)
 				' A 15-character code is the KB code, and its counterpart is the Cri code. Any
 				' other length is the reverse.
-				If sCode.Length <> 15 Then
+				If sCode.Length <> gnCodeKeta建設物価 Then
 					sCriCode = sCode
 					sKbCode = sOtherCode
 				Else

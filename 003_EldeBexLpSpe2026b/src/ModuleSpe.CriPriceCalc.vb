@@ -335,7 +335,7 @@ Partial Module ModuleSpe
         Dim sRetColumn As String
         ' A code of exactly 15 characters is taken as a 物価資料 code; any other length is taken as a
         ' 積算資料 code.
-        If sCode.Length <> 15 Then
+        If sCode.Length <> gnCodeKeta建設物価 Then
             sFindColumn = "CodeS"
             sRetColumn = "CodeK"
         Else
@@ -508,7 +508,7 @@ Partial Module ModuleSpe
 
         Else
             ' Remaining codes are split by length; 15 characters means 物価資料 material.
-            If sCode.Length = 15 Then
+            If sCode.Length = gnCodeKeta建設物価 Then
                 GetTabCriKindIndex = genumTabCriKindIndex.eSizaiKensetu
             Else
                 GetTabCriKindIndex = genumTabCriKindIndex.eSizaiSekisan

@@ -141,7 +141,7 @@ ErrorHandle:
             ' Codes shorter than 9 characters count as blank rows and are left unrounded.
             If iLen < 9 Then
                 'ブランク行のとき
-            ElseIf iLen < 15 Then '積算資料のとき
+            ElseIf iLen < gnCodeKeta建設物価 Then '積算資料のとき
                 ' The range test below compares strings, not numbers, so codes are brought to a
                 ' fixed width first. A 9-character code gains one trailing zero, and a longer code
                 ' keeps only its first 10 characters.
@@ -153,7 +153,7 @@ ErrorHandle:
             Else                  '建設物価のとき
                 ' Codes of 15 or more characters keep only their first 15, for the same string
                 ' comparison.
-                sCode = Left(sCode & "000000", 15) '2016.12.21 000000を追加
+                sCode = Left(sCode & "000000", gnCodeKeta建設物価) '2016.12.21 000000を追加
                 'sCodeが文字列の場合、NULL値でエラーとならない値を指定
                 If sCode >= "150000000000000" AndAlso sCode < "160000000000000" Then
                     ValWork.Quantity(Kais) = RoundCur2(ValWork.Quantity(Kais), 2)
@@ -236,17 +236,17 @@ ErrorHandle:
             ' column 4 contains "⇒"), 12 user, 14 Ken. Any other length falls back to the hand
             ' colour, including 15 and empty.
             Select Case Len(gridCri.Item(nRow, 2))
-                Case 10
+                Case gnCodeKeta積算資料
                     nClr = ModuleSpe.glColorCri
-                Case 11
+                Case gnCodeKetaランド
                     If InStr(gridCri.Item(nRow, 4), "⇒") Then
                         nClr = ModuleSpe.glColorArrow
                     Else
                         nClr = ModuleSpe.glColorLand
                     End If
-                Case 12
+                Case gnCodeKeta保存単価
                     nClr = ModuleSpe.glColorUser
-                Case 14
+                Case gnCodeKeta県単価
                     nClr = ModuleSpe.glColorKen
                 Case Else
                     nClr = ModuleSpe.glColorHand
@@ -545,7 +545,7 @@ ErrorHandle:
             ' code is not 10, 11 or 15 characters long, the kind is not eSizai, eWood or
             ' StandardPrice, or IsKijyunTanka rejects the code.
             If Not gbCriExistKensetu _
-            OrElse (sCode.Length <> gnCodeKeta積算資料 And sCode.Length <> gnCodeKetaランド And sCode.Length <> 15) _
+            OrElse (sCode.Length <> gnCodeKeta積算資料 And sCode.Length <> gnCodeKetaランド And sCode.Length <> gnCodeKeta建設物価) _
             OrElse (eIndex <> genumUseCriKindIndex.eSizai And eIndex <> genumUseCriKindIndex.eWood And eIndex <> genumUseCriKindIndex.StandardPrice) _
             OrElse Not IsKijyunTanka(sCode) Then
                 sKind = ""
