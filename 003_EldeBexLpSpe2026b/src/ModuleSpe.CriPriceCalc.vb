@@ -29,8 +29,6 @@ Partial Module ModuleSpe
         Dim cTemp As Decimal
         cTemp = 0
 
-        With gUseCriNo
-
             If eCriKind = genumUseCriKindIndex.eEnd Then
                 GetCriPriceCalc = 0
                 Exit Function
@@ -157,7 +155,6 @@ Partial Module ModuleSpe
                     cTemp = cPriceK
                     sKind = "物価"
             End Select
-        End With
 
         If Err.Number Then Err.Clear()
 
@@ -258,8 +255,7 @@ Partial Module ModuleSpe
         ' With no 積算資料 cache, every call goes to the database for any table name, including the KB
         ' tables.
         If gdtWorkCriSTemp Is Nothing Then
-            cDt = CriDatabase.DataTable("SELECT * FROM " & sTable & " WHERE Code='" & Replace(sCode, "'", "''") & "'")
-            Return cDt
+            Return CriDatabase.DataTable("SELECT * FROM " & sTable & " WHERE Code='" & Replace(sCode, "'", "''") & "'")
         End If
 
         Dim bKensetuTable As Boolean
