@@ -367,7 +367,7 @@ ErrorHandle:
         On Error Resume Next
 
         Dim cYokuritsuPer As Decimal = 1
-        Dim blnReisze As Boolean = False
+        Dim blnResize As Boolean = False
 
         ResizeControlDpiAuto = False
 
@@ -388,14 +388,14 @@ ErrorHandle:
                 ResizeControlAuto2(frmTarget, cYokuritsuPer)
 
                 '解像度は１倍ではない
-                blnReisze = True
+                blnResize = True
             End With
         Else
             '解像度は１倍
-            blnReisze = False
+            blnResize = False
         End If
 
-        ResizeControlDpiAuto = blnReisze
+        ResizeControlDpiAuto = blnResize
 
         If Err.Number Then
             Err.Clear()
