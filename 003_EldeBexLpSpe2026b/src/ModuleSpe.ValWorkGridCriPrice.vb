@@ -124,7 +124,7 @@ ErrorHandle:
     Private Sub CheckValWorkQuant(ByRef ValWork As ValWorkType)
         '　機能　：　処理された内訳書によるランドと単価更歩ー・を四捨五入する処理
         Dim Kais As Integer
-        Dim Str7 As String
+        Dim sCode As String
         Dim iLen As Integer
 
         'ランド１連で二重三重の加減はしないこと
@@ -132,30 +132,30 @@ ErrorHandle:
         Kais = 0
         Do
             '# 2018/01/17 Change 計１＝1  計２＝2未満
-            Str7 = ValWork.Code(Kais)
+            sCode = ValWork.Code(Kais)
             ' Stops at the first row whose code equals gtCriCodeRange.計1. Otherwise rows 0 to 40
             ' are scanned, so the ValWork arrays must reach index 40.
-            If Str7 = gtCriCodeRange.計1 Then Exit Do
+            If sCode = gtCriCodeRange.計1 Then Exit Do
 
-            iLen = Len(Str7)
+            iLen = Len(sCode)
             ' Codes shorter than 9 characters count as blank rows and are left unrounded.
             If iLen < 9 Then
                 'ブランク行のとき
-            ElseIf iLen < 15 Then '積算資料のとき
+            ElseIf iLen < gnCodeKeta建設物価 Then '積算資料のとき
                 ' The range test below compares strings, not numbers, so codes are brought to a
                 ' fixed width first. A 9-character code gains one trailing zero, and a longer code
                 ' keeps only its first 10 characters.
-                Str7 = Left(Str7 & "00000", gnCodeKeta積算資料)
-                'Str7が文字列の場合、NULL値でエラーとならない値を指定
-                If Str7 >= "8100000000" AndAlso Str7 < "8200000000" Then
+                sCode = Left(sCode & "00000", gnCodeKeta積算資料)
+                'sCodeが文字列の場合、NULL値でエラーとならない値を指定
+                If sCode >= "8100000000" AndAlso sCode < "8200000000" Then
                     ValWork.Quantity(Kais) = RoundCur2(ValWork.Quantity(Kais), 2)
                 End If
             Else                  '建設物価のとき
                 ' Codes of 15 or more characters keep only their first 15, for the same string
                 ' comparison.
-                Str7 = Left(Str7 & "000000", 15) '2016.12.21 000000を追加
-                'Str7が文字列の場合、NULL値でエラーとならない値を指定
-                If Str7 >= "150000000000000" AndAlso Str7 < "160000000000000" Then
+                sCode = Left(sCode & "000000", gnCodeKeta建設物価) '2016.12.21 000000を追加
+                'sCodeが文字列の場合、NULL値でエラーとならない値を指定
+                If sCode >= "150000000000000" AndAlso sCode < "160000000000000" Then
                     ValWork.Quantity(Kais) = RoundCur2(ValWork.Quantity(Kais), 2)
                 End If
             End If
@@ -236,17 +236,17 @@ ErrorHandle:
             ' column 4 contains "⇒"), 12 user, 14 Ken. Any other length falls back to the hand
             ' colour, including 15 and empty.
             Select Case Len(gridCri.Item(nRow, 2))
-                Case 10
+                Case gnCodeKeta積算資料
                     nClr = ModuleSpe.glColorCri
-                Case 11
+                Case gnCodeKetaランド
                     If InStr(gridCri.Item(nRow, 4), "⇒") Then
                         nClr = ModuleSpe.glColorArrow
                     Else
                         nClr = ModuleSpe.glColorLand
                     End If
-                Case 12
+                Case gnCodeKeta保存単価
                     nClr = ModuleSpe.glColorUser
-                Case 14
+                Case gnCodeKeta県単価
                     nClr = ModuleSpe.glColorKen
                 Case Else
                     nClr = ModuleSpe.glColorHand
@@ -367,7 +367,7 @@ ErrorHandle:
         On Error Resume Next
 
         Dim cYokuritsuPer As Decimal = 1
-        Dim blnReisze As Boolean = False
+        Dim blnResize As Boolean = False
 
         ResizeControlDpiAuto = False
 
@@ -388,14 +388,14 @@ ErrorHandle:
                 ResizeControlAuto2(frmTarget, cYokuritsuPer)
 
                 '解像度は１倍ではない
-                blnReisze = True
+                blnResize = True
             End With
         Else
             '解像度は１倍
-            blnReisze = False
+            blnResize = False
         End If
 
-        ResizeControlDpiAuto = blnReisze
+        ResizeControlDpiAuto = blnResize
 
         If Err.Number Then
             Err.Clear()
@@ -545,7 +545,7 @@ ErrorHandle:
             ' code is not 10, 11 or 15 characters long, the kind is not eSizai, eWood or
             ' StandardPrice, or IsKijyunTanka rejects the code.
             If Not gbCriExistKensetu _
-            OrElse (sCode.Length <> gnCodeKeta積算資料 And sCode.Length <> gnCodeKetaランド And sCode.Length <> 15) _
+            OrElse (sCode.Length <> gnCodeKeta積算資料 And sCode.Length <> gnCodeKetaランド And sCode.Length <> gnCodeKeta建設物価) _
             OrElse (eIndex <> genumUseCriKindIndex.eSizai And eIndex <> genumUseCriKindIndex.eWood And eIndex <> genumUseCriKindIndex.StandardPrice) _
             OrElse Not IsKijyunTanka(sCode) Then
                 sKind = ""
