@@ -136,7 +136,7 @@ Partial Friend Class ClassPdfDef
                             lLineNo0ofEigyouTani = lLineNo0ofEigyouTani - 1
                         Else
                             daRows(lCou1).Item("Temp3") = ""
-                            If ThatsNullInt(daRows(lCou1).Item("UserCodeType"), 0) = 6 _
+                            If ThatsNullInt(daRows(lCou1).Item("UserCodeType"), 0) = EnumReport.erepDaika1 _
                                         AndAlso nUserCodeMaxOfDaika6 < ThatsNullInt(daRows(lCou1).Item("UserCode"), 0) Then
                                 nUserCodeMaxOfDaika6 = CInt(daRows(lCou1).Item("UserCode"))
                             End If
@@ -149,7 +149,7 @@ Partial Friend Class ClassPdfDef
                     ' Select returns current rows only, so the rows deleted above drop out of this
                     ' new array.
                     daRows = gdtHead.Select("ReportId=" & eTargetReport, "ReportNo,LineNo")
-                    Const nREPORT_ID_DAIKA6_UTIWAKE As Integer = 6
+                    Const nREPORT_ID_DAIKA6_UTIWAKE As Integer = EnumReport.erepDaika1
                     Dim lPageNoOfDaika6 As Integer
                     Dim lReportNoOfDaika6 As Integer
                     Dim lLineNoOfDaika6 As Integer
@@ -256,7 +256,7 @@ Partial Friend Class ClassPdfDef
                     For i = 0 To gdtHead.Rows.Count - 1
                         If ThatsNullInt(gdtHead.Rows(i).Item("ReportId"), 0) <> eTargetReport _
                             AndAlso ThatsNullInt(gdtHead.Rows(i).Item("LineNo"), 0) > 0 _
-                            AndAlso ThatsNullInt(gdtHead.Rows(i).Item("UserCodeType"), 0) = 7 _
+                            AndAlso ThatsNullInt(gdtHead.Rows(i).Item("UserCodeType"), 0) = EnumReport.erepDaika2 _
                             AndAlso ThatsNullInt(gdtHead.Rows(i).Item("UserCode"), 0) = nUserCodeOfItem Then
                             gdtHead.Rows(i).Item("UserCodeType") = eTargetReport
                         End If

@@ -345,7 +345,7 @@ Partial Friend Class ClassPdfDef
 			' 今は代価がどのくらいあるかを取得
 			Dim rowsDqitaka() As DataRow
 			Dim nDaikaMax As Integer
-			rowsDqitaka = gdtHead.Select("(ReportId=" & 6 & " OR ReportId=" & 7 & ") AND LineNo=0", "ReportNo")
+			rowsDqitaka = gdtHead.Select("(ReportId=" & EnumReport.erepDaika1 & " OR ReportId=" & EnumReport.erepDaika2 & ") AND LineNo=0", "ReportNo")
 
 			If rowsDqitaka Is Nothing OrElse rowsDqitaka.Length = 0 Then
 
@@ -547,7 +547,7 @@ Partial Friend Class ClassPdfDef
 			' 今は代価がどのくらいあるかを取得
 			Dim rowsDqitaka() As DataRow
 			Dim nDaikaMax As Integer
-			rowsDqitaka = gdtHead.Select("(ReportId=" & 6 & " OR ReportId=" & 7 & ") AND LineNo=0", "ReportNo")
+			rowsDqitaka = gdtHead.Select("(ReportId=" & EnumReport.erepDaika1 & " OR ReportId=" & EnumReport.erepDaika2 & ") AND LineNo=0", "ReportNo")
 
 			If rowsDqitaka Is Nothing OrElse rowsDqitaka.Length = 0 Then
 

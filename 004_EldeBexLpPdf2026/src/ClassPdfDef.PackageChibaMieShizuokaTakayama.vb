@@ -390,7 +390,7 @@ Partial Class ClassPdfDef
                                     ' Inside the inner With, .Item means gdtHead.Rows(j), so the
                                     ' head row has to be named as aHDRs(i).
                                     If ThatsNullInt(.Item("LineNo"), 0) > 0 AndAlso ThatsNullInt(.Item("UserCode"), 0) = ThatsNullInt(aHDRs(i).Item("UserCode"), 0) Then
-                                        .Item("UserCodeType") = 7
+                                        .Item("UserCodeType") = EnumReport.erepDaika2
                                     End If
                                 End If
                             End With

@@ -210,7 +210,7 @@ Partial Friend Class ClassPdfDef
 		
 		' Both selects span every ReportId and match on UserCode alone; an empty UserCode counts
 		' as 0, and a later heading with the same code overwrites an earlier one.
-		tblHeadManage = ModuleDataBase.gdtHead.Select("ReportNo>0 AND LineNo=0 AND UserCodeType>4")
+		tblHeadManage = ModuleDataBase.gdtHead.Select("ReportNo>0 AND LineNo=0 AND UserCodeType>" & EnumReport.erepUtiwake)
 		tblHead = ModuleDataBase.gdtHead.Select("ReportNo>0 AND LineNo>0")
 		For iCnt = 0 To UBound(tblHeadManage)
 			'大項目を特定
@@ -295,11 +295,11 @@ Partial Friend Class ClassPdfDef
 					
 					'2010/01/06 コメント行なので処理止め
 					'** 優先行を削除 **
-					tblHead2 = ModuleDataBase.gdtHead.Select("ReportId=5 AND ReportNo > 0 AND LineNo=0 AND UserCode=" & iUc.ToString)
+					tblHead2 = ModuleDataBase.gdtHead.Select("ReportId=" & EnumReport.erepMeisai & " AND ReportNo > 0 AND LineNo=0 AND UserCode=" & iUc.ToString)
 					If Not tblHead2 Is Nothing AndAlso UBound(tblHead2) >= 0 Then
 						iNo2 = ThatsNullInt(tblHead2(0).Item("ReportNo"), 0)
 						'優先分類があるか
-						tblHead2 = ModuleDataBase.gdtHead.Select("ReportId=5 AND ReportNo=" & iNo2.ToString)
+						tblHead2 = ModuleDataBase.gdtHead.Select("ReportId=" & EnumReport.erepMeisai & " AND ReportNo=" & iNo2.ToString)
 						'--優先行を削除--
 						For iCnt2 = UBound(tblHead2) To 0 Step -1
 							' Deleted rows are left out of later Select calls, which return
@@ -308,7 +308,7 @@ Partial Friend Class ClassPdfDef
 						Next 
 					Else
 						'優先行を作成
-						tblHead2 = ModuleDataBase.gdtHead.Select("ReportId=5 AND LineNo=0", "ReportNo DESC")
+						tblHead2 = ModuleDataBase.gdtHead.Select("ReportId=" & EnumReport.erepMeisai & " AND LineNo=0", "ReportNo DESC")
                         If Not tblHead2 Is Nothing Then
                             If UBound(tblHead2) >= 0 Then
                                 ' Next free number after the highest ReportNo; headings 1, 2, 4

@@ -14,7 +14,7 @@ Partial Friend Class ClassPdfDef
 
         '経費（率計算）の行は内訳の項目でないので削除する（帳票4）
         Dim arrKeihi() As String = {"純工事費", "共通仮設費計", "間接工事費", "現場管理費", "工事原価", "一般管理費等", "工事価格", "消費税相当額", "工事費計"}
-        Dim MyRows() As DataRow = gdtHead.Select("ReportId=4 AND ReportNo>0 AND LineNo>0", "ReportNo,LineNo")
+        Dim MyRows() As DataRow = gdtHead.Select("ReportId=" & EnumReport.erepUtiwake & " AND ReportNo>0 AND LineNo>0", "ReportNo,LineNo")
         For I As Integer = 0 To MyRows.Length - 1
             ' The first text of Level0 to Level3 and hName is the row's label; spaces are ignored.
             Dim sLabel As String = ""
@@ -35,7 +35,7 @@ Partial Friend Class ClassPdfDef
 
         '改ページを区切り行にする（帳票5→帳票8）
 
-        Dim MyRows() As DataRow = gdtHead.Select("ReportId=4 ", "ReportNo,LineNo")
+        Dim MyRows() As DataRow = gdtHead.Select("ReportId=" & EnumReport.erepUtiwake, "ReportNo,LineNo")
         If MyRows IsNot Nothing AndAlso MyRows.Length >= 2 Then
             Dim bakPageNo As Integer = ThatsNullInt(MyRows(0).Item("PageNo"), 0)
             For I As Integer = 1 To MyRows.Length - 1
@@ -58,7 +58,7 @@ Partial Friend Class ClassPdfDef
         On Error Resume Next
 
         '納水で行の先頭にレベル名称があればhNameにコピーする（２行空を無視でチェックする）
-        Dim MyRows() As DataRow = gdtHead.Select("ReportId=4 ", "ReportNo,LineNo")
+        Dim MyRows() As DataRow = gdtHead.Select("ReportId=" & EnumReport.erepUtiwake, "ReportNo,LineNo")
         For I As Integer = 0 To MyRows.Length - 1
 
             '名称がある場合だけチェック
@@ -97,7 +97,7 @@ Partial Friend Class ClassPdfDef
         '項目名の２行目に規格行を表示されている
         '純工に表示されているものはデータのNameとStandにする（帳票2,3）
 
-        Dim MyRows() As DataRow = gdtHead.Select("ReportId=4 AND LineNo > 0", "ReportNo,LineNo")
+        Dim MyRows() As DataRow = gdtHead.Select("ReportId=" & EnumReport.erepUtiwake & " AND LineNo > 0", "ReportNo,LineNo")
 
         If MyRows IsNot Nothing AndAlso MyRows.Length > 0 Then
             Dim Inf1 As String
@@ -199,7 +199,7 @@ Partial Friend Class ClassPdfDef
 
         '規格なし項目の単位が連結されているかチェック(帳票2,3)
         'hNameは空でない項目を対象とする
-        MyRows = gdtHead.Select("ReportId=4 AND LEN(hName)>0")
+        MyRows = gdtHead.Select("ReportId=" & EnumReport.erepUtiwake & " AND LEN(hName)>0")
 
         If MyRows IsNot Nothing AndAlso MyRows.Length > 0 Then
 
@@ -282,7 +282,7 @@ Partial Friend Class ClassPdfDef
         ' Only report-4 rows with UserCode 0 and "[内訳]" in Temp1 are split. Each one takes the
         ' next ReportNo and UserCode above the Daika2 maxima, so a new breakdown group never
         ' reuses an existing number.
-        MyRows = gdtHead.Select("ReportId=4 AND UserCode=0", "ReportNo,LineNo")
+        MyRows = gdtHead.Select("ReportId=" & EnumReport.erepUtiwake & " AND UserCode=0", "ReportNo,LineNo")
         If MyRows IsNot Nothing AndAlso MyRows.Length > 0 Then
             For I As Integer = 0 To MyRows.Length - 1
                 If ThatsNull(MyRows(I).Item("Temp1")).Contains("[内訳]") Then
@@ -536,12 +536,12 @@ Partial Friend Class ClassPdfDef
         ' Temp3 holds the normalized spec of each LineNo-0 row of reports above 4 only while this
         ' method runs.
         For I As Integer = 0 To gdtHead.Rows.Count - 1
-            If ThatsNullInt(gdtHead.Rows(I).Item("ReportId"), 0) > 4 AndAlso ThatsNullInt(gdtHead.Rows(I).Item("LineNo"), 0) = 0 Then
+            If ThatsNullInt(gdtHead.Rows(I).Item("ReportId"), 0) > EnumReport.erepUtiwake AndAlso ThatsNullInt(gdtHead.Rows(I).Item("LineNo"), 0) = 0 Then
                 gdtHead.Rows(I).Item("Temp3") = ""
             End If
         Next I
 
-        sWhere = "ReportId>4 AND LineNo=0"
+        sWhere = "ReportId>" & EnumReport.erepUtiwake & " AND LineNo=0"
         MyRows1 = gdtHead.Select(sWhere)
         If MyRows1 IsNot Nothing AndAlso MyRows1.Length > 0 Then
 
@@ -559,7 +559,7 @@ Partial Friend Class ClassPdfDef
             Exit Sub
         End If
 
-        MyRows2 = gdtHead.Select("ReportId=4 AND LEN(hName)>0")
+        MyRows2 = gdtHead.Select("ReportId=" & EnumReport.erepUtiwake & " AND LEN(hName)>0")
         If MyRows2 IsNot Nothing AndAlso MyRows2.Length > 0 Then
 
             For j As Integer = 0 To MyRows2.Length - 1

@@ -363,7 +363,7 @@ Partial Friend Class ClassPdfDef
         ' Each LineNo 0 row, taken in UserCode order, gives its whole ReportId/ReportNo group the
         ' next report number from 1 upward under erepDaika3. For example, three headers get 1, 2
         ' and 3. A row renumbered once is not taken again by a later group that had that number.
-        dr = gdtHead.Select("(ReportId=" & mlMUSI_ON_THIS_FIRST & " OR ReportId=" & EnumReport.erepDaika3 & ") AND LineNo=0", "UserCode")
+        dr = gdtHead.Select("(ReportId=" & EnumReport.erepEnd & " OR ReportId=" & EnumReport.erepDaika3 & ") AND LineNo=0", "UserCode")
         If Not dr Is Nothing AndAlso dr.Length > 0 Then
             For ix = 0 To dr.Length - 1
                 lMaxReportNo = lMaxReportNo + 1

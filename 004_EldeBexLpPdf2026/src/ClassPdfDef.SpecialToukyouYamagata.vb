@@ -13,7 +13,7 @@ Partial Friend Class ClassPdfDef
                 Dim iSeq As Integer = 1
                 '種目に改番する
                 Dim HeadRowsD1 As DataRow() = ModuleDataBase.gdtHead.Select("ReportId=" & EnumReport.erepDaika1 & " AND ReportNo > 0", "ReportNo,LineNo")
-                Dim detailRowsD1 As DataRow() = ModuleDataBase.gdtHead.Select("ReportId=" & 4 & " AND ReportNo > 0 AND LineNo > 0", "ReportNo,LineNo")
+                Dim detailRowsD1 As DataRow() = ModuleDataBase.gdtHead.Select("ReportId=" & EnumReport.erepUtiwake & " AND ReportNo > 0 AND LineNo > 0", "ReportNo,LineNo")
 
                 If Not HeadRowsD1 Is Nothing AndAlso HeadRowsD1.Length > 0 Then
                     Dim hName As String = ""
