@@ -298,16 +298,16 @@ Partial Friend Class ClassPdfDef
                     If ThatsNullNum(rows(I)("Quantity1"), 0) <> ThatsNullNum(rows(I)("Temp1"), 0) Then
                         ' The heading is found by UserCode, UserCodeType and LineNo 0 alone,
                         ' across every ReportId in gdtHead. Only the first hit is used.
-                        Dim ss As DataRow() = ModuleDataBase.gdtHead.Select("UserCode=" & ThatsNullInt(rows(I)("UserCode"), 0).ToString & " AND UserCodeType=" & ThatsNullInt(rows(I)("UserCodeType"), 0).ToString & " AND LineNo= 0")
-                        If ss.Length > 0 Then
+                        Dim headRows As DataRow() = ModuleDataBase.gdtHead.Select("UserCode=" & ThatsNullInt(rows(I)("UserCode"), 0).ToString & " AND UserCodeType=" & ThatsNullInt(rows(I)("UserCodeType"), 0).ToString & " AND LineNo= 0")
+                        If headRows.Length > 0 Then
                             Dim tempStr As String = ThatsNull(rows(I)("Temp1"))
-                            Dim quant As String = ThatsNull(ss(0)("hStand"))
+                            Dim headStand As String = ThatsNull(headRows(0)("hStand"))
 
                             ' Temp1 holds text ending the heading's hStand, followed by the
                             ' quantity, and the scan finds where that text ends. Example: with
                             ' hStand "10m当り" and Temp1 "10m当り25.5", all five characters match,
                             ' hitCount is 5 and Quantity1 becomes 25.5.
-                            Dim index As Integer = quant.IndexOf(tempStr.Substring(0, 1))
+                            Dim index As Integer = headStand.IndexOf(tempStr.Substring(0, 1))
                             While index > -1
                                 Dim num As String = ""
                                 Dim hitCount As Integer = 1
@@ -317,13 +317,13 @@ Partial Friend Class ClassPdfDef
                                 For j As Integer = 1 To tempStr.Length - 1
                                     ' Temp1's first character was hStand's last, so the quantity
                                     ' starts right after it.
-                                    If subIndex >= quant.Length Then num = tempStr.Substring(hitCount) : badNum = False : Exit For
+                                    If subIndex >= headStand.Length Then num = tempStr.Substring(hitCount) : badNum = False : Exit For
                                     Dim tmpSub As String = tempStr.Substring(j, 1)
-                                    If tmpSub = quant.Substring(subIndex, 1) Then
+                                    If tmpSub = headStand.Substring(subIndex, 1) Then
                                         hitCount += 1
                                         subIndex += 1
                                         subCount = 0
-                                        If subIndex >= quant.Length AndAlso hitCount > 0 Then
+                                        If subIndex >= headStand.Length AndAlso hitCount > 0 Then
                                             ' hitCount characters of Temp1 matched through to the
                                             ' end of hStand, so the quantity starts right after
                                             ' them.
@@ -347,7 +347,7 @@ Partial Friend Class ClassPdfDef
                                     End If
                                 Next
                                 If badNum Then
-                                    index = quant.IndexOf(tempStr.Substring(0, 1), index + 1)
+                                    index = headStand.IndexOf(tempStr.Substring(0, 1), index + 1)
                                 Else
                                     rows(I)("Quantity1") = ThatsNullNum(num, 0)
                                     index = -1
@@ -404,8 +404,8 @@ Partial Friend Class ClassPdfDef
 
         Dim ReportNo As Integer = 0
         Dim LineNo As Integer
-        Dim UserCode As Integer
-        Dim Temp As Boolean
+        Dim HeadUserCodeType As Integer
+        Dim InBlock As Boolean
 
         Dim rows As DataRow() = ModuleDataBase.gdtHead.Select("ReportId=" & eTargetReport & " AND ReportNo > 0", "ReportNo,LineNo")
         If Not rows Is Nothing AndAlso rows.Length > 0 Then
@@ -413,7 +413,7 @@ Partial Friend Class ClassPdfDef
                 ' Headings are dropped. Their UserCodeType is kept and given to the first row of
                 ' each "単価表" block that follows.
                 If ThatsNullNum(rows(i)("LineNo"), 0) = 0 Then
-                    UserCode = ThatsNullInt(rows(i)("UserCodeType"), 0)
+                    HeadUserCodeType = ThatsNullInt(rows(i)("UserCodeType"), 0)
                     rows(i).Delete()
                 Else
                     '単価表の先頭行
@@ -422,16 +422,16 @@ Partial Friend Class ClassPdfDef
                         ' closing marker, because this test comes first.
                         ReportNo += 1
                         LineNo = 0
-                        Temp = True
+                        InBlock = True
                     ElseIf ThatsNull(rows(i)("hStand")).Trim = "＊＊合計＊＊" Then
                         ' The closing row itself is deleted, along with every row up to the next
-                        ' "単価表" row. Temp starts False, so rows before the first "単価表" are deleted
+                        ' "単価表" row. InBlock starts False, so rows before the first "単価表" are deleted
                         ' too.
-                        Temp = False
+                        InBlock = False
                     ElseIf ThatsNull(rows(i)("hStand")).Trim = "＊単位当り＊" Then
-                        Temp = False
+                        InBlock = False
                     End If
-                    If Temp Then
+                    If InBlock Then
                         ' The block's first row becomes the sheet heading at LineNo 0. It takes
                         ' name, stand, unit, quantity and code from Level1, Level2, Temp2, Temp1
                         ' and Level3, as laid out in the summary.
@@ -441,7 +441,7 @@ Partial Friend Class ClassPdfDef
                             rows(i)("hUnit") = ThatsNull(rows(i)("Temp2"))
                             rows(i)("Quantity1") = ThatsNullNum(rows(i)("Temp1"), 0)
                             rows(i)("UserCode") = ThatsNullNum(rows(i)("Level3"), 0)
-                            rows(i)("UserCodeType") = UserCode
+                            rows(i)("UserCodeType") = HeadUserCodeType
                             rows(i)("Outline1") = ""
                         End If
                         rows(i)("ReportNo") = ReportNo
@@ -503,22 +503,22 @@ Partial Friend Class ClassPdfDef
 
         Dim ReportNo As Integer = 0
         Dim LineNo As Integer
-        Dim UserCode As Integer
-        Dim Temp As Boolean
+        Dim HeadUserCodeType As Integer
+        Dim InBlock As Boolean
         Dim iPrevRowIdx As Integer
 
         Dim rows As DataRow() = ModuleDataBase.gdtHead.Select("ReportId=" & eTargetReport & " AND ReportNo > 0", "ReportNo,LineNo")
         If Not rows Is Nothing AndAlso rows.Length > 0 Then
             For i As Integer = 0 To rows.Length - 1
                 If ThatsNullNum(rows(i)("LineNo"), 0) = 0 Then
-                    UserCode = ThatsNullInt(rows(i)("UserCodeType"), 0)
+                    HeadUserCodeType = ThatsNullInt(rows(i)("UserCodeType"), 0)
                     rows(i).Delete()
                 Else
                     '単価表の先頭行
                     If ThatsNull(rows(i)("Level0")).Trim = "単価表" Then
                         ReportNo += 1
                         LineNo = 0
-                        Temp = True
+                        InBlock = True
                         iPrevRowIdx = i
                         Dim tempStr As String = ThatsNull(rows(i)("Outline1")).Replace("　", "").Replace(" ", "")
                         tempStr = tempStr.Replace("機械構成比：", "K:").Replace("労務構成比：", "R:").Replace("材料構成比：", "Z:").Replace("市場単価構成比：", "S:").Replace("%", ",")
@@ -527,18 +527,18 @@ Partial Friend Class ClassPdfDef
                         End If
                         rows(i)("Outline1") = tempStr
                     ElseIf ThatsNull(rows(i)("hName")).Trim = "積算単価" Then
-                        Temp = False
+                        InBlock = False
                     ElseIf ThatsNull(rows(i)("hStand")).Trim = "＊単位当り＊" Then
-                        Temp = False
+                        InBlock = False
                     End If
-                    If Temp Then
+                    If InBlock Then
                         If LineNo = 0 Then
                             rows(i)("hName") = ThatsNull(rows(i)("Level1"))
                             rows(i)("hStand") = ThatsNull(rows(i)("Level2"))
                             rows(i)("hUnit") = ThatsNull(rows(i)("Temp2"))
                             rows(i)("Quantity1") = ThatsNullNum(rows(i)("Temp1"), 0)
                             rows(i)("UserCode") = ThatsNullNum(rows(i)("Level3"), 0)
-                            rows(i)("UserCodeType") = UserCode
+                            rows(i)("UserCodeType") = HeadUserCodeType
                             rows(i)("IsPackage") = 1
                         End If
                         rows(i)("ReportNo") = ReportNo
