@@ -73,7 +73,7 @@ Partial Friend Class ClassPdfDef
     ''' <remarks></remarks>
     Private Sub SetMdbStreamHeadSpecialAomoriSuryoukeisan(ByVal eTargetReport As EnumReport)
 
-        Dim lMusi As Integer '任意コード
+        Dim lValNo As Integer '任意コード
         Dim lLevel As Integer 'レベル番号(1:レベル1,2:レベル2,...)
 
         Dim dr() As DataRow
@@ -136,7 +136,7 @@ Partial Friend Class ClassPdfDef
             Next
         End If
 
-        lMusi = 0
+        lValNo = 0
         Dim lCode As Integer = 1
         Dim lTimoto As Integer = -1
         dr = gdtHead.Select("ReportId=" & eTargetReport, "ReportNo,LineNo")
@@ -159,7 +159,7 @@ Partial Friend Class ClassPdfDef
                             dr(ix).Item("Temp1") = ""
                         End If
                         ' This row becomes the parent for the Temp1-only rows that follow it. The
-                        ' first such row turns it into report lMusi.
+                        ' first such row turns it into report lValNo.
                         lTimoto = ix
                         lCode = 1
                     ElseIf ThatsNull(dr(ix).Item("Temp1")) <> "" Then
@@ -172,18 +172,18 @@ Partial Friend Class ClassPdfDef
                                 ' moved-row updates further down, or those would be written to the
                                 ' parent instead.
                                 ix = lTimoto
-                                lMusi = lMusi + 1
+                                lValNo = lValNo + 1
                                 dr(ix).Item("hStand") = VB.Trim(ThatsNull(dr(ix).Item("hStand")) & " " & ThatsNull(dr(ix).Item("Temp1")))
-                                dr(ix).Item("UserCode") = lMusi
+                                dr(ix).Item("UserCode") = lValNo
                                 dr(ix).Item("UserCodeType") = EnumReport.erepDaika1
                                 dr(ix).Item("Temp1") = ""
 
                                 ' This new header row is not in the dr snapshot, so the loop never
-                                ' visits it. It opens erepDaika1 report lMusi at LineNo 0, and the
+                                ' visits it. It opens erepDaika1 report lValNo at LineNo 0, and the
                                 ' moved rows below take LineNo 1, 2, … under it.
                                 Dim dr2 As DataRow = gdtHead.NewRow
                                 dr2("ReportId") = EnumReport.erepDaika1
-                                dr2("ReportNo") = lMusi
+                                dr2("ReportNo") = lValNo
                                 dr2("LineNo") = 0
                                 dr2("PageNo") = 1
                                 dr2("Musi") = 0
@@ -204,7 +204,7 @@ Partial Friend Class ClassPdfDef
                                 dr2("Price2") = 0
                                 dr2("Total1") = 0
                                 dr2("Total2") = 0
-                                dr2("UserCode") = lMusi
+                                dr2("UserCode") = lValNo
                                 dr2("UserCodeType") = EnumReport.erepDaika1
                                 dr2("KanriCode") = ""
                                 gdtHead.Rows.Add(dr2)
@@ -214,10 +214,10 @@ Partial Friend Class ClassPdfDef
                             End If
 
                             ' Each Temp1-only row after a parent is moved out of eTargetReport
-                            ' into erepDaika1 report lMusi, and its Quantity2 becomes its
+                            ' into erepDaika1 report lValNo, and its Quantity2 becomes its
                             ' quantity.
                             dr(ix).Item("ReportId") = EnumReport.erepDaika1
-                            dr(ix).Item("ReportNo") = lMusi
+                            dr(ix).Item("ReportNo") = lValNo
                             dr(ix).Item("LineNo") = lCode
                             dr(ix).Item("PageNo") = 1
                             dr(ix).Item("hStand") = VB.Trim(ThatsNull(dr(ix).Item("hName")) & " " & ThatsNull(dr(ix).Item("hStand")))

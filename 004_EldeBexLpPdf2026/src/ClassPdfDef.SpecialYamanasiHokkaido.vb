@@ -106,8 +106,8 @@ Partial Friend Class ClassPdfDef
 		Dim lMaxLevel As Integer
 		Dim lCheckLevel As Integer
 		Dim lLevel As Integer
-		Dim lReportNo As Integer
 		Dim lPackageNo As Integer
+		Dim lReportNo As Integer
 		Dim lPageNo As Integer
 
 		Dim rows() As DataRow = ModuleDataBase.gdtHead.Select("ReportId=" & eTargetReport & " AND ReportNo>-1", "ReportNo,LineNo")
@@ -125,7 +125,7 @@ Partial Friend Class ClassPdfDef
 				End If
 			Next
 
-			lPackageNo = 0
+			lReportNo = 0
 			' New rows go on a page after every existing page.
 			lPageNo += 1
 			i = 0
@@ -149,8 +149,8 @@ Partial Friend Class ClassPdfDef
 					' This counter becomes the ReportNo of the erepDaika1 block built from this
 					' row. MakeVal moves i past every row it consumes, and the loop depends on
 					' that to progress.
-					lPackageNo += 1
-					SetMdbStreamHeadSpecialYamanasiNoumuMakeVal(rows, i, lPackageNo, lPageNo, lReportNo, ClassPdfDef.EnumReport.erepDaika1)
+					lReportNo += 1
+					SetMdbStreamHeadSpecialYamanasiNoumuMakeVal(rows, i, lReportNo, lPageNo, lPackageNo, ClassPdfDef.EnumReport.erepDaika1)
 				End If
 			End While
 		End If
