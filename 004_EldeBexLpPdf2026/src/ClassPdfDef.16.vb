@@ -343,16 +343,16 @@ Partial Friend Class ClassPdfDef
 		If rows Is Nothing = False AndAlso rows.Length > 0 Then
 			'　対象の行に代価用の頭が無い場合、あらたなる代価をつくる
 			' 今は代価がどのくらいあるかを取得
-			Dim rowsDqitaka() As DataRow
+			Dim rowsDaika() As DataRow
 			Dim nDaikaMax As Integer
-			rowsDqitaka = gdtHead.Select("(ReportId=" & EnumReport.erepDaika1 & " OR ReportId=" & EnumReport.erepDaika2 & ") AND LineNo=0", "ReportNo")
+			rowsDaika = gdtHead.Select("(ReportId=" & EnumReport.erepDaika1 & " OR ReportId=" & EnumReport.erepDaika2 & ") AND LineNo=0", "ReportNo")
 
-			If rowsDqitaka Is Nothing OrElse rowsDqitaka.Length = 0 Then
+			If rowsDaika Is Nothing OrElse rowsDaika.Length = 0 Then
 
 			Else
-				For i As Integer = 0 To rowsDqitaka.Length - 1
-					If nDaikaMax < ThatsNullInt(rowsDqitaka(i).Item("UserCode"), 0) Then
-						nDaikaMax = ThatsNullInt(rowsDqitaka(i).Item("UserCode"), 0)
+				For i As Integer = 0 To rowsDaika.Length - 1
+					If nDaikaMax < ThatsNullInt(rowsDaika(i).Item("UserCode"), 0) Then
+						nDaikaMax = ThatsNullInt(rowsDaika(i).Item("UserCode"), 0)
 					End If
 				Next
 			End If
@@ -452,13 +452,13 @@ Partial Friend Class ClassPdfDef
 
 								Dim nS0Cnt As Integer
 								Dim nS1Cnt As Integer
-								Dim nS2Cnt As Integer
+								Dim nS3Cnt As Integer
 								Dim bFlg As Boolean
 								Dim j As Integer
 
 								nS0Cnt = 0
 								nS1Cnt = 0
-								nS2Cnt = 0
+								nS3Cnt = 0
 
 								' Walks the TEMP2 lines in order. Each Level cursor moves forward
 								' only when its next line is found inside the current TEMP2 line,
@@ -491,14 +491,14 @@ Partial Friend Class ClassPdfDef
 
 									End If
 
-									If nS2Cnt < s3.Length AndAlso s4(j).IndexOf(s3(nS2Cnt)) > -1 Then
+									If nS3Cnt < s3.Length AndAlso s4(j).IndexOf(s3(nS3Cnt)) > -1 Then
 
 										If bFlg = True Then
 											strEdit &= " "
 										End If
 
-										strEdit &= s3(nS2Cnt)
-										nS2Cnt = nS2Cnt + 1
+										strEdit &= s3(nS3Cnt)
+										nS3Cnt = nS3Cnt + 1
 
 									End If
 
@@ -545,16 +545,16 @@ Partial Friend Class ClassPdfDef
 		If rows Is Nothing = False AndAlso rows.Length > 0 Then
 			'　対象の行に代価用の頭が無い場合、あらたなる代価をつくる
 			' 今は代価がどのくらいあるかを取得
-			Dim rowsDqitaka() As DataRow
+			Dim rowsDaika() As DataRow
 			Dim nDaikaMax As Integer
-			rowsDqitaka = gdtHead.Select("(ReportId=" & EnumReport.erepDaika1 & " OR ReportId=" & EnumReport.erepDaika2 & ") AND LineNo=0", "ReportNo")
+			rowsDaika = gdtHead.Select("(ReportId=" & EnumReport.erepDaika1 & " OR ReportId=" & EnumReport.erepDaika2 & ") AND LineNo=0", "ReportNo")
 
-			If rowsDqitaka Is Nothing OrElse rowsDqitaka.Length = 0 Then
+			If rowsDaika Is Nothing OrElse rowsDaika.Length = 0 Then
 
 			Else
-				For i As Integer = 0 To rowsDqitaka.Length - 1
-					If nDaikaMax < ThatsNullInt(rowsDqitaka(i).Item("UserCode"), 0) Then
-						nDaikaMax = ThatsNullInt(rowsDqitaka(i).Item("UserCode"), 0)
+				For i As Integer = 0 To rowsDaika.Length - 1
+					If nDaikaMax < ThatsNullInt(rowsDaika(i).Item("UserCode"), 0) Then
+						nDaikaMax = ThatsNullInt(rowsDaika(i).Item("UserCode"), 0)
 					End If
 				Next
 			End If

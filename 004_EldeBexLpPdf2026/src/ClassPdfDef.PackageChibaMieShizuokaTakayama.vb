@@ -183,19 +183,19 @@ Partial Class ClassPdfDef
         Dim i As Integer
         Dim nLineNo As Integer
         Dim nFirstLine As Integer
-        Dim nUncode As Integer
+        Dim nHeadUserCode As Integer
 
         ' Ordered by LineNo alone, not ReportNo. The new ReportNo values follow this order.
         aHDRs = gdtHead.Select("ReportId=" & eTargetReport & " AND ReportNo>0", "LineNo")
         If aHDRs Is Nothing = False AndAlso aHDRs.Length > 0 Then
             nFirstLine = -1
             nLineNo = 1
-            nUncode = -1
+            nHeadUserCode = -1
             For i = 0 To aHDRs.Length - 1
                 With aHDRs(i)
                     ' A row repeating the UserCode of the last head row has its hName blanked, so
                     ' it is merged into that head below instead of starting a new item.
-                    If nUncode = ThatsNullInt(.Item("UserCode"), 0) Then
+                    If nHeadUserCode = ThatsNullInt(.Item("UserCode"), 0) Then
                         .Item("hName") = ""
                     End If
                     If ThatsNull(.Item("hName")).StartsWith("--------") Then
@@ -209,7 +209,7 @@ Partial Class ClassPdfDef
                         .Item("IsPackage") = 1
                         nLineNo = nLineNo + 1
                         nFirstLine = i
-                        nUncode = ThatsNullInt(.Item("UserCode"), 0)
+                        nHeadUserCode = ThatsNullInt(.Item("UserCode"), 0)
                     Else
                         If nFirstLine > -1 Then
                             aHDRs(nFirstLine).Item("hStand") = ThatsNull(aHDRs(nFirstLine).Item("hStand")) & ThatsNull(.Item("hStand"))
@@ -513,7 +513,7 @@ Partial Class ClassPdfDef
         End If
         aHDRs = gdtHead.Select("ReportId=" & eTargetReport, "ReportNo,LineNo")
         If aHDRs Is Nothing = False AndAlso aHDRs.Length > 0 Then
-            Dim iii As Integer
+            Dim iLine As Integer
             nFirst = -1
             For i = 0 To aHDRs.Length - 1
                 If ThatsNullInt(aHDRs(i).Item("ReportNo"), 0) > 0 Then
@@ -532,8 +532,8 @@ Partial Class ClassPdfDef
                             ' A first Temp1 line starting with "条件名称" is a heading, so it and its
                             ' Temp3 partner are skipped.
                             If ATrim(aTemp1(0)).StartsWith("条件名称") Then iSt = 1
-                            For iii = iSt To aTemp1.Length - 1
-                                sAdd = sAdd & vbCrLf & ThatsNull(aTemp1(iii)) & "=" & ThatsNull(aTemp3(iii))
+                            For iLine = iSt To aTemp1.Length - 1
+                                sAdd = sAdd & vbCrLf & ThatsNull(aTemp1(iLine)) & "=" & ThatsNull(aTemp3(iLine))
                             Next
                             Dim sTarget As String
                             sTarget = ThatsNull(aHDRs(nFirst).Item("Temp2")) & sAdd

@@ -190,7 +190,7 @@ Partial Friend Class ClassPdfDef
         Dim drsHead As DataRow() = gdtHead.Select("ReportId=" & eTargetReport, "ReportNo,LineNo")
         If Not drsHead Is Nothing AndAlso drsHead.Length > 0 Then
             Dim nPackageRow As Integer = -1
-            Dim nTemp As String = ""
+            Dim sCondText As String = ""
             Dim bTanni As Boolean
             For i As Integer = 0 To drsHead.Length - 1
                 If ThatsNullInt(drsHead(i)("ReportNo"), 0) > 0 Then
@@ -203,7 +203,7 @@ Partial Friend Class ClassPdfDef
                                 drsHead(i).Delete()
                             ElseIf ThatsNull(drsHead(i)("hStand")).IndexOf("単位当り") > -1 Then
                                 bTanni = True
-                                nTemp = ""
+                                sCondText = ""
                                 drsHead(i).Delete()
                             ElseIf bTanni Then
                                 ' Line j of TEMP1 is followed by line j of TEMP2 when one exists.
@@ -212,12 +212,12 @@ Partial Friend Class ClassPdfDef
                                 Dim sHinban() As String = Split(ThatsNull(drsHead(i)("TEMP1")), vbCrLf)
                                 Dim sHinmei() As String = Split(ThatsNull(drsHead(i)("TEMP2")), vbCrLf)
                                 For j As Integer = 0 To sHinban.Length - 1
-                                    nTemp &= sHinban(j) & vbCrLf
+                                    sCondText &= sHinban(j) & vbCrLf
                                     If j <= sHinmei.Length - 1 Then
-                                        nTemp &= sHinmei(j) & vbCrLf
+                                        sCondText &= sHinmei(j) & vbCrLf
                                     End If
                                 Next
-                                drsHead(nPackageRow)("TEMP2") = nTemp
+                                drsHead(nPackageRow)("TEMP2") = sCondText
                                 drsHead(i).Delete()
                             End If
                         End If
@@ -351,7 +351,7 @@ Partial Friend Class ClassPdfDef
         Dim drsHead As DataRow() = gdtHead.Select("ReportId=" & eTargetReport, "ReportNo,LineNo")
         If Not drsHead Is Nothing AndAlso drsHead.Length > 0 Then
             Dim nPackageRow As Integer = -1
-            Dim nTemp As String = ""
+            Dim sCondText As String = ""
             Dim bTanni As Boolean
             For i As Integer = 0 To drsHead.Length - 1
                 If ThatsNullInt(drsHead(i)("ReportNo"), 0) > 0 Then
@@ -373,7 +373,7 @@ Partial Friend Class ClassPdfDef
                             If ThatsNull(drsHead(i)("TEMP2")).IndexOf("積算単価") > -1 Then
                                 '積算単価対象
                                 bTanni = True
-                                nTemp = ""
+                                sCondText = ""
                                 drsHead(i).Delete()
                             ElseIf bTanni Then
                                 '積算単価対象
@@ -383,10 +383,10 @@ Partial Friend Class ClassPdfDef
                                 ' A row with an empty TEMP1 adds nothing, even if it has a name or
                                 ' unit.
                                 If sHinban.Length > 0 Then
-                                    nTemp &= sHinban & vbCrLf
-                                    If sHinmei.Length > 0 Then nTemp &= sHinmei & vbCrLf
-                                    If sUnit.Length > 0 Then nTemp &= sUnit & vbCrLf
-                                    drsHead(nPackageRow)("TEMP2") = nTemp
+                                    sCondText &= sHinban & vbCrLf
+                                    If sHinmei.Length > 0 Then sCondText &= sHinmei & vbCrLf
+                                    If sUnit.Length > 0 Then sCondText &= sUnit & vbCrLf
+                                    drsHead(nPackageRow)("TEMP2") = sCondText
                                 End If
                                 drsHead(i).Delete()
                             Else

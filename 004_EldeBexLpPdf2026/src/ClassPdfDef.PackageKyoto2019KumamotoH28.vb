@@ -201,9 +201,9 @@ Partial Friend Class ClassPdfDef
                                     & StrConv(ThatsNull(llRow(i)("Outline1")), VbStrConv.Narrow) & ":" & ThatsNull(llRow(i)("Quantity1")) & ","
                                 Case ""
                                     Dim PrefixCollection As String() = Split(ThatsNull(llRow(i)("Level0")), vbCrLf)
-                                    Dim temp1 As String() = Split(ThatsNull(llRow(i)("Level1")), vbCrLf)
-                                    Dim temp2 As String() = Split(ThatsNull(llRow(i)("Level2")), vbCrLf)
-                                    Dim temp3 As String() = Split(ThatsNull(llRow(i)("Level3")), vbCrLf)
+                                    Dim level1Lines As String() = Split(ThatsNull(llRow(i)("Level1")), vbCrLf)
+                                    Dim level2Lines As String() = Split(ThatsNull(llRow(i)("Level2")), vbCrLf)
+                                    Dim level3Lines As String() = Split(ThatsNull(llRow(i)("Level3")), vbCrLf)
 
                                     If PrefixCollection.Length > 0 Then
                                         Dim existsFlg As Boolean = False
@@ -221,12 +221,12 @@ Partial Friend Class ClassPdfDef
                                                 ' Each Level0 line is paired with the Level1 line at
                                                 ' the same index; a missing Level1 line counts as
                                                 ' empty.
-                                                other_temp &= vbCrLf & PrefixCollection(ll) & " " & If(temp1.Length > ll, temp1(ll), "")
+                                                other_temp &= vbCrLf & PrefixCollection(ll) & " " & If(level1Lines.Length > ll, level1Lines(ll), "")
                                                 ' A Level2/Level3 pair is added only where Level2
                                                 ' has text at that index; a missing Level3 line
                                                 ' counts as empty.
-                                                If temp2.Length > ll AndAlso temp2(ll).Length > 0 Then
-                                                    other_temp &= vbCrLf & temp2(ll) & " " & If(temp3.Length > ll, temp3(ll), "")
+                                                If level2Lines.Length > ll AndAlso level2Lines(ll).Length > 0 Then
+                                                    other_temp &= vbCrLf & level2Lines(ll) & " " & If(level3Lines.Length > ll, level3Lines(ll), "")
                                                 End If
                                             Next
                                             llRow(lRowIndex)("TEMP2") = ThatsNull(llRow(lRowIndex)("TEMP2")) & other_temp

@@ -117,20 +117,20 @@ Partial Friend Class ClassPdfDef
                 If ThatsNullInt(drWkX(lngCnt)("ReportNo"), 0) > 0 Then
                     If ThatsNullInt(drWkX(lngCnt)("LineNo"), 0) = 0 Then
                         lTargetNo = lngCnt
-                        Dim sOutline1 As String = ThatsNull(drWkX(lngCnt)("Temp1"))
-                        If sOutline1.StartsWith("（1）") Then
+                        Dim sHeadNotes As String = ThatsNull(drWkX(lngCnt)("Temp1"))
+                        If sHeadNotes.StartsWith("（1）") Then
                             For lngLoop As Integer = 1 To 9
                                 ' Only markers （1）–（9） get a line break before them, so "（10）"
                                 ' stays on the previous line.
-                                sOutline1 = Replace(sOutline1, "（" & lngLoop.ToString & "）", vbCrLf & "（" & lngLoop.ToString & "）")
+                                sHeadNotes = Replace(sHeadNotes, "（" & lngLoop.ToString & "）", vbCrLf & "（" & lngLoop.ToString & "）")
                             Next
                             ' The first two characters are the break added before the leading （1）.
                             ' The trailing break lets a later block start on a new line.
-                            sOutline1 = sOutline1.Substring(2) & vbCrLf
+                            sHeadNotes = sHeadNotes.Substring(2) & vbCrLf
                             ' This collapses the double break left where the text already had one
                             ' before a marker.
-                            sOutline1 = Replace(sOutline1, vbCrLf & vbCrLf, vbCrLf)
-                            drWkX(lTargetNo)("Temp2") = sOutline1
+                            sHeadNotes = Replace(sHeadNotes, vbCrLf & vbCrLf, vbCrLf)
+                            drWkX(lTargetNo)("Temp2") = sHeadNotes
                             drWkX(lTargetNo)("Temp1") = ""
                         End If
                     Else
@@ -141,16 +141,16 @@ Partial Friend Class ClassPdfDef
                                 Case "K", "R", "Z", "S", "K1", "K2", "K3", "K4", "R1", "R2", "R3", "R4", "Z1", "Z2", "Z3", "Z4", "S1", "S2", "S3", "S4"
                                     drWkX(lTargetNo)("Outline1") = ThatsNull(drWkX(lTargetNo)("Outline1")) & StrConv(ThatsNull(drWkX(lngCnt)("Outline1")), VbStrConv.Narrow) & ":" & ThatsNull(drWkX(lngCnt)("Quantity1")) & ","
                                 Case Else
-                                    Dim sOutline2 As String = ThatsNull(drWkX(lngCnt)("Temp2"))
+                                    Dim sRowNotes As String = ThatsNull(drWkX(lngCnt)("Temp2"))
                                     ' Only note blocks starting at （1）, （4） or （7） are appended to
                                     ' the heading's Temp2.
-                                    If sOutline2.StartsWith("（1）") OrElse sOutline2.StartsWith("（4）") OrElse sOutline2.StartsWith("（7）") Then
+                                    If sRowNotes.StartsWith("（1）") OrElse sRowNotes.StartsWith("（4）") OrElse sRowNotes.StartsWith("（7）") Then
                                         For lngLoop As Integer = 1 To 9
-                                            sOutline2 = Replace(sOutline2, "（" & lngLoop.ToString & "）", vbCrLf & "（" & lngLoop.ToString & "）")
+                                            sRowNotes = Replace(sRowNotes, "（" & lngLoop.ToString & "）", vbCrLf & "（" & lngLoop.ToString & "）")
                                         Next
-                                        sOutline2 = sOutline2.Substring(2) & vbCrLf
-                                        sOutline2 = Replace(sOutline2, vbCrLf & vbCrLf, vbCrLf)
-                                        drWkX(lTargetNo)("Temp2") = ThatsNull(drWkX(lTargetNo)("Temp2")) & sOutline2
+                                        sRowNotes = sRowNotes.Substring(2) & vbCrLf
+                                        sRowNotes = Replace(sRowNotes, vbCrLf & vbCrLf, vbCrLf)
+                                        drWkX(lTargetNo)("Temp2") = ThatsNull(drWkX(lTargetNo)("Temp2")) & sRowNotes
                                     End If
                             End Select
                             drWkX(lngCnt)("TEMP2") = ""

@@ -15,10 +15,10 @@ Partial Friend Class ClassPdfDef
     Private Sub SetMdbStreamHeadSpecialPackageTotikairyo2022(ByVal eTargetReport As EnumReport)
         On Error Resume Next
         Dim i, lParent As Integer
-        Dim sTemp1, sTemp2 As String
+        Dim sConditions, sLevel0 As String
         Dim drPdfs() As DataRow
-        sTemp1 = ""
-        sTemp2 = ""
+        sConditions = ""
+        sLevel0 = ""
         Dim bFlag As Boolean = True
         ' Sorting by ReportNo then LineNo puts each LineNo 0 item row ahead of its own detail
         ' rows, which the lParent tracking below depends on.
@@ -78,27 +78,27 @@ Partial Friend Class ClassPdfDef
                                 End If
                             Next
                         End If
-                        ' The item's Level0 is kept in sTemp2 and cleared. The next "合計" row
+                        ' The item's Level0 is kept in sLevel0 and cleared. The next "合計" row
                         ' compares its unit against it.
                         If ThatsNull(drPdfs(j).Item("Level0")) <> "" Then
-                            sTemp2 = ThatsNull(drPdfs(j).Item("Level0"))
+                            sLevel0 = ThatsNull(drPdfs(j).Item("Level0"))
                             drPdfs(j).Item("Level0") = ""
                         Else
-                            sTemp2 = ""
+                            sLevel0 = ""
                         End If
 
                         lParent = j
                         ' Conditions are gathered per item, so the buffer restarts at each item
                         ' row.
-                        sTemp1 = ""
+                        sConditions = ""
                     ElseIf lParent > -1 Then
                         If ThatsNull(drPdfs(j).Item("hName")) Like "#)*" OrElse ThatsNull(drPdfs(j).Item("hName")) Like "##)*" Then
                             If bFlag Then
                                 ' In normal mode a row gives "hName = Temp1". When hStand is
                                 ' filled it also gives "hStand = Temp2".
-                                sTemp1 = sTemp1 & vbCrLf & ThatsNull(drPdfs(j).Item("hName")) & " = " & ThatsNull(drPdfs(j).Item("Temp1"))
+                                sConditions = sConditions & vbCrLf & ThatsNull(drPdfs(j).Item("hName")) & " = " & ThatsNull(drPdfs(j).Item("Temp1"))
                                 If ThatsNull(drPdfs(j).Item("hStand")) <> "" Then
-                                    sTemp1 = sTemp1 & vbCrLf & ThatsNull(drPdfs(j).Item("hStand")) & " = " & ThatsNull(drPdfs(j).Item("Temp2"))
+                                    sConditions = sConditions & vbCrLf & ThatsNull(drPdfs(j).Item("hStand")) & " = " & ThatsNull(drPdfs(j).Item("Temp2"))
                                 End If
                             Else
                                 Dim sTemp As String = ThatsNull(drPdfs(j).Item("hName")) & ThatsNull(drPdfs(j).Item("Temp1"))
@@ -118,7 +118,7 @@ Partial Friend Class ClassPdfDef
                                         End If
                                     Next
                                 End If
-                                sTemp1 = sTemp1 & vbCrLf & sTemp.Replace("：", " = ")
+                                sConditions = sConditions & vbCrLf & sTemp.Replace("：", " = ")
                                 If ThatsNull(drPdfs(j).Item("hStand")) <> "" Then
                                     sTemp = ThatsNull(drPdfs(j).Item("hStand")) & ThatsNull(drPdfs(j).Item("Temp2"))
                                     m0 = Regex.Match(sTemp, "^\d+")
@@ -132,13 +132,13 @@ Partial Friend Class ClassPdfDef
                                             End If
                                         Next
                                     End If
-                                    sTemp1 = sTemp1 & vbCrLf & sTemp.Replace("：", " = ")
+                                    sConditions = sConditions & vbCrLf & sTemp.Replace("：", " = ")
                                 End If
                             End If
                             ' Substring(2) drops the leading CrLf. The item's Temp2 is rewritten
                             ' after every detail row, so it holds all conditions so far and
                             ' replaces what Temp2 held before.
-                            If sTemp1 <> "" Then drPdfs(lParent).Item("Temp2") = sTemp1.Substring(2)
+                            If sConditions <> "" Then drPdfs(lParent).Item("Temp2") = sConditions.Substring(2)
                             drPdfs(j).Delete()
                         Else
                             ' Among unnumbered rows, a blank hName with a blank hStand or with
@@ -150,7 +150,7 @@ Partial Friend Class ClassPdfDef
                                         drPdfs(j).Delete()
                                     Case "合計"
                                         '前回分のうち、算出数量だけ、次のTotalへ足し込む。
-                                        If sTemp2 <> "" Then
+                                        If sLevel0 <> "" Then
                                             ' Spaces of both widths are removed but tabs are kept,
                                             ' because the pattern expects tab-separated fields
                                             ' after "算出数量".
@@ -163,7 +163,7 @@ Partial Friend Class ClassPdfDef
                                                     ' the quantity is above zero, a unit was found, and
                                                     ' it differs from the Level0 text saved from the
                                                     ' item row.
-                                                    If nNum > 0 AndAlso sUnit <> "" AndAlso sTemp2 <> sUnit Then
+                                                    If nNum > 0 AndAlso sUnit <> "" AndAlso sLevel0 <> sUnit Then
                                                         drPdfs(lParent).Item("Quantity1") = GetNumInText(ThatsNull(nNum))
                                                         drPdfs(lParent).Item("hUnit") = sUnit
                                                     End If
@@ -453,25 +453,25 @@ Partial Friend Class ClassPdfDef
                                 '注入等は何も入っていないので、[条件]用を条件にもコピーする。
                                 'コピーできない場合もあり模様（ランプリヒ）
                                 drPdfs(i).Item("Musi") = 1
-                                Dim untyousInfo00 As String() = Split(ThatsNull(drPdfs(i).Item("Temp1")), vbCrLf)
-                                If untyousInfo00.Length > 0 Then
-                                    Dim passArr As String() = {ThatsNull(drPdfs(i).Item("Level0")),
+                                Dim sLabels As String() = Split(ThatsNull(drPdfs(i).Item("Temp1")), vbCrLf)
+                                If sLabels.Length > 0 Then
+                                    Dim sLevels As String() = {ThatsNull(drPdfs(i).Item("Level0")),
                                                                ThatsNull(drPdfs(i).Item("Level1")),
                                                                ThatsNull(drPdfs(i).Item("Level2")),
                                                                ThatsNull(drPdfs(i).Item("Level3"))
                                                               }
                                     Dim Jouken As String = ""
-                                    For j0 As Integer = 0 To passArr.Length - 1
-                                        If passArr(j0) <> "" Then
-                                            For k As Integer = 0 To untyousInfo00.Length - 1
-                                                If untyousInfo00(k) <> "" Then
+                                    For j0 As Integer = 0 To sLevels.Length - 1
+                                        If sLevels(j0) <> "" Then
+                                            For k As Integer = 0 To sLabels.Length - 1
+                                                If sLabels(k) <> "" Then
                                                     ' A Level text takes the first label it begins with
                                                     ' and becomes "label = rest". For example, label
                                                     ' "施工規模" and Level1 "施工規模 100以上" give "施工規模 =
                                                     ' 100以上". Level texts without a matching label are
                                                     ' dropped.
-                                                    If passArr(j0).StartsWith(untyousInfo00(k)) Then
-                                                        Jouken = Jouken & vbCrLf & untyousInfo00(k).Trim & " = " & passArr(j0).Substring(untyousInfo00(k).Length).Trim
+                                                    If sLevels(j0).StartsWith(sLabels(k)) Then
+                                                        Jouken = Jouken & vbCrLf & sLabels(k).Trim & " = " & sLevels(j0).Substring(sLabels(k).Length).Trim
                                                         Exit For
                                                     End If
                                                 End If

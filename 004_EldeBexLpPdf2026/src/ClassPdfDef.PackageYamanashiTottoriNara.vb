@@ -51,40 +51,40 @@ Partial Friend Class ClassPdfDef
 								drHs(nRow).Item("Temp2") = ""
 							Else
 
-								Dim aLevel1() As String = ThatsNull(drHs(nRow).Item("Temp1")).Replace("[条件]", "").Replace(vbCrLf, vbLf).Split(vbLf)
-								Dim aLevel2() As String = ThatsNull(drHs(nRow).Item("Temp2")).Replace("[条件]", "").Replace(vbCrLf, vbLf).Split(vbLf)
+								Dim aTemp1() As String = ThatsNull(drHs(nRow).Item("Temp1")).Replace("[条件]", "").Replace(vbCrLf, vbLf).Split(vbLf)
+								Dim aTemp2() As String = ThatsNull(drHs(nRow).Item("Temp2")).Replace("[条件]", "").Replace(vbCrLf, vbLf).Split(vbLf)
 
-								For i As Integer = 0 To aLevel2.Length - 1
-									If aLevel2(i).Length > 0 Then
+								For i As Integer = 0 To aTemp2.Length - 1
+									If aTemp2(i).Length > 0 Then
 										' Only one trailing character is cut, and only when it is
 										' neither a digit nor "."; for example "10m" becomes "10"
 										' while "2.5" is kept.
-										Dim s As String = aLevel2(i).Trim.Substring(aLevel2(i).Trim.Length - 1, 1)
+										Dim s As String = aTemp2(i).Trim.Substring(aTemp2(i).Trim.Length - 1, 1)
 										If IsNumeric(s) = False AndAlso s <> "." Then
-											aLevel2(i) = aLevel2(i).TrimEnd.Substring(0, aLevel2(i).TrimEnd.Length - 1)
+											aTemp2(i) = aTemp2(i).TrimEnd.Substring(0, aTemp2(i).TrimEnd.Length - 1)
 										End If
 									End If
 								Next
-								Dim aLevel4() As String = {"Level0", "Level1", "Level2", "Level3"}
+								Dim aLevelCols() As String = {"Level0", "Level1", "Level2", "Level3"}
 								Dim sAddTemp2 As String = ""
 								For z As Integer = 0 To 3
-									Dim sHierarchy As String = ThatsNull(drHs(nRow).Item(aLevel4(z)))
+									Dim sHierarchy As String = ThatsNull(drHs(nRow).Item(aLevelCols(z)))
 									If sHierarchy.Length > 0 AndAlso sHierarchy.StartsWith("[条件]") = False AndAlso sHierarchy.Trim.EndsWith("号仕訳表") = False Then
 										' Each "[" starts a new line, which is why a leading CRLF
 										' may have to be removed below.
 										sHierarchy = sHierarchy.Replace("[", vbCrLf & "[")
-										For i As Integer = 0 To aLevel1.Length - 1
-											If aLevel1(i).Length > 0 Then
+										For i As Integer = 0 To aTemp1.Length - 1
+											If aTemp1(i).Length > 0 Then
 												' Each Temp1 and Temp2 token gets a trailing space
 												' wherever it occurs, so a label and its value read
 												' apart; a token found inside a longer one is spaced
 												' there too.
-												sHierarchy = sHierarchy.Replace(aLevel1(i), aLevel1(i) & " ")
+												sHierarchy = sHierarchy.Replace(aTemp1(i), aTemp1(i) & " ")
 											End If
 										Next
-										For i As Integer = 0 To aLevel2.Length - 1
-											If aLevel2(i).Length > 0 Then
-												sHierarchy = sHierarchy.Replace(aLevel2(i), aLevel2(i) & " ")
+										For i As Integer = 0 To aTemp2.Length - 1
+											If aTemp2(i).Length > 0 Then
+												sHierarchy = sHierarchy.Replace(aTemp2(i), aTemp2(i) & " ")
 											End If
 										Next
 										If sHierarchy <> "" Then
@@ -291,7 +291,7 @@ Partial Friend Class ClassPdfDef
 		On Error Resume Next
 
 		Dim nParentRowNo As Integer
-		Dim sTemp2 As String = ""
+		Dim sOutline1 As String = ""
 		Dim drHs() As DataRow
 		Dim bDel As Boolean
 
@@ -328,27 +328,27 @@ Partial Friend Class ClassPdfDef
 						'2015/05/15 add end
 
 						'Outline1の比較抽出
-						sTemp2 = ThatsNull(drHs(nRow).Item("Outline1"))
+						sOutline1 = ThatsNull(drHs(nRow).Item("Outline1"))
 						' For example "機械構成比：8%労務構成比：8%" becomes "K:8,R:8,," before the next two
 						' calls process it; Outline1 of any other form is cleared to "".
-						If sTemp2.StartsWith("機械構成比") Then
+						If sOutline1.StartsWith("機械構成比") Then
 							'機械構成比：8%労務構成比：8%材料構成比：54%市場単価構成比：30%標準単価
 							'K:24.7,R:1.5,Z:9.3,S:5.1,PRICE:50.8,1
 							'K:機械,R:賃料,Z:材料,S:機械賃料,PRICE:標旧
-							sTemp2 = sTemp2.Replace("機械構成比：", "K:" _
+							sOutline1 = sOutline1.Replace("機械構成比：", "K:" _
 								).Replace("%労務構成比：", ",R:" _
 								).Replace("%材料構成比：", ",Z:" _
 								).Replace("%市場単価構成比：", ",S:" _
 								).Replace("%標準単価：", ",PRICE:" _
 								).Replace("%", ",") & ","
 							'日付が次の行にある場合があるため、取得する
-							sTemp2 = GetPackageOutlineR1Per(sTemp2, drHs, nRow)
+							sOutline1 = GetPackageOutlineR1Per(sOutline1, drHs, nRow)
 
-							sTemp2 = DeletePackageStandardPriceComma(sTemp2)
+							sOutline1 = DeletePackageStandardPriceComma(sOutline1)
 						Else
-							sTemp2 = ""
+							sOutline1 = ""
 						End If
-						drHs(nRow).Item("Outline1") = sTemp2
+						drHs(nRow).Item("Outline1") = sOutline1
 						bDel = False
 					Else
 						If nParentRowNo <= -1 Then
