@@ -16,7 +16,7 @@ Partial Friend Class ClassPdfDef
 		' Copies the text of one chosen heading field into hName, then packs the remaining level
 		' texts toward Level3 so no earlier slot stays empty while a later one holds text.
 		Dim tblHead As DataRow()
-		Dim sMusiFldTemp As String
+		Dim sFldValue As String
 		Dim sHeadLevelFld As String
 		
 		Dim vHeadChk As String()
@@ -153,9 +153,9 @@ Partial Friend Class ClassPdfDef
 				For iCnt2 = 0 To UBound(tblHead)
 					For iCnt3 = iCnt + 1 To UBound(vHeadChk)
 						'見出し行以外チェックしない
-						sMusiFldTemp = ThatsNull(tblHead(iCnt2).Item(vHeadChk(iCnt3)))
-						If sMusiFldTemp <> "" Then
-							tblHead(iCnt2).Item(vHeadChk(iCnt3 - 1)) = sMusiFldTemp
+						sFldValue = ThatsNull(tblHead(iCnt2).Item(vHeadChk(iCnt3)))
+						If sFldValue <> "" Then
+							tblHead(iCnt2).Item(vHeadChk(iCnt3 - 1)) = sFldValue
 							tblHead(iCnt2).Item(vHeadChk(iCnt3)) = ""
 							bFlg = True
 							Exit For
@@ -355,8 +355,8 @@ Partial Friend Class ClassPdfDef
 		Dim tblHead() As DataRow
 		Dim tblHead2() As DataRow
 		
-		Dim sS As String
-		Dim bS As Boolean
+		Dim sCode As String
+		Dim bSCode As Boolean
 		
 		Dim iCnt As Integer
 		Dim iCnt2 As Integer
@@ -367,25 +367,25 @@ Partial Friend Class ClassPdfDef
                 'S含む項目
                 For iCnt = 0 To UBound(tblHead)
 					If ThatsNullInt(tblHead(iCnt).Item("UserCodeType"), 0) = 0 Then
-						sS = ThatsNull(tblHead(iCnt).Item("Outline1"))
-						If sS.StartsWith("S") Then
-							bS = False
+						sCode = ThatsNull(tblHead(iCnt).Item("Outline1"))
+						If sCode.StartsWith("S") Then
+							bSCode = False
 							' Accepts SP plus six characters or S plus seven, e.g. SP123456 or
 							' S1234567; characters past the eighth are not checked.
-							If sS.Length >= 8 Then
-								If sS.StartsWith("SP") Then
+							If sCode.Length >= 8 Then
+								If sCode.StartsWith("SP") Then
 									' An SP code whose six characters fail IsNumeric does not fall
 									' back to the S form.
-									bS = IsNumeric(sS.Substring(2, 6))
-								ElseIf sS.StartsWith("S") Then 
-									bS = IsNumeric(sS.Substring(1, 7))
+									bSCode = IsNumeric(sCode.Substring(2, 6))
+								ElseIf sCode.StartsWith("S") Then 
+									bSCode = IsNumeric(sCode.Substring(1, 7))
 								End If
 							End If
-							If bS Then
+							If bSCode Then
 								
 								' Quotes are doubled for the filter literal; the search covers
 								' every report.
-								tblHead2 = ModuleDataBase.gdtHead.Select("Outline1='" & sS.Replace("'", "''") & "'")
+								tblHead2 = ModuleDataBase.gdtHead.Select("Outline1='" & sCode.Replace("'", "''") & "'")
                                 For iCnt2 = 0 To UBound(tblHead2)
                                     '行Noあり　もしくは内訳名　数量　検索は単位までしか一致していない(urlenでしか見ていない)
                                     'urlenでもすでに不一致品目はNoなしである

@@ -614,28 +614,28 @@ Partial Friend Class ClassPdfDef
     Private Sub SetMdbStreamHeadSpecialZeroUnit(eTargetReport As EnumReport)
         On Error Resume Next
 
-        Dim HonTanka As Decimal
+        Dim HeadQuantity As Decimal
         Dim gyo() As DataRow = gdtHead.Select("ReportId=" & eTargetReport & " AND ReportNo > 0 AND LineNo >= 0", "ReportNo,LineNo")
         If gyo IsNot Nothing Then
             If gyo.Length > 0 Then
                 For I = 0 To gyo.Length - 1
                     ' Rows are in ReportNo, LineNo order, so each report's LineNo 0 row comes
-                    ' before its lines and sets HonTanka for them. Example: header quantity 0
+                    ' before its lines and sets HeadQuantity for them. Example: header quantity 0
                     ' becomes 1 and every line below gets quantity 0; header quantity 5 changes
                     ' nothing.
                     Select Case ThatsNullNum(gyo(I)("LineNo"), 0)
                         Case Is < 0
 
                         Case 0
-                            HonTanka = ThatsNullNum(gyo(I)("Quantity1"), 0)
-                            If HonTanka = 0 Then
+                            HeadQuantity = ThatsNullNum(gyo(I)("Quantity1"), 0)
+                            If HeadQuantity = 0 Then
                                 gyo(I)("Quantity1") = 1
                             End If
                         Case Is > 0
-                            ' HonTanka keeps the value read before the header was set to 1. A
+                            ' HeadQuantity keeps the value read before the header was set to 1. A
                             ' report without a LineNo 0 row uses the previous report's value, or 0
                             ' for the first report.
-                            If HonTanka = 0 Then
+                            If HeadQuantity = 0 Then
                                 gyo(I)("Quantity1") = 0
                             End If
                     End Select
