@@ -100,8 +100,8 @@ Partial Friend Class ClassPdfDef
         Dim MyRows() As DataRow = gdtHead.Select("ReportId=" & EnumReport.erepUtiwake & " AND LineNo > 0", "ReportNo,LineNo")
 
         If MyRows IsNot Nothing AndAlso MyRows.Length > 0 Then
-            Dim Inf1 As String
-            Dim Inf2 As String
+            Dim sTemp1 As String
+            Dim sTemp2 As String
             Dim bakPageNo As Integer
 
             bakPageNo = -1
@@ -116,12 +116,12 @@ Partial Friend Class ClassPdfDef
                 ' has no previous row and stays.
                 If PageNo <> bakPageNo Then
                     If I > 0 AndAlso ThatsNull(MyRows(I).Item("hUnit")).Length = 0 AndAlso ThatsNull(MyRows(I).Item("Temp2")).Length > 0 Then
-                        Inf1 = ThatsNull(MyRows(I).Item("Temp1"))
-                        Inf2 = ThatsNull(MyRows(I).Item("Temp2"))
+                        sTemp1 = ThatsNull(MyRows(I).Item("Temp1"))
+                        sTemp2 = ThatsNull(MyRows(I).Item("Temp2"))
 
                         MyRows(I).Delete()
-                        MyRows(I - 1).Item("hStand") = CarefulLeftB(Inf2, 255)
-                        MyRows(I - 1).Item("Temp1") = Inf2
+                        MyRows(I - 1).Item("hStand") = CarefulLeftB(sTemp2, 255)
+                        MyRows(I - 1).Item("Temp1") = sTemp2
                     End If
                     bakPageNo = PageNo
                 End If
@@ -193,7 +193,7 @@ Partial Friend Class ClassPdfDef
         '単位の後に内訳数量の情報（**m3など）がある場合は取除く
 
         Dim MyRows() As DataRow
-        Dim Inf1, Inf2, Inf3, Inf4 As String
+        Dim sName, sUnit, sFind As String
         Dim chk As String
         Dim i, lHit1, lHit2 As Integer
 
@@ -205,19 +205,19 @@ Partial Friend Class ClassPdfDef
 
             For i = 0 To MyRows.Length - 1
                 If ThatsNull(MyRows(i).Item("Level3")).Length = 0 Then
-                    Inf1 = ThatsNull(MyRows(i).Item("hName"))
-                    chk = Trim(ThatsNull(Inf1))
-                    Inf3 = Trim(ThatsNull(MyRows(i).Item("hUnit")))
+                    sName = ThatsNull(MyRows(i).Item("hName"))
+                    chk = Trim(ThatsNull(sName))
+                    sUnit = Trim(ThatsNull(MyRows(i).Item("hUnit")))
 
-                    Inf4 = " " & Inf3
+                    sFind = " " & sUnit
 
-                    FindStrRev(chk, Inf4, lHit1, lHit2)
+                    FindStrRev(chk, sFind, lHit1, lHit2)
                     ' A unit that starts a new line is tried only when the space-separated form is
                     ' not found.
                     If lHit1 = 0 AndAlso lHit2 = 0 Then
                         '改行がある場合の処理を追加
-                        Inf4 = vbCrLf & Inf3
-                        FindStrRev(chk, Inf4, lHit1, lHit2)
+                        sFind = vbCrLf & sUnit
+                        FindStrRev(chk, sFind, lHit1, lHit2)
 
                     End If
                     If lHit1 > 0 AndAlso lHit2 > 0 Then
@@ -231,7 +231,7 @@ Partial Friend Class ClassPdfDef
                     ' An empty result means the whole name was the unit. It is reported and still
                     ' written back.
                     If Len(chk) = 0 Then ShowError()
-                    If Inf1 <> chk Then
+                    If sName <> chk Then
                         MyRows(i).Item("hName") = chk
                     End If
 
@@ -251,7 +251,7 @@ Partial Friend Class ClassPdfDef
 
         '数量・単位項目・単位をhNameから分離する（帳票2,3）
 
-        Dim Inf1, Inf2, Inf2a, Inf3, Inf4, Inf5 As String
+        Dim sName, sText, sTemp1, sStand, sQuantity, sUnit As String
         Dim chk As String = ""
         Dim j, k, n As Integer
         Dim MyRows() As DataRow
@@ -289,26 +289,26 @@ Partial Friend Class ClassPdfDef
                     maxReportNo += 1
                     maxUserCode += 1
                     Dim PageNo As Integer = ThatsNullInt(MyRows(I).Item("PageNo"), 0)
-                    Inf1 = ThatsNull(MyRows(I).Item("hName"))
-                    Inf2a = ThatsNull(MyRows(I).Item("Temp1"))
-                    Inf2 = Trim(Inf2a)
-                    Inf3 = ""
+                    sName = ThatsNull(MyRows(I).Item("hName"))
+                    sTemp1 = ThatsNull(MyRows(I).Item("Temp1"))
+                    sText = Trim(sTemp1)
+                    sStand = ""
 
-                    'Inf2の先頭に内訳行やひごなどの行があれば
+                    'sTextの先頭に内訳行やひごなどの行があれば
                     '※###<>pos1 000000</></>0 *h=90.0 Name=&、==があれば分離する必要なし
-                    j = InStr(Inf2, "[内訳]")
+                    j = InStr(sText, "[内訳]")
                     If j > 1 Then
                         ' Text before the "[内訳]" marker becomes the spec of both the source row
                         ' and the new header row.
-                        Inf3 = TrimSpCrLf(Left(Inf2, j - 1))
-                        Inf2 = CutLeftStr(Inf2, j - 1)
+                        sStand = TrimSpCrLf(Left(sText, j - 1))
+                        sText = CutLeftStr(sText, j - 1)
                     End If
 
-                    MyRows(I).Item("hStand") = Inf3
+                    MyRows(I).Item("hStand") = sStand
                     MyRows(I).Item("UserCode") = maxUserCode
                     MyRows(I).Item("UserCodeType") = EnumReport.erepDaika2
 
-                    Dim arr() As String = Split(Inf2, vbCrLf)
+                    Dim arr() As String = Split(sText, vbCrLf)
 
                     arr(0) = Trim(arr(0))
 
@@ -316,8 +316,8 @@ Partial Friend Class ClassPdfDef
                     arr(0) = CutRightStr(arr(0), 2)
                     arr(0) = Trim(arr(0))
 
-                    Inf4 = ""
-                    Inf5 = ""
+                    sQuantity = ""
+                    sUnit = ""
                     n = Len(arr(0))
 
                     j = 1
@@ -328,29 +328,29 @@ Partial Friend Class ClassPdfDef
                         chk = Mid(arr(0), j, 1)
                         Select Case chk
                             Case "0" To "9", ",", "-", "."
-                                Inf4 = Inf4 & chk
+                                sQuantity = sQuantity & chk
                             Case Else
                                 Exit While
                         End Select
                         j += 1
                     End While
 
-                    Inf5 = Right(arr(0), Len(arr(0)) - j + 1)
+                    sUnit = Right(arr(0), Len(arr(0)) - j + 1)
 
-                    Inf5 = Trim(Inf5)
+                    sUnit = Trim(sUnit)
                     ' The unit must be 1 to 12 characters long. Otherwise it is reported and
                     ' replaced by a full-width space.
-                    If Len(Inf5) = 0 OrElse Len(Inf5) > 12 Then
+                    If Len(sUnit) = 0 OrElse Len(sUnit) > 12 Then
                         ShowError()
-                        Inf5 = "　"
+                        sUnit = "　"
                     End If
 
-                    Inf4 = Trim(Inf4)
+                    sQuantity = Trim(sQuantity)
 
                     ' A missing or non-numeric quantity is reported and set to 1.
-                    If Not IsNumeric(Inf4) Then
+                    If Not IsNumeric(sQuantity) Then
                         ShowError()
-                        Inf4 = "1"
+                        sQuantity = "1"
                     End If
 
                     MyRow = gdtHead.NewRow
@@ -361,10 +361,10 @@ Partial Friend Class ClassPdfDef
                     ' UserCodeType Daika2.
                     MyRow.Item("PageNo") = PageNo + 1000
                     MyRow.Item("Musi") = 0
-                    MyRow.Item("hName") = Inf1
-                    MyRow.Item("hStand") = Inf3
-                    MyRow.Item("hUnit") = Inf5
-                    MyRow.Item("Quantity1") = Inf4
+                    MyRow.Item("hName") = sName
+                    MyRow.Item("hStand") = sStand
+                    MyRow.Item("hUnit") = sUnit
+                    MyRow.Item("Quantity1") = sQuantity
                     MyRow.Item("Quantity2") = 0
                     MyRow.Item("Price1") = 0
                     MyRow.Item("Price2") = 0
@@ -379,9 +379,9 @@ Partial Friend Class ClassPdfDef
 
 
                     For j = 1 To UBound(arr)
-                        Inf1 = ""
-                        Inf4 = ""
-                        Inf5 = ""
+                        sName = ""
+                        sQuantity = ""
+                        sUnit = ""
                         arr(j) = Trim(arr(j))
                         k = Len(arr(j))
 
@@ -394,27 +394,27 @@ Partial Friend Class ClassPdfDef
                             If chk = " " Then Exit While
 
                             If (chk >= "0" And chk <= "9") Or chk = "一" Then
-                                If Len(Inf5) = 0 Then
-                                    Inf5 = chk & Inf5
+                                If Len(sUnit) = 0 Then
+                                    sUnit = chk & sUnit
                                 Else : Exit While
                                 End If
                             Else
-                                Inf5 = chk & Inf5
+                                sUnit = chk & sUnit
                             End If
 
                             k -= 1
                         End While
 
-                        If IsNumeric(Inf5) Then
+                        If IsNumeric(sUnit) Then
                             ' A bare number after the last space is the quantity with no unit. A
                             ' number not preceded by a space leaves the whole line as the name,
                             ' with quantity 0.
                             If chk = " " Then
-                                Inf4 = Inf5
-                                Inf5 = "　"
+                                sQuantity = sUnit
+                                sUnit = "　"
                             Else
-                                Inf4 = "0"
-                                Inf5 = "　"
+                                sQuantity = "0"
+                                sUnit = "　"
                                 k = Len(arr(j))
                             End If
                         Else
@@ -426,30 +426,30 @@ Partial Friend Class ClassPdfDef
 
                                 Select Case chk
                                     Case "0" To "9", ".", ","
-                                        Inf4 = chk & Inf4
+                                        sQuantity = chk & sQuantity
                                     Case "一" '単位行に「一式」が数量のみ入力されている場合がある｡
-                                        Inf4 = 1
+                                        sQuantity = 1
                                         k -= 1
                                         Exit For
                                     Case " "
-                                        If Len(Inf4) > 0 Then
+                                        If Len(sQuantity) > 0 Then
                                             Exit For
                                         End If
                                     ' Any other character there means the line has no clean
                                     ' quantity. The quantity becomes 0, the unit a full-width
                                     ' space and the whole line the name. Example: "鉄筋 D13 kg".
                                     Case Else
-                                        Inf5 = "　"
-                                        Inf4 = "0"
+                                        sUnit = "　"
+                                        sQuantity = "0"
                                         k = Len(arr(j))
                                         Exit For
                                 End Select
                             Next k
                         End If
-                        Inf1 = Trim(Left(arr(j), k))
+                        sName = Trim(Left(arr(j), k))
 
-                        If Inf1 = "" Then ShowError()
-                        If Len(Inf5) = 0 OrElse Len(Inf5) > 12 Then
+                        If sName = "" Then ShowError()
+                        If Len(sUnit) = 0 OrElse Len(sUnit) > 12 Then
                             ShowError()
                         End If
 
@@ -461,10 +461,10 @@ Partial Friend Class ClassPdfDef
                         MyRow.Item("LineNo") = j
                         MyRow.Item("PageNo") = PageNo + 1000
                         MyRow.Item("Musi") = 0
-                        MyRow.Item("hName") = Inf1
+                        MyRow.Item("hName") = sName
                         MyRow.Item("hStand") = ""
-                        MyRow.Item("hUnit") = Inf5
-                        MyRow.Item("Quantity1") = Inf4
+                        MyRow.Item("hUnit") = sUnit
+                        MyRow.Item("Quantity1") = sQuantity
                         MyRow.Item("Quantity2") = 0
                         MyRow.Item("Price1") = 0
                         MyRow.Item("Price2") = 0
@@ -529,7 +529,7 @@ Partial Friend Class ClassPdfDef
         '　※uppRatio、uppSakugenまたはuppKaiteiまたはuppTankaMr、uppSeisanを含む
 
         Dim sWhere As String
-        Dim Inf1, Inf2, Inf3 As String
+        Dim sName, sStand, sUnit As String
         Dim MyRows1() As DataRow
         Dim MyRows2() As DataRow
 
@@ -546,13 +546,13 @@ Partial Friend Class ClassPdfDef
         If MyRows1 IsNot Nothing AndAlso MyRows1.Length > 0 Then
 
             For i As Integer = 0 To MyRows1.Length - 1
-                Inf2 = ThatsNull(MyRows1(i).Item("hStand"))
+                sStand = ThatsNull(MyRows1(i).Item("hStand"))
                 ' Specs are compared in narrow form with line breaks and spaces removed. Names and
                 ' units are compared exactly.
-                Inf2 = StrConv(Inf2, vbNarrow)
-                Inf2 = DeleteCrLf(Inf2)
-                Inf2 = ReplaceText(Inf2, " ", "")
-                MyRows1(i).Item("Temp3") = Inf2
+                sStand = StrConv(sStand, vbNarrow)
+                sStand = DeleteCrLf(sStand)
+                sStand = ReplaceText(sStand, " ", "")
+                MyRows1(i).Item("Temp3") = sStand
             Next i
         Else
             ShowError()
@@ -566,33 +566,33 @@ Partial Friend Class ClassPdfDef
                 ' Only report-4 rows with UserCode or UserCodeType 0 are matched, and the first
                 ' LineNo-0 row with equal name, spec and unit supplies both codes.
                 If ThatsNullInt(MyRows2(j).Item("UserCode"), 0) = 0 OrElse ThatsNullInt(MyRows2(j).Item("UserCodeType"), 0) = 0 Then
-                    Inf1 = ThatsNull(MyRows2(j).Item("hName"))
-                    Inf2 = ThatsNull(MyRows2(j).Item("hStand"))
-                    Inf2 = StrConv(Inf2, vbNarrow)
-                    Inf2 = DeleteCrLf(Inf2)
-                    Inf2 = ReplaceText(Inf2, " ", "")
-                    Inf3 = ThatsNull(MyRows2(j).Item("hUnit"))
+                    sName = ThatsNull(MyRows2(j).Item("hName"))
+                    sStand = ThatsNull(MyRows2(j).Item("hStand"))
+                    sStand = StrConv(sStand, vbNarrow)
+                    sStand = DeleteCrLf(sStand)
+                    sStand = ReplaceText(sStand, " ", "")
+                    sUnit = ThatsNull(MyRows2(j).Item("hUnit"))
 
                     For i As Integer = 0 To MyRows1.Length - 1
                         'イリュージョンが名称、規格、単位ともに一致するものを探す
-                        If ThatsNull(MyRows1(i).Item("hName")) = Inf1 _
-                            AndAlso ThatsNull(MyRows1(i).Item("Temp3")) = Inf2 _
-                            AndAlso ThatsNull(MyRows1(i).Item("hUnit")) = Inf3 Then
+                        If ThatsNull(MyRows1(i).Item("hName")) = sName _
+                            AndAlso ThatsNull(MyRows1(i).Item("Temp3")) = sStand _
+                            AndAlso ThatsNull(MyRows1(i).Item("hUnit")) = sUnit Then
                             MyRows2(j).Item("UserCode") = MyRows1(i).Item("UserCode")
                             MyRows2(j).Item("UserCodeType") = MyRows1(i).Item("UserCodeType")
                             Exit For
                         End If
                     Next i
 
-                    '名称に単位が含まれている場合は分離し、Inf2を加味して名称でのマッチングをとる。
-                    If StrConv(Microsoft.VisualBasic.Right(Inf1, Len(Inf3)), vbNarrow) = StrConv(Inf3, vbNarrow) Then
-                        Inf1 = Trim(Left(Inf1, Len(Inf1) - Len(Inf3)))
+                    '名称に単位が含まれている場合は分離し、sStandを加味して名称でのマッチングをとる。
+                    If StrConv(Microsoft.VisualBasic.Right(sName, Len(sUnit)), vbNarrow) = StrConv(sUnit, vbNarrow) Then
+                        sName = Trim(Left(sName, Len(sName) - Len(sUnit)))
                         For i As Integer = 0 To MyRows1.Length - 1
                             'イリュージョンが名称、規格、単位ともに一致するものを探す
-                            If ThatsNull(MyRows1(i).Item("hName")) = Inf1 _
-                                AndAlso ThatsNull(MyRows1(i).Item("Temp3")) = Inf2 _
-                                AndAlso ThatsNull(MyRows1(i).Item("hUnit")) = Inf3 Then
-                                MyRows2(j).Item("hName") = Inf1
+                            If ThatsNull(MyRows1(i).Item("hName")) = sName _
+                                AndAlso ThatsNull(MyRows1(i).Item("Temp3")) = sStand _
+                                AndAlso ThatsNull(MyRows1(i).Item("hUnit")) = sUnit Then
+                                MyRows2(j).Item("hName") = sName
                                 MyRows2(j).Item("UserCode") = MyRows1(i).Item("UserCode")
                                 MyRows2(j).Item("UserCodeType") = MyRows1(i).Item("UserCodeType")
                                 Exit For
