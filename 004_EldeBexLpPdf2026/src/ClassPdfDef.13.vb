@@ -167,7 +167,6 @@ Partial Friend Class ClassPdfDef
                             lReportNoOfDaika6 += 1
                             lLineNoOfDaika6 = 1
                             lPageNoOfDaika6TotalRow = lCou1
-                            gdtHead.NewRow()
                             daRows(lCou1).Item("ReportId") = lReportIdOfDaika6
                             daRows(lCou1).Item("ReportNo") = lReportNoOfDaika6
                             daRows(lCou1).Item("LineNo") = lLineNo0OfDaika6

@@ -19,7 +19,7 @@ Partial Friend Class ClassPdfDef
 
         If ltblRow IsNot Nothing AndAlso ltblRow.Length > 0 Then
             iParentRow = -1
-            For i As Integer = 0 To CInt(ltblRow.Length - 1)
+            For i As Integer = 0 To ltblRow.Length - 1
                 If ThatsNullInt(ltblRow(i)("ReportNo"), 0) > 0 Then
                     If ThatsNullInt(ltblRow(i)("LineNo"), 0) = 0 Then
                         'Level0
@@ -167,7 +167,7 @@ Partial Friend Class ClassPdfDef
 
         If llRow IsNot Nothing AndAlso llRow.Length > 0 Then
             lRowIndex = -1
-            For i As Integer = 0 To CInt(llRow.Length - 1)
+            For i As Integer = 0 To llRow.Length - 1
                 If ThatsNullInt(llRow(i)("ReportNo"), 0) > 0 Then
                     If ThatsNullInt(llRow(i)("LineNo"), 0) = 0 Then
                         '計算結果

@@ -482,7 +482,7 @@ Partial Friend Class ClassPdfDef
                                 Continue For
                         End Select
                         bumouFlg = True
-                        bumou = CDec(ThatsNullNum(oDr(ix)("Quantity1"), 0))
+                        bumou = ThatsNullNum(oDr(ix)("Quantity1"), 0)
                     ' Example: a Level3 row with quantity 2.5 followed by a blank row with
                     ' quantity 4 gives 10. The factor stays in force through consecutive blank
                     ' rows.

@@ -286,7 +286,7 @@ Partial Friend Class ClassPdfDef
 		Dim iCnt As Integer
 		Dim iCnt2 As Integer
 		
-		tblHead = CType(ModuleDataBase.gdtHead.Select("ReportId=" & eTargetReport & " AND ReportNo > 0 AND LineNo=0", "ReportNo").Clone, DataRow())
+		tblHead = ModuleDataBase.gdtHead.Select("ReportId=" & eTargetReport & " AND ReportNo > 0 AND LineNo=0", "ReportNo")
 		If Not tblHead Is Nothing Then
 			If UBound(tblHead) >= 0 Then
 				For iCnt = 0 To UBound(tblHead)
@@ -361,7 +361,7 @@ Partial Friend Class ClassPdfDef
 		Dim iCnt As Integer
 		Dim iCnt2 As Integer
 		
-		tblHead = CType(ModuleDataBase.gdtHead.Select("ReportId=" & eTargetReport & " AND ReportNo > 0 AND LineNo>0", "ReportNo").Clone, DataRow())
+		tblHead = ModuleDataBase.gdtHead.Select("ReportId=" & eTargetReport & " AND ReportNo > 0 AND LineNo>0", "ReportNo")
 		If Not tblHead Is Nothing Then
             If UBound(tblHead) >= 0 Then
                 'S含む項目
