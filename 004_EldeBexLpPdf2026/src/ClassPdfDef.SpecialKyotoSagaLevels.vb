@@ -44,7 +44,6 @@ Partial Friend Class ClassPdfDef
                             End If
                         End If
                     End If
-                    Continue For
                 Next
             End If
         End If
@@ -118,7 +117,6 @@ Partial Friend Class ClassPdfDef
                             dr(i)("hName") = ""
                         End If
                     End If
-                    Continue For
                 Next
             End If
         End If
@@ -176,7 +174,6 @@ Partial Friend Class ClassPdfDef
                             End If
                         End If
                     End If
-                    Continue For
                 Next i
 
                 ' Walks backwards so that a nameless row's stand, unit, quantity and outline,
@@ -272,7 +269,6 @@ Partial Friend Class ClassPdfDef
                             dr(i).Delete()
                         End If
                     End If
-                    Continue For
                 Next i
 
             End If
@@ -323,7 +319,6 @@ Partial Friend Class ClassPdfDef
                         ' smaller j means the row was deleted, so no further columns are checked.
                         If j <= arr項目コード.Length - 1 Then Exit For
                     Next
-                    Continue For
                 Next
             End If
         End If
@@ -381,7 +376,6 @@ Partial Friend Class ClassPdfDef
                             dr(i)("hStand") = strConditonRemainder
                         End If
                     End If
-                    Continue For
                 Next
             End If
         End If
@@ -405,8 +399,7 @@ Partial Friend Class ClassPdfDef
                     End If
                     If strTemp3 <> "" Then
                         Dim sPattern As String = "^\d{2}:\d{2}-\d{2}:\d{2}$"
-                        Dim result As Boolean = Regex.IsMatch(strTemp3, sPattern)
-                        If result = True Then
+                        If Regex.IsMatch(strTemp3, sPattern) Then
                             Dim drT() As DataRow
                             ' The lookup has no ReportId filter, so every positive-line row in
                             ' gdtHead with the same UserCode and UserCodeType gets the time text.
@@ -564,7 +557,6 @@ Partial Friend Class ClassPdfDef
                             End If
                         End If
                     End If
-                    Continue For
                 Next
             End If
         End If
@@ -616,7 +608,6 @@ Partial Friend Class ClassPdfDef
                             dr(i)("hName") = buName
                         Next
                     End If
-                    Continue For
                 Next
             End If
         End If
@@ -669,7 +660,6 @@ Partial Friend Class ClassPdfDef
                             End If
                         End If
                     End If
-                    Continue For
                 Next
             End If
         End If

@@ -14,7 +14,6 @@ Partial Friend Class ClassPdfDef
 		Dim dKakeSu As Decimal
 		Dim dNum As Decimal
 		Dim sOldUnit As String
-		Dim sTargetString As String
 		Dim lDelFlag As Boolean
 
 		sOldUnit = ""
@@ -38,8 +37,7 @@ Partial Friend Class ClassPdfDef
 						dNum = 1
 						sOldUnit = ModuleProc.ThatsNull(rows(i)("hUnit"))
 						If (ModuleProc.ThatsNull(rows(i)("Outline1"))) Like "割戻: ÷*" Then
-							sTargetString = ModuleProc.ThatsNull(rows(i)("Outline1"))
-							dKakeSu = ModuleProc.GetNumInText(sTargetString)
+							dKakeSu = ModuleProc.GetNumInText(ModuleProc.ThatsNull(rows(i)("Outline1")))
 							If dKakeSu = 0 Then
 								dKakeSu = 1
 							End If
@@ -172,7 +170,6 @@ Partial Friend Class ClassPdfDef
 		Dim lLevelMax As Integer
 		Dim lCheckHeadLevel As Integer
 		Dim newRow As DataRow
-		Dim sWork As String
         Dim eNewEnumReport As ClassPdfDef.EnumReport
         Dim lWorkReportNo As Integer
 
@@ -198,8 +195,7 @@ Partial Friend Class ClassPdfDef
 		newRow("hUnit") = ModuleProc.ThatsNull(targetRow(lDbRow)("hUnit"))
 		If eReport = ClassPdfDef.EnumReport.erepDaika1 Then
 			If ModuleProc.ThatsNull(targetRow(lDbRow)("Outline1")) <> "" Then
-				sWork = ModuleProc.ThatsNull(targetRow(lDbRow)("Outline1"))
-				newRow("Quantity1") = ModuleProc.GetNumInText(sWork)
+				newRow("Quantity1") = ModuleProc.GetNumInText(ModuleProc.ThatsNull(targetRow(lDbRow)("Outline1")))
 			Else
 				newRow("Quantity1") = 1
 			End If
