@@ -47,10 +47,10 @@ Partial Class ClassPdfDef
                                 ' A child whose hName contains a total or per-unit marker gets
                                 ' Musi = 1, and so does every later child of the same item.
                                 If ATrim(ThatsNull(.Item("hName"))).IndexOf("＊合計＊") > -1 OrElse ATrim(ThatsNull(.Item("hName"))).IndexOf("＊単位当たり＊") > -1 OrElse ATrim(ThatsNull(.Item("hName"))).IndexOf("＊単位当り＊") > -1 Then
-                                    .Item("Musi") = 1
+                                    .Item("Musi") = mlMUSI_ON_THIS
                                     bJoken = True
                                 ElseIf bJoken = True Then
-                                    .Item("Musi") = 1
+                                    .Item("Musi") = mlMUSI_ON_THIS
                                     If ThatsNull(.Item("Level0")) <> "" Then
                                         Dim bHitLevel0 As Boolean = False
                                         Dim sWork As String = ThatsNull(.Item("Level0")).Trim

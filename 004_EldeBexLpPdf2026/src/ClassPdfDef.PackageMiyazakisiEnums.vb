@@ -65,7 +65,7 @@ Partial Friend Class ClassPdfDef
                     Else
                         If ATrim(ThatsNull(rows(i)("hName"))) = "【端数調整】" Then
                             '2025/4/16 データが合っても、次の商品行に数量クリアバグ
-                            rows(i)("Musi") = 1
+                            rows(i)("Musi") = mlMUSI_ON_THIS
                             ' From the 端数調整 row to the next parent, rows are no longer counted
                             ' into Outline1. Instead they are checked for condition notes.
                             bIsCnt = False
@@ -111,7 +111,7 @@ Partial Friend Class ClassPdfDef
                                     bIsJyoken = True
                                 End If
                                 If bIsJyoken Then
-                                    rows(i)("Musi") = 1
+                                    rows(i)("Musi") = mlMUSI_ON_THIS
                                     ' Split always returns at least one element, so v1(0) is
                                     ' valid. The lines left over in the longer of Temp1 and Temp2
                                     ' are appended alone.
@@ -187,11 +187,11 @@ Partial Friend Class ClassPdfDef
                             ' Total and per-unit rows are hidden and never merged, even after
                             ' conditions have started.
                             Case "計", "単位当たり"
-                                rows(i)("Musi") = 1
+                                rows(i)("Musi") = mlMUSI_ON_THIS
                             Case Else
                                 If ThatsNull(rows(i)("TEMP1")).StartsWith("[条件]") Then bIsJyoken = True
                                 If bIsJyoken Then
-                                    rows(i)("Musi") = 1
+                                    rows(i)("Musi") = mlMUSI_ON_THIS
                                     Dim v1() As String = Split(ThatsNull(rows(i)("Temp1")), vbCrLf)
                                     If v1.Length > 0 Then
                                         Dim v2() As String = Split(ThatsNull(rows(i)("Temp2")), vbCrLf)

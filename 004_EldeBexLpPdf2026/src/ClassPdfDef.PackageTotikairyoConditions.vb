@@ -452,7 +452,7 @@ Partial Friend Class ClassPdfDef
                             Else
                                 '注入等は何も入っていないので、[条件]用を条件にもコピーする。
                                 'コピーできない場合もあり模様（ランプリヒ）
-                                drPdfs(i).Item("Musi") = 1
+                                drPdfs(i).Item("Musi") = mlMUSI_ON_THIS
                                 Dim sLabels As String() = Split(ThatsNull(drPdfs(i).Item("Temp1")), vbCrLf)
                                 If sLabels.Length > 0 Then
                                     Dim sLevels As String() = {ThatsNull(drPdfs(i).Item("Level0")),

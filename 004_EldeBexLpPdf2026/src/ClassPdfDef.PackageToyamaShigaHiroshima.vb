@@ -67,14 +67,14 @@ Partial Friend Class ClassPdfDef
                             ' Every detail row after this one, or after a total row, is treated as
                             ' a condition row and hidden.
                             If ThatsNull(oDr(i)("hName")) = "積算単価" Then
-                                oDr(i)("Musi") = 1
+                                oDr(i)("Musi") = mlMUSI_ON_THIS
                                 blnKouji = True
                             ElseIf ThatsNull(oDr(i)("Level0")).IndexOf("＊合計＊") > -1 OrElse ThatsNull(oDr(i)("Level0")).IndexOf("＊単位当り＊") > -1 Then
                                 'Level0に＊合計＊＊単位当り＊があれば無視。
-                                oDr(i)("Musi") = 1
+                                oDr(i)("Musi") = mlMUSI_ON_THIS
                                 blnKouji = True
                             ElseIf blnKouji Then
-                                oDr(i)("Musi") = 1
+                                oDr(i)("Musi") = mlMUSI_ON_THIS
                                 ' Line k of Level0 pairs with line k of Level1, and line k of
                                 ' Level2 pairs with line k of Level3.
                                 Dim s As String() = Split(ThatsNull(oDr(i)("Level0")), vbNewLine)
@@ -162,7 +162,7 @@ Partial Friend Class ClassPdfDef
                         If lngTokki > -1 Then
                             ' Rows from here to the next heading are condition rows.
                             If ThatsNull(oDr(i)("hName")) = "単位当り" OrElse ThatsNull(oDr(i)("hName")) = "合計" Then
-                                oDr(i)("Musi") = 1
+                                oDr(i)("Musi") = mlMUSI_ON_THIS
                                 blnKouji = True
                             Else
                                 If (Not blnKouji) Then
@@ -177,7 +177,7 @@ Partial Friend Class ClassPdfDef
                                         oDr(i)("hUnit") = "　"
                                     End If
                                 Else
-                                    oDr(i)("Musi") = 1
+                                    oDr(i)("Musi") = mlMUSI_ON_THIS
                                     Dim s As String() = Split(ThatsNull(oDr(i)("Temp1")), vbNewLine)
                                     Dim s1(3) As String
                                     s1(0) = ThatsNull(oDr(i)("Level0"))
@@ -272,7 +272,7 @@ Partial Friend Class ClassPdfDef
 
                             Dim ma As Match = Reg.Match(ThatsNull(oDr(i)("hName")))
                             If ma.Success Then
-                                oDr(i)("Musi") = 1
+                                oDr(i)("Musi") = mlMUSI_ON_THIS
                                 Dim s1() As String = Split(ThatsNull(oDr(i)("Temp1")), vbNewLine)
                                 If s1.Length > 0 Then
                                     Dim s(3) As String
@@ -383,15 +383,15 @@ Partial Friend Class ClassPdfDef
                             ' Total rows are spotted by ＊単位当たり＊ (with たり) in hStand, or by an
                             ' hName ending in 当り.
                             If ThatsNull(oDr(i)("hName")) = "積算単価" Then
-                                oDr(i)("Musi") = 1
+                                oDr(i)("Musi") = mlMUSI_ON_THIS
                                 blnKouji = True
                             ElseIf ATrim(ThatsNull(oDr(i)("hStand"))).IndexOf("＊合計＊") > -1 OrElse
                             ATrim(ThatsNull(oDr(i)("hStand"))).IndexOf("＊単位当たり＊") > -1 OrElse
                             ATrim(ThatsNull(oDr(i)("hName"))).EndsWith("当り") Then
-                                oDr(i)("Musi") = 1
+                                oDr(i)("Musi") = mlMUSI_ON_THIS
                                 blnKouji = True
                             ElseIf blnKouji Then
-                                oDr(i)("Musi") = 1
+                                oDr(i)("Musi") = mlMUSI_ON_THIS
                                 Dim s As String() = Split(ThatsNull(oDr(i)("Level0")), vbNewLine)
                                 Dim s1 As String() = Split(ThatsNull(oDr(i)("Level1")), vbNewLine)
                                 Dim s2 As String() = Split(ThatsNull(oDr(i)("Level2")), vbNewLine)

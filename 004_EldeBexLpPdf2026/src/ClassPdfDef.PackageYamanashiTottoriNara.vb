@@ -357,17 +357,17 @@ Partial Friend Class ClassPdfDef
 							'明細行
 							If ThatsNull(drHs(nRow).Item("hName")) = "積算単価" Then
 								' Rows here are flagged with Musi = 1 rather than deleted.
-								drHs(nRow).Item("Musi") = 1
+								drHs(nRow).Item("Musi") = mlMUSI_ON_THIS
 								bDel = True
 							ElseIf ATrim(ThatsNull(drHs(nRow).Item("hStand"))).IndexOf("＊合計＊") > -1 OrElse ATrim(ThatsNull(drHs(nRow).Item("hStand"))).IndexOf("＊単位当たり＊") > -1 OrElse ATrim(ThatsNull(drHs(nRow).Item("hName"))).EndsWith("当り") Then
-								drHs(nRow).Item("Musi") = 1
+								drHs(nRow).Item("Musi") = mlMUSI_ON_THIS
 								bDel = True
 								'単位当たり金額行で条件の時
 							ElseIf bDel Then
 								' Once a total or per-unit row is seen, every following detail row
 								' up to the next parent is flagged; its text is merged only when
 								' Level0 begins with a capital letter and "=", "A=" through "Z=".
-								drHs(nRow).Item("Musi") = 1
+								drHs(nRow).Item("Musi") = mlMUSI_ON_THIS
 
 								Dim aL0() As String = Split(ThatsNull(drHs(nRow).Item("Level0")), vbCrLf)
 								Dim aL1() As String = Split(ThatsNull(drHs(nRow).Item("Level1")), vbCrLf)
@@ -461,7 +461,7 @@ Partial Friend Class ClassPdfDef
 						If nParentRowNo > -1 Then
 							if rex.match(ThatsNull(drHs(z).Item("hName"))).Success then
 								'積算単価行の補正
-								drHs(z).Item("Musi") = 1
+								drHs(z).Item("Musi") = mlMUSI_ON_THIS
 
 								Dim aL() As String = Split(ThatsNull(drHs(z).Item("Temp1")), vbCrLf)
 								If aL.Length > 0 Then
@@ -554,7 +554,7 @@ Partial Friend Class ClassPdfDef
 						If nParentRowNo > -1 Then
 							if rex.match(ThatsNull(drHs(z).Item("hName"))).Success then
 								'積算単価行の補正
-								drHs(z).Item("Musi") = 1
+								drHs(z).Item("Musi") = mlMUSI_ON_THIS
 
 								Dim aL() As String = Split(ThatsNull(drHs(z).Item("Temp1")), vbCrLf)
 								If aL.Length > 0 Then

@@ -412,7 +412,7 @@ Partial Friend Class ClassPdfDef
                 If ThatsNull(dr(ix).Item("hStand")) Like "*当り" Then
                     msQuantity = ThatsNull(dr(ix).Item("TEMP1"))
                     msUnit = ThatsNull(dr(ix).Item("TEMP2"))
-                    dr(ix).Item("Musi") = 3
+                    dr(ix).Item("Musi") = mlMUSI_ON_THIS Or mlMUSI_ON_UNDER
                 Else
                     If lReportNo = ThatsNullInt(dr(ix).Item("ReportNo"), 0) _
                         AndAlso ThatsNullInt(dr(ix).Item("LineNo"), 0) = 0 Then
@@ -470,7 +470,7 @@ Partial Friend Class ClassPdfDef
                             Else
                                 msUnit = RegFind(templine, "\d+" & vbTab & ".*", 2)
                             End If
-                            dr(ix).Item("Musi") = 1
+                            dr(ix).Item("Musi") = mlMUSI_ON_THIS
                         End If
                     End If
                     lReportNo = ThatsNullInt(dr(ix).Item("ReportNo"), 0)

@@ -139,7 +139,7 @@ Partial Friend Class ClassPdfDef
 							rows(i)("Level" & lLevel) = Trim(SetMdbStreamHeadSpecialYamanasiNoumuDeleteLevelWord(ModuleProc.ThatsNull(rows(i)("hName"))) & " " & ModuleProc.ThatsNull(rows(i)("hStand")))
 							rows(i)("hName") = ""
 						Else
-							rows(i)("Musi") = 1
+							rows(i)("Musi") = mlMUSI_ON_THIS
 						End If
 					End If
 					i += 1
@@ -284,7 +284,7 @@ Partial Friend Class ClassPdfDef
 				eNewEnumReport = ClassPdfDef.EnumReport.erepDaika1
 			End If
 			gdtHead.Rows.Add(newRow)
-			targetRow(lDbRow)("Musi") = 1
+			targetRow(lDbRow)("Musi") = mlMUSI_ON_THIS
 
 			If eNewEnumReport <> ClassPdfDef.EnumReport.erepEnd Then
 				' The recursive call consumes the child's own rows and leaves lDbRow on the next
@@ -426,7 +426,7 @@ Partial Friend Class ClassPdfDef
 		' are skipped.
 		If rows IsNot Nothing AndAlso rows.Length > 1 Then
 			For i = 0 To rows.Length - 1
-				If ModuleProc.ThatsNullInt(rows(i)("Musi"), 0) = 1 Then
+				If ModuleProc.ThatsNullInt(rows(i)("Musi"), 0) = mlMUSI_ON_THIS Then
 					Continue For
 				End If
 
@@ -484,9 +484,9 @@ Partial Friend Class ClassPdfDef
 						Next
 						' The duplicate header and its detail rows are hidden with Musi = 1. Their
 						' ReportNo stays as it was.
-						rows(j)("Musi") = 1
+						rows(j)("Musi") = mlMUSI_ON_THIS
 						For k = 0 To rowsWorkEd.Length - 1
-							rowsWorkEd(k)("Musi") = 1
+							rowsWorkEd(k)("Musi") = mlMUSI_ON_THIS
 						Next
 					End If
 				Next
