@@ -243,36 +243,36 @@ Partial Friend Class ClassPdfDef
                                 End If
                             Next
                             Dim sNames() As String = New String() {"Level0", "Level1", "Level2", "Level3"}
-                            Dim sTemp2 As String = ""
+                            Dim sAddTemp2 As String = ""
                             For i2 As Integer = 0 To 3
-                                Dim sTemp1 As String = ThatsNull(drPdfs(k).Item(sNames(i2)))
+                                Dim sHierarchy As String = ThatsNull(drPdfs(k).Item(sNames(i2)))
                                 ' Level texts starting with "[条件]" or ending with "号仕訳表" are not
                                 ' copied.
-                                If sTemp1.Length > 0 AndAlso Not sTemp1.StartsWith("[条件]") AndAlso Not sTemp1.Trim.EndsWith("号仕訳表") Then
+                                If sHierarchy.Length > 0 AndAlso Not sHierarchy.StartsWith("[条件]") AndAlso Not sHierarchy.Trim.EndsWith("号仕訳表") Then
                                     ' Each "[" starts a new line, so every bracketed heading lands
                                     ' on its own line.
-                                    sTemp1 = sTemp1.Replace("[", vbCrLf & "[")
+                                    sHierarchy = sHierarchy.Replace("[", vbCrLf & "[")
                                     For k2 As Integer = 0 To br0.Length - 1
                                         If br0(k2).Length > 0 Then
                                             ' A space is added after every occurrence of each
                                             ' fragment. For example, fragment "車線数" turns "車線数2"
                                             ' into "車線数 2".
-                                            sTemp1 = sTemp1.Replace(br0(k2), br0(k2) & " ")
+                                            sHierarchy = sHierarchy.Replace(br0(k2), br0(k2) & " ")
                                         End If
                                     Next
                                     For k2 As Integer = 0 To br1.Length - 1
                                         If br1(k2).Length > 0 Then
-                                            sTemp1 = sTemp1.Replace(br1(k2), br1(k2) & " ")
+                                            sHierarchy = sHierarchy.Replace(br1(k2), br1(k2) & " ")
                                         End If
                                     Next
-                                    If sTemp1 <> "" Then sTemp2 = sTemp2 & sTemp1
+                                    If sHierarchy <> "" Then sAddTemp2 = sAddTemp2 & sHierarchy
                                 End If
                             Next
                             ' The text is appended with no separator of its own. Line breaks come
                             ' only from the "[" handling, and a leading one is stripped.
-                            Dim sTemp3 As String = ThatsNull(drPdfs(lProject).Item("Temp2")) & sTemp2
-                            If sTemp3.StartsWith(vbCrLf) Then sTemp3 = sTemp3.Substring(2)
-                            drPdfs(lProject).Item("Temp2") = sTemp3
+                            Dim sTemp2 As String = ThatsNull(drPdfs(lProject).Item("Temp2")) & sAddTemp2
+                            If sTemp2.StartsWith(vbCrLf) Then sTemp2 = sTemp2.Substring(2)
+                            drPdfs(lProject).Item("Temp2") = sTemp2
                             drPdfs(k).Delete()
                         End If
                     End If
@@ -399,9 +399,9 @@ Partial Friend Class ClassPdfDef
                                 ' This format writes "name=value" without spaces.
                                 sResult = sResult & vbCrLf & ThatsNull(br0(i2)) & "=" & ThatsNull(br2(i2))
                             Next
-                            Dim sTemp3 As String = ThatsNull(drPdfs(lProject).Item("Temp2")) & sResult
-                            If sTemp3.StartsWith(vbCrLf) Then sTemp3 = sTemp3.Substring(2)
-                            drPdfs(lProject).Item("Temp2") = sTemp3
+                            Dim sTemp2 As String = ThatsNull(drPdfs(lProject).Item("Temp2")) & sResult
+                            If sTemp2.StartsWith(vbCrLf) Then sTemp2 = sTemp2.Substring(2)
+                            drPdfs(lProject).Item("Temp2") = sTemp2
                         End If
                         drPdfs(k).Delete()
                     Else

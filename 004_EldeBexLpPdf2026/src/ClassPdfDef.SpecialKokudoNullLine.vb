@@ -167,7 +167,7 @@ Partial Friend Class ClassPdfDef
                         strTemp3 = ""
                         Dim nLineNo As Integer
                         Dim nRepNo As Integer
-                        Dim dNumCount As Integer
+                        Dim nQuantityNo As Integer
                         With drParentHead(n)
                             strTemp = ThatsNull(.Item("Temp1"))
                             If strTemp.Length > 0 Then
@@ -207,11 +207,11 @@ Partial Friend Class ClassPdfDef
                                 ReDim vQuantity(0)
                             End If
 
-                            ' nLineNo indexes lines, nRepNo units and dNumCount quantities. They
+                            ' nLineNo indexes lines, nRepNo units and nQuantityNo quantities. They
                             ' advance together, offset only by the ＜ header.
                             nLineNo = 0
                             nRepNo = 0
-                            dNumCount = 0
+                            nQuantityNo = 0
                             ReDim vPrice(vRep.Length - 1)
                             For i = 0 To vPrice.Length - 1
                                 vPrice(i) = ""
@@ -399,7 +399,7 @@ Partial Friend Class ClassPdfDef
                             nLine = 1
                             Do While nLineNo <= UBound(vRep)
                                 ' An empty line makes no rows but still advances nRepNo and
-                                ' dNumCount, so it uses up a unit slot and a quantity slot.
+                                ' nQuantityNo, so it uses up a unit slot and a quantity slot.
                                 If Len(vRep(nLineNo)) > 0 Then
                                     nUserCode += 1
                                     '主行。枠内はない形で作成。
@@ -420,8 +420,8 @@ Partial Friend Class ClassPdfDef
                                         drNewFoot("hUnit") = "・"
                                     End If
 
-                                    If dNumCount <= UBound(vQuantity) Then
-                                        drNewFoot("Quantity1") = ThatsNullNum(vQuantity(dNumCount), 0)
+                                    If nQuantityNo <= UBound(vQuantity) Then
+                                        drNewFoot("Quantity1") = ThatsNullNum(vQuantity(nQuantityNo), 0)
                                     Else
                                         drNewFoot("Quantity1") = 0
                                     End If
@@ -472,7 +472,7 @@ Partial Friend Class ClassPdfDef
                                 End If
                                 nLineNo += 1
                                 nRepNo += 1
-                                dNumCount += 1
+                                nQuantityNo += 1
                             Loop
                         End If
                     End If
