@@ -16,7 +16,7 @@ Partial Friend Class ClassPdfDef
 		' Copies the text of one chosen heading field into hName, then packs the remaining level
 		' texts toward Level3 so no earlier slot stays empty while a later one holds text.
 		Dim tblHead As DataRow()
-		Dim sMusiFldTemp As String
+		Dim sFldValue As String
 		Dim sHeadLevelFld As String
 		
 		Dim vHeadChk As String()
@@ -153,9 +153,9 @@ Partial Friend Class ClassPdfDef
 				For iCnt2 = 0 To UBound(tblHead)
 					For iCnt3 = iCnt + 1 To UBound(vHeadChk)
 						'見出し行以外チェックしない
-						sMusiFldTemp = ThatsNull(tblHead(iCnt2).Item(vHeadChk(iCnt3)))
-						If sMusiFldTemp <> "" Then
-							tblHead(iCnt2).Item(vHeadChk(iCnt3 - 1)) = sMusiFldTemp
+						sFldValue = ThatsNull(tblHead(iCnt2).Item(vHeadChk(iCnt3)))
+						If sFldValue <> "" Then
+							tblHead(iCnt2).Item(vHeadChk(iCnt3 - 1)) = sFldValue
 							tblHead(iCnt2).Item(vHeadChk(iCnt3)) = ""
 							bFlg = True
 							Exit For
@@ -210,7 +210,7 @@ Partial Friend Class ClassPdfDef
 		
 		' Both selects span every ReportId and match on UserCode alone; an empty UserCode counts
 		' as 0, and a later heading with the same code overwrites an earlier one.
-		tblHeadManage = ModuleDataBase.gdtHead.Select("ReportNo>0 AND LineNo=0 AND UserCodeType>4")
+		tblHeadManage = ModuleDataBase.gdtHead.Select("ReportNo>0 AND LineNo=0 AND UserCodeType>" & EnumReport.erepUtiwake)
 		tblHead = ModuleDataBase.gdtHead.Select("ReportNo>0 AND LineNo>0")
 		For iCnt = 0 To UBound(tblHeadManage)
 			'大項目を特定
@@ -286,7 +286,7 @@ Partial Friend Class ClassPdfDef
 		Dim iCnt As Integer
 		Dim iCnt2 As Integer
 		
-		tblHead = CType(ModuleDataBase.gdtHead.Select("ReportId=" & eTargetReport & " AND ReportNo > 0 AND LineNo=0", "ReportNo").Clone, DataRow())
+		tblHead = ModuleDataBase.gdtHead.Select("ReportId=" & eTargetReport & " AND ReportNo > 0 AND LineNo=0", "ReportNo")
 		If Not tblHead Is Nothing Then
 			If UBound(tblHead) >= 0 Then
 				For iCnt = 0 To UBound(tblHead)
@@ -295,11 +295,11 @@ Partial Friend Class ClassPdfDef
 					
 					'2010/01/06 コメント行なので処理止め
 					'** 優先行を削除 **
-					tblHead2 = ModuleDataBase.gdtHead.Select("ReportId=5 AND ReportNo > 0 AND LineNo=0 AND UserCode=" & iUc.ToString)
+					tblHead2 = ModuleDataBase.gdtHead.Select("ReportId=" & EnumReport.erepMeisai & " AND ReportNo > 0 AND LineNo=0 AND UserCode=" & iUc.ToString)
 					If Not tblHead2 Is Nothing AndAlso UBound(tblHead2) >= 0 Then
 						iNo2 = ThatsNullInt(tblHead2(0).Item("ReportNo"), 0)
 						'優先分類があるか
-						tblHead2 = ModuleDataBase.gdtHead.Select("ReportId=5 AND ReportNo=" & iNo2.ToString)
+						tblHead2 = ModuleDataBase.gdtHead.Select("ReportId=" & EnumReport.erepMeisai & " AND ReportNo=" & iNo2.ToString)
 						'--優先行を削除--
 						For iCnt2 = UBound(tblHead2) To 0 Step -1
 							' Deleted rows are left out of later Select calls, which return
@@ -308,7 +308,7 @@ Partial Friend Class ClassPdfDef
 						Next 
 					Else
 						'優先行を作成
-						tblHead2 = ModuleDataBase.gdtHead.Select("ReportId=5 AND LineNo=0", "ReportNo DESC")
+						tblHead2 = ModuleDataBase.gdtHead.Select("ReportId=" & EnumReport.erepMeisai & " AND LineNo=0", "ReportNo DESC")
                         If Not tblHead2 Is Nothing Then
                             If UBound(tblHead2) >= 0 Then
                                 ' Next free number after the highest ReportNo; headings 1, 2, 4
@@ -355,37 +355,37 @@ Partial Friend Class ClassPdfDef
 		Dim tblHead() As DataRow
 		Dim tblHead2() As DataRow
 		
-		Dim sS As String
-		Dim bS As Boolean
+		Dim sCode As String
+		Dim bSCode As Boolean
 		
 		Dim iCnt As Integer
 		Dim iCnt2 As Integer
 		
-		tblHead = CType(ModuleDataBase.gdtHead.Select("ReportId=" & eTargetReport & " AND ReportNo > 0 AND LineNo>0", "ReportNo").Clone, DataRow())
+		tblHead = ModuleDataBase.gdtHead.Select("ReportId=" & eTargetReport & " AND ReportNo > 0 AND LineNo>0", "ReportNo")
 		If Not tblHead Is Nothing Then
             If UBound(tblHead) >= 0 Then
                 'S含む項目
                 For iCnt = 0 To UBound(tblHead)
 					If ThatsNullInt(tblHead(iCnt).Item("UserCodeType"), 0) = 0 Then
-						sS = ThatsNull(tblHead(iCnt).Item("Outline1"))
-						If sS.StartsWith("S") Then
-							bS = False
+						sCode = ThatsNull(tblHead(iCnt).Item("Outline1"))
+						If sCode.StartsWith("S") Then
+							bSCode = False
 							' Accepts SP plus six characters or S plus seven, e.g. SP123456 or
 							' S1234567; characters past the eighth are not checked.
-							If sS.Length >= 8 Then
-								If sS.StartsWith("SP") Then
+							If sCode.Length >= 8 Then
+								If sCode.StartsWith("SP") Then
 									' An SP code whose six characters fail IsNumeric does not fall
 									' back to the S form.
-									bS = IsNumeric(sS.Substring(2, 6))
-								ElseIf sS.StartsWith("S") Then 
-									bS = IsNumeric(sS.Substring(1, 7))
+									bSCode = IsNumeric(sCode.Substring(2, 6))
+								ElseIf sCode.StartsWith("S") Then 
+									bSCode = IsNumeric(sCode.Substring(1, 7))
 								End If
 							End If
-							If bS Then
+							If bSCode Then
 								
 								' Quotes are doubled for the filter literal; the search covers
 								' every report.
-								tblHead2 = ModuleDataBase.gdtHead.Select("Outline1='" & sS.Replace("'", "''") & "'")
+								tblHead2 = ModuleDataBase.gdtHead.Select("Outline1='" & sCode.Replace("'", "''") & "'")
                                 For iCnt2 = 0 To UBound(tblHead2)
                                     '行Noあり　もしくは内訳名　数量　検索は単位までしか一致していない(urlenでしか見ていない)
                                     'urlenでもすでに不一致品目はNoなしである

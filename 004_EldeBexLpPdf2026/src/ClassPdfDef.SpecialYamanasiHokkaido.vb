@@ -14,7 +14,6 @@ Partial Friend Class ClassPdfDef
 		Dim dKakeSu As Decimal
 		Dim dNum As Decimal
 		Dim sOldUnit As String
-		Dim sTargetString As String
 		Dim lDelFlag As Boolean
 
 		sOldUnit = ""
@@ -38,8 +37,7 @@ Partial Friend Class ClassPdfDef
 						dNum = 1
 						sOldUnit = ModuleProc.ThatsNull(rows(i)("hUnit"))
 						If (ModuleProc.ThatsNull(rows(i)("Outline1"))) Like "割戻: ÷*" Then
-							sTargetString = ModuleProc.ThatsNull(rows(i)("Outline1"))
-							dKakeSu = ModuleProc.GetNumInText(sTargetString)
+							dKakeSu = ModuleProc.GetNumInText(ModuleProc.ThatsNull(rows(i)("Outline1")))
 							If dKakeSu = 0 Then
 								dKakeSu = 1
 							End If
@@ -106,8 +104,8 @@ Partial Friend Class ClassPdfDef
 		Dim lMaxLevel As Integer
 		Dim lCheckLevel As Integer
 		Dim lLevel As Integer
-		Dim lReportNo As Integer
 		Dim lPackageNo As Integer
+		Dim lReportNo As Integer
 		Dim lPageNo As Integer
 
 		Dim rows() As DataRow = ModuleDataBase.gdtHead.Select("ReportId=" & eTargetReport & " AND ReportNo>-1", "ReportNo,LineNo")
@@ -125,7 +123,7 @@ Partial Friend Class ClassPdfDef
 				End If
 			Next
 
-			lPackageNo = 0
+			lReportNo = 0
 			' New rows go on a page after every existing page.
 			lPageNo += 1
 			i = 0
@@ -141,7 +139,7 @@ Partial Friend Class ClassPdfDef
 							rows(i)("Level" & lLevel) = Trim(SetMdbStreamHeadSpecialYamanasiNoumuDeleteLevelWord(ModuleProc.ThatsNull(rows(i)("hName"))) & " " & ModuleProc.ThatsNull(rows(i)("hStand")))
 							rows(i)("hName") = ""
 						Else
-							rows(i)("Musi") = 1
+							rows(i)("Musi") = mlMUSI_ON_THIS
 						End If
 					End If
 					i += 1
@@ -149,8 +147,8 @@ Partial Friend Class ClassPdfDef
 					' This counter becomes the ReportNo of the erepDaika1 block built from this
 					' row. MakeVal moves i past every row it consumes, and the loop depends on
 					' that to progress.
-					lPackageNo += 1
-					SetMdbStreamHeadSpecialYamanasiNoumuMakeVal(rows, i, lPackageNo, lPageNo, lReportNo, ClassPdfDef.EnumReport.erepDaika1)
+					lReportNo += 1
+					SetMdbStreamHeadSpecialYamanasiNoumuMakeVal(rows, i, lReportNo, lPageNo, lPackageNo, ClassPdfDef.EnumReport.erepDaika1)
 				End If
 			End While
 		End If
@@ -172,7 +170,6 @@ Partial Friend Class ClassPdfDef
 		Dim lLevelMax As Integer
 		Dim lCheckHeadLevel As Integer
 		Dim newRow As DataRow
-		Dim sWork As String
         Dim eNewEnumReport As ClassPdfDef.EnumReport
         Dim lWorkReportNo As Integer
 
@@ -198,8 +195,7 @@ Partial Friend Class ClassPdfDef
 		newRow("hUnit") = ModuleProc.ThatsNull(targetRow(lDbRow)("hUnit"))
 		If eReport = ClassPdfDef.EnumReport.erepDaika1 Then
 			If ModuleProc.ThatsNull(targetRow(lDbRow)("Outline1")) <> "" Then
-				sWork = ModuleProc.ThatsNull(targetRow(lDbRow)("Outline1"))
-				newRow("Quantity1") = ModuleProc.GetNumInText(sWork)
+				newRow("Quantity1") = ModuleProc.GetNumInText(ModuleProc.ThatsNull(targetRow(lDbRow)("Outline1")))
 			Else
 				newRow("Quantity1") = 1
 			End If
@@ -288,7 +284,7 @@ Partial Friend Class ClassPdfDef
 				eNewEnumReport = ClassPdfDef.EnumReport.erepDaika1
 			End If
 			gdtHead.Rows.Add(newRow)
-			targetRow(lDbRow)("Musi") = 1
+			targetRow(lDbRow)("Musi") = mlMUSI_ON_THIS
 
 			If eNewEnumReport <> ClassPdfDef.EnumReport.erepEnd Then
 				' The recursive call consumes the child's own rows and leaves lDbRow on the next
@@ -430,7 +426,7 @@ Partial Friend Class ClassPdfDef
 		' are skipped.
 		If rows IsNot Nothing AndAlso rows.Length > 1 Then
 			For i = 0 To rows.Length - 1
-				If ModuleProc.ThatsNullInt(rows(i)("Musi"), 0) = 1 Then
+				If ModuleProc.ThatsNullInt(rows(i)("Musi"), 0) = mlMUSI_ON_THIS Then
 					Continue For
 				End If
 
@@ -488,9 +484,9 @@ Partial Friend Class ClassPdfDef
 						Next
 						' The duplicate header and its detail rows are hidden with Musi = 1. Their
 						' ReportNo stays as it was.
-						rows(j)("Musi") = 1
+						rows(j)("Musi") = mlMUSI_ON_THIS
 						For k = 0 To rowsWorkEd.Length - 1
-							rowsWorkEd(k)("Musi") = 1
+							rowsWorkEd(k)("Musi") = mlMUSI_ON_THIS
 						Next
 					End If
 				Next
