@@ -76,17 +76,17 @@ Partial Friend Class ClassPdfDef
                         Case "MUSI"
                             Select Case sCode
                                 Case "NONE"
-                                    vOprStack(lBackUpGStack) = 0
+                                    vOprStack(lBackUpGStack) = mlMUSI_NONE
                                 Case "ONTHIS"
-                                    vOprStack(lBackUpGStack) = 1
+                                    vOprStack(lBackUpGStack) = mlMUSI_ON_THIS
                                 Case "ONUNDER"
-                                    vOprStack(lBackUpGStack) = 2
+                                    vOprStack(lBackUpGStack) = mlMUSI_ON_UNDER
                                 Case "ONTHISUNDER"
                                     vOprStack(lBackUpGStack) = 3
                                 Case "OFFTHIS"
-                                    vOprStack(lBackUpGStack) = 4
+                                    vOprStack(lBackUpGStack) = mlMUSI_OFF_THIS
                                 Case "OFFUNDER"
-                                    vOprStack(lBackUpGStack) = 8
+                                    vOprStack(lBackUpGStack) = mlMUSI_OFF_UNDER
                                 Case "OFFTHISUNDER"
                                     vOprStack(lBackUpGStack) = 12
                                 Case "ONTHISFIRST"
