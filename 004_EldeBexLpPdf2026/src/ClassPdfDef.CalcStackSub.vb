@@ -189,7 +189,7 @@ Partial Friend Class ClassPdfDef
                         Case "ROWHEIGHT"
                             '指定があればその値を設定する
                             If cRowHeight > -1 Then
-                                vOprStack(lBackUpGStack) = CType(cRowHeight, Decimal)
+                                vOprStack(lBackUpGStack) = cRowHeight
                             Else
                                 '指定がnoneならば、基準線との差
                                 vOprStack(lBackUpGStack) = GetRowHeightFromHorizontalLine(cY1, cBaseY1)
@@ -202,11 +202,10 @@ Partial Friend Class ClassPdfDef
                             If vStackValue(1, I) = "LINE1X" Then
                                 vOprStack(lBackUpGStack) = mcRowFromHorizontalLineX
                             Else
-                                Dim Str = CType(vStackValue(1, I), String)
                                 ' Val reads only the leading digits of the cut text. The number is
                                 ' one-based, so LINE3Y reads element 2, and 999 selects the last
                                 ' element.
-                                Dim Idx As Integer = Val(CutLeftStr(Str, 4))
+                                Dim Idx As Integer = Val(CutLeftStr(vStackValue(1, I), 4))
                                 If Idx <> 999 Then
                                     vOprStack(lBackUpGStack) = mcRowFromHorizontalLineY(Idx - 1)
                                 Else
@@ -302,10 +301,10 @@ Partial Friend Class ClassPdfDef
                         ' both bounds inclusive. For example 5 1 5 gives True. Two slots are
                         ' popped.
                         Case "BETWEEN"
-                            vTmp = CType(False, Object)
+                            vTmp = False
                             If vOprStack(lBackUpGStack - 3) >= vOprStack(lBackUpGStack - 2) Then
                                 If vOprStack(lBackUpGStack - 3) <= vOprStack(lBackUpGStack - 1) Then
-                                    vTmp = CType(True, Object)
+                                    vTmp = True
                                 End If
                             End If
                             vOprStack(lBackUpGStack - 3) = vTmp
@@ -507,8 +506,8 @@ Partial Friend Class ClassPdfDef
                         ' rewritten whether or not the point is inside. Five slots are popped, and
                         ' the result lands where the X was.
                         Case "INAREA"
-                            vTmp = CType(GetInArea(vOprStack(lBackUpGStack - 6), vOprStack(lBackUpGStack - 5), vOprStack(lBackUpGStack - 4), vOprStack(lBackUpGStack - 3), vOprStack(lBackUpGStack - 2), vOprStack(lBackUpGStack - 1)), Object)
-                            If vTmp = CType(True, Boolean) Then
+                            vTmp = GetInArea(vOprStack(lBackUpGStack - 6), vOprStack(lBackUpGStack - 5), vOprStack(lBackUpGStack - 4), vOprStack(lBackUpGStack - 3), vOprStack(lBackUpGStack - 2), vOprStack(lBackUpGStack - 1))
+                            If vTmp = True Then
                                 cXMin = GetMinNum(cXMin, vOprStack(lBackUpGStack - 6))
                                 cYMin = GetMinNum(cYMin, vOprStack(lBackUpGStack - 5))
                             End If
@@ -558,10 +557,10 @@ Partial Friend Class ClassPdfDef
                             lBackUpGStack = lBackUpGStack - 3
                         Case "STARTS"
                             ' The prefix test compares with the current culture.
-                            vOprStack(lBackUpGStack - 2) = ThatsNull(vOprStack(lBackUpGStack - 2)).StartsWith(CType(ThatsNull(vOprStack(lBackUpGStack - 1)), String))
+                            vOprStack(lBackUpGStack - 2) = ThatsNull(vOprStack(lBackUpGStack - 2)).StartsWith(ThatsNull(vOprStack(lBackUpGStack - 1)))
                             lBackUpGStack = lBackUpGStack - 1
                         Case "ENDS"
-                            vOprStack(lBackUpGStack - 2) = ThatsNull(vOprStack(lBackUpGStack - 2)).EndsWith(CType(ThatsNull(vOprStack(lBackUpGStack - 1)), String))
+                            vOprStack(lBackUpGStack - 2) = ThatsNull(vOprStack(lBackUpGStack - 2)).EndsWith(ThatsNull(vOprStack(lBackUpGStack - 1)))
                             lBackUpGStack = lBackUpGStack - 1
                         Case Else
                             Call ShowError()
