@@ -31,7 +31,7 @@ Partial Friend Class ClassPdfDef
 
 		' Row 0 holds the document name and row 1 a comma-separated pair such as 第 and 号明細書.
 		' EnumReport values used as indexes must stay below 16.
-		ReDim sDocumentName(1, mlMUSI_ON_THIS_FIRST - 1)
+		ReDim sDocumentName(1, EnumReport.erepOther)
 
 		For eRep = EnumReport.erepInfo To EnumReport.erepOther
 			Select Case eRep

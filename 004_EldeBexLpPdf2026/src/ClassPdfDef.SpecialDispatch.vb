@@ -16,8 +16,8 @@ Partial Friend Class ClassPdfDef
 		' A failing handler does not stop the loop: execution moves to the next statement, so the
 		' remaining keywords and reports still run and the error is reported once at the end.
 		On Error Resume Next
-		' Covers every report value from erepInfo through 15 inclusive, cast from a plain number.
-		For i As EnumReport = ClassPdfDef.EnumReport.erepInfo To CType(15, ClassPdfDef.EnumReport)
+		' Covers every report value from erepInfo through erepOther inclusive.
+		For i As EnumReport = ClassPdfDef.EnumReport.erepInfo To ClassPdfDef.EnumReport.erepOther
 			Dim strTokki() As String
 			Dim strJoken As Object
 			'join系の互換性(内訳での工種名連結など)

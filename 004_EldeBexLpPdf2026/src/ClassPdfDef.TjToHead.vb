@@ -106,7 +106,7 @@ Partial Friend Class ClassPdfDef
         Next
 
         '地番補助入力フォーマットは無条件でヘッダーに移動
-        For lReportId = EnumReport.erepInfo To 15
+        For lReportId = EnumReport.erepInfo To EnumReport.erepOther
             lReturn = CalcStack(mtJokenValue, lReportId, EnumSection.esecReport, EnumCol.ecolUserCodeFormat)
             If IsNothing(lReturn) = False Then
                 lNewRow = gdtHead.NewRow
@@ -169,7 +169,7 @@ Partial Friend Class ClassPdfDef
         lProgressValue = -1
 
         'レポートの順番に設計書の移し変えをする。
-        For lReportId = EnumReport.erepInfo To 15
+        For lReportId = EnumReport.erepInfo To EnumReport.erepOther
             ' The page memory, output number and column points start again for each report.
             lPageMemory = 0
             lOutputNo = 0

@@ -169,7 +169,7 @@ Partial Friend Class ClassPdfDef
         If targetRow IsNot Nothing AndAlso targetRow.Length > 0 Then
 
             ' -999 marks that no text has been matched yet for that report.
-            For erepThis = EnumReport.erepInfo To 15
+            For erepThis = EnumReport.erepInfo To EnumReport.erepOther
                 rowYFirst(erepThis) = -999
                 rowYLast(erepThis) = -999
                 rowYPre(erepThis) = -999
@@ -188,7 +188,7 @@ Partial Friend Class ClassPdfDef
                     dblTfs = ThatsNullNum(targetRow(i)("Tfs"), 0)
 
                     r = Nothing
-                    For erepThis = eReportFindStart To 15
+                    For erepThis = eReportFindStart To EnumReport.erepOther
                         ' Skip the report already found first, so a second hit is always a
                         ' different report.
                         If erepThis = eGetReportID1 Then
