@@ -185,7 +185,7 @@ Partial Friend Class ClassPdfDef
 		Dim dOutlineK As Decimal
 		Dim dOutlineR As Decimal
 		Dim dOutlineR1 As Decimal
-		Dim NextReec As String
+		Dim sNextQuantity As String
 
 		strReturnOutline = ""
 
@@ -198,11 +198,11 @@ Partial Friend Class ClassPdfDef
 				' 内容を分けて取得
 				Select Case arrayTemp(0)
 					Case "K"
-						dOutlineK = CDec(ThatsNullNum(arrayTemp(1), 0))
+						dOutlineK = ThatsNullNum(arrayTemp(1), 0)
 					Case "R"
-						dOutlineR = CDec(ThatsNullNum(arrayTemp(1), 0))
+						dOutlineR = ThatsNullNum(arrayTemp(1), 0)
 					Case "R1"
-						dOutlineR1 = CDec(ThatsNullNum(arrayTemp(1), 0))
+						dOutlineR1 = ThatsNullNum(arrayTemp(1), 0)
 				End Select
 			Next
 
@@ -213,14 +213,14 @@ Partial Friend Class ClassPdfDef
 
 				' The next row is read when one follows nCurrentRow.
 				If targetRow.Length - 1 >= nCurrentRow + 1 Then
-					NextReec = CStr(ThatsNull(targetRow(nCurrentRow + 1).Item("Quantity1")))
-					If ThatsNullNum(NextReec, 0) <> 0 Then
+					sNextQuantity = ThatsNull(targetRow(nCurrentRow + 1).Item("Quantity1"))
+					If ThatsNullNum(sNextQuantity, 0) <> 0 Then
 						' Keeps the comma-separated "key:value," format when sOutline lacks a
 						' trailing comma.
 						If sOutline.EndsWith(",") = False Then
 							strReturnOutline = ","
 						End If
-						strReturnOutline = strReturnOutline & "R1:" & NextReec & ","
+						strReturnOutline = strReturnOutline & "R1:" & sNextQuantity & ","
 					End If
 				End If
 
