@@ -31,7 +31,7 @@ Friend Class FormCheckMultipleBook
 
         Dim sKey As String
         Dim bDouble As Boolean
-        Dim ghost As Boolean
+        Dim bBreakNext As Boolean
         Dim iLastPage(1000) As Integer
         Dim iTarget As Integer
         Dim iChk As Integer
@@ -65,14 +65,14 @@ Friend Class FormCheckMultipleBook
                 ' The first book's header row goes straight below the fixed row.
                 iEndBook = .Rows.Fixed
                 iNextChkRow = -1
-                ghost = False
-                Dim i_2 As Integer = 0
-                Dim i_endPg_2 As Integer = 0
+                bBreakNext = False
+                Dim iLastPageIdx As Integer = 0
+                Dim iAttachPageIdx As Integer = 0
                 For i = 0 To drHead.Length - 1
-                    Dim pg As Integer = CInt(ThatsNullInt(drHead(i)("PageNo"), 0))
+                    Dim pg As Integer = ThatsNullInt(drHead(i)("PageNo"), 0)
                     ' A row with BodyDelimiter 2 forces a boundary on the row that follows it.
-                    bDouble = ghost
-                    ghost = False
+                    bDouble = bBreakNext
+                    bBreakNext = False
                     ' So does the first row on a page after the page of a BodyDelimiter 4 row.
                     If iEndPageNo > 0 AndAlso (iEndPageNo <> pg) Then
                         bDouble = True
@@ -89,12 +89,12 @@ Friend Class FormCheckMultipleBook
                             If iLastPage(0) = 0 Then
                                 iLastPage(0) = pg
                             Else
-                                i_2 += 1
-                                iLastPage(i_2) = pg
+                                iLastPageIdx += 1
+                                iLastPage(iLastPageIdx) = pg
                             End If
 
                         Case 2 ' 内訳書行クリア
-                            ghost = True
+                            bBreakNext = True
 
                         Case 4 ' 内訳書終了
                             iEndPageNo = ThatsNullInt(drHead(i)("PageNo"), 0)
@@ -107,9 +107,9 @@ Friend Class FormCheckMultipleBook
                         bDouble = True
                     End If
                     '要件としては添付資料リストにページがあるか
-                    If pg > 1000 AndAlso (pg - 1000) = iLastPage(i_endPg_2) Then
+                    If pg > 1000 AndAlso (pg - 1000) = iLastPage(iAttachPageIdx) Then
                         bDouble = True
-                        i_endPg_2 += 1
+                        iAttachPageIdx += 1
                     End If
                     If bDouble Then
                         ' iCurrentBook is -1 until the first boundary, so the first boundary only
@@ -639,14 +639,14 @@ Friend Class FormCheckMultipleBook
 
         DebugMultiBookAutoSelect = (UCase(GetXmlSettingStr(sFilePath, "MultiBook", "AutoStart")) = "TRUE")
 
-        Dim tmp = Split(GetXmlSettingStr(sFilePath, "MultiBook", "Checked"), ";")
-        For i As Integer = 0 To UBound(tmp)
-            If Len(tmp(i)) > 0 Then
+        Dim sEntries = Split(GetXmlSettingStr(sFilePath, "MultiBook", "Checked"), ";")
+        For i As Integer = 0 To UBound(sEntries)
+            If Len(sEntries(i)) > 0 Then
                 Dim r As Integer
                 Dim hRange As C1.Win.C1FlexGrid.CellRange
                 ' Entries are matched against the column 2 text, such as "name - 1つ目", with
                 ' case-sensitive full matching.
-                r = GridHead.FindRow(tmp(i), 0, 2, True, True, False)
+                r = GridHead.FindRow(sEntries(i), 0, 2, True, True, False)
                 ' 選択するユニークキーを探す
                 If r > -1 Then
                     hRange = GridHead.GetCellRange(r, 0)
@@ -656,7 +656,7 @@ Friend Class FormCheckMultipleBook
                     GridHead_AfterEdit(GridHead, New C1.Win.C1FlexGrid.RowColEventArgs(r, 0))
                 End If
                 '配下書類もチェックする
-                r = GridLower.FindRow(tmp(i), 0, 2, True, True, False)
+                r = GridLower.FindRow(sEntries(i), 0, 2, True, True, False)
                 If r > -1 Then
                     hRange = GridLower.GetCellRange(r, 0)
                     hRange.Checkbox = C1.Win.C1FlexGrid.CheckEnum.Checked
@@ -665,20 +665,20 @@ Friend Class FormCheckMultipleBook
             End If
         Next
 
-        tmp = Split(GetXmlSettingStr(sFilePath, "MultiBook", "Unchecked"), ";")
-        For i As Integer = 0 To UBound(tmp)
-            If Len(tmp(i)) > 0 Then
+        sEntries = Split(GetXmlSettingStr(sFilePath, "MultiBook", "Unchecked"), ";")
+        For i As Integer = 0 To UBound(sEntries)
+            If Len(sEntries(i)) > 0 Then
                 Dim r As Integer
                 Dim hRange As C1.Win.C1FlexGrid.CellRange
                 ' 非選択するユニークキーを探す
-                r = GridHead.FindRow(tmp(i), 0, 2, True, True, False)
+                r = GridHead.FindRow(sEntries(i), 0, 2, True, True, False)
                 If r > -1 Then
                     hRange = GridHead.GetCellRange(r, 0)
                     hRange.Checkbox = C1.Win.C1FlexGrid.CheckEnum.Unchecked
                     GridHead_AfterEdit(GridHead, New C1.Win.C1FlexGrid.RowColEventArgs(r, 0))
                 End If
                 '配下書類もチェックする
-                r = GridLower.FindRow(tmp(i), 0, 2, True, True, False)
+                r = GridLower.FindRow(sEntries(i), 0, 2, True, True, False)
                 If r > -1 Then
                     hRange = GridLower.GetCellRange(r, 0)
                     hRange.Checkbox = C1.Win.C1FlexGrid.CheckEnum.Unchecked

@@ -12,7 +12,7 @@ Friend Class FormGetFontSize
 			lblTextWidth.Text = " "
             lblTextWidth.Refresh()
             swd = lblTextWidth.Width
-            lblTextWidth.Text = CStr(s)
+            lblTextWidth.Text = s
             lblTextWidth.Refresh()
             ' With AutoSize on, the label width follows the text, in pixels.
             TextWidth = lblTextWidth.Width
