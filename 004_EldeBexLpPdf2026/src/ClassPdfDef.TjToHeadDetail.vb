@@ -35,7 +35,7 @@ Partial Friend Class ClassPdfDef
         On Error Resume Next
 
         Dim bFirst As Boolean
-        Dim sEncord As String
+        Dim sText As String
         Dim cX1 As Decimal, cY1 As Decimal, cTfs As Decimal
         Dim eSec(1) As EnumSection, sec As EnumSection
         Dim eSecInArea As EnumSection
@@ -53,7 +53,7 @@ Partial Friend Class ClassPdfDef
         Dim bP As Boolean
         Dim sVarVal() As String
         Dim sName As String
-        Dim bFirst3 As Boolean
+        Dim bHeadRead As Boolean
         Dim drNew As DataRow = Nothing
         Dim objSource As ClassAnalyzeAsGrid = New ClassAnalyzeAsGrid()
 
@@ -126,12 +126,12 @@ Partial Friend Class ClassPdfDef
 
                 If ThatsNullInt(targetRow(lLp)("PageNo")) = lPageNo Then
 
-                    sEncord = ThatsNull(targetRow(lLp)("Text"))
+                    sText = ThatsNull(targetRow(lLp)("Text"))
                     cX1 = ThatsNullNum(targetRow(lLp)("X1"))
                     cY1 = ThatsNullNum(targetRow(lLp)("Y1"))
                     cTfs = ThatsNullNum(targetRow(lLp)("TFS"))
 
-                    If Len(sEncord) > 0 Then
+                    If Len(sText) > 0 Then
 
                         eSec(0) = EnumSection.esecNone
                         If bBaseFill(0) Then
@@ -347,7 +347,7 @@ Partial Friend Class ClassPdfDef
                                 End If
                                 For eCol = EnumCol.ecolMusi To 53
 
-                                    vValue = CalcStack(mtJokenValue, eReport, sec, eCol, sTableConText(eCol), vTableValue(eCol), cXMin(eCol), cYMin(eCol), cLocalX, cLocalY, sEncord, cX1, cY1, cTfs, sTekiyo, cRowHeight, cBaseY(2), sTableConTextLine(eCol), cTableConTextLineY(eCol), lPageNo, objSource, sTableConTextLineWithY(eCol))
+                                    vValue = CalcStack(mtJokenValue, eReport, sec, eCol, sTableConText(eCol), vTableValue(eCol), cXMin(eCol), cYMin(eCol), cLocalX, cLocalY, sText, cX1, cY1, cTfs, sTekiyo, cRowHeight, cBaseY(2), sTableConTextLine(eCol), cTableConTextLineY(eCol), lPageNo, objSource, sTableConTextLineWithY(eCol))
                                     ' sTekiyo is used as scratch throughout. Whatever it holds
                                     ' after CalcStack is kept as this column's area string for
                                     ' staff-mode drawing. eSecInArea keeps only the section of the
@@ -364,7 +364,7 @@ Partial Friend Class ClassPdfDef
                                                     sInArea(eCol) = GetSoutaiXYToZettaiXY(sInArea(eCol), cBaseX(0), cBaseY(0))
                                                 Case EnumSection.esecBodyCol
                                                     If cRowHeight > Decimal.MinusOne Then
-                                                        sInArea(eCol) = GetSoutaiXYToZettaiXY(sInArea(eCol), cBaseX(2), cBaseY(2), CDec((lRow - 1)) * cRowHeight)
+                                                        sInArea(eCol) = GetSoutaiXYToZettaiXY(sInArea(eCol), cBaseX(2), cBaseY(2), (lRow - 1) * cRowHeight)
                                                     ElseIf cRowHeight = -1 Then
                                                         sInArea(eCol) = GetSoutaiXYToZettaiXY(sInArea(eCol), cBaseX(2), cBaseY(2), GetRowPosYSFromHorizontalLine(cY1, cBaseY(2), True))
                                                     Else
@@ -388,12 +388,12 @@ Partial Friend Class ClassPdfDef
                                     If Not IsNothing(vValue) Then
 
                                         If cY1 = cTableConTextLineY(eCol) OrElse cTableConTextLineY(eCol) = -999 Then
-                                            sTableConText(eCol) = sTableConText(eCol) & sEncord
-                                            sTableConTextLine(eCol) = sTableConTextLine(eCol) & sEncord
+                                            sTableConText(eCol) = sTableConText(eCol) & sText
+                                            sTableConTextLine(eCol) = sTableConTextLine(eCol) & sText
                                             If sTableConTextLineWithY(eCol).Length = 0 Then sTableConTextLineWithY(eCol) = ThatsNull(cX1) & "," & ThatsNull(cY1)
                                         Else
-                                            sTableConText(eCol) = sTableConText(eCol) & sEncord
-                                            sTableConTextLine(eCol) = sTableConTextLine(eCol) & vbCrLf & sEncord
+                                            sTableConText(eCol) = sTableConText(eCol) & sText
+                                            sTableConTextLine(eCol) = sTableConTextLine(eCol) & vbCrLf & sText
                                             sTableConTextLineWithY(eCol) = sTableConTextLineWithY(eCol) & vbCrLf & ThatsNull(cX1) & "," & ThatsNull(cY1)
                                         End If
                                         cTableConTextLineY(eCol) = cY1
@@ -511,7 +511,7 @@ Partial Friend Class ClassPdfDef
                                                 ' Marks that a header value was read on this page,
                                                 ' which triggers the header-row write after the
                                                 ' loop.
-                                                If sec = EnumSection.esecHeadCol Then bFirst3 = True
+                                                If sec = EnumSection.esecHeadCol Then bHeadRead = True
 
                                                 Exit For
 
@@ -546,7 +546,7 @@ Partial Friend Class ClassPdfDef
             ' belongs to the previous report number as well, so lLp starts at 1. That writes
             ' LineNo 0 rows for both lReportNo - 1 and lReportNo. When lLp is 0, only lReportNo
             ' gets a header row.
-            If bFirst3 OrElse cPageConDiffH <> Decimal.Zero Then
+            If bHeadRead OrElse cPageConDiffH <> Decimal.Zero Then
 
                 If cPageConDiffH = Decimal.Zero Then
                     lLp = 0
