@@ -54,8 +54,7 @@ Partial Friend Class ClassPdfDef
         SetMdbPdfStreamTjToReportId = False
         Dim lStart As Integer = 1
         Dim lEnd As Integer
-        Dim ll As Integer
-        Dim sJoken As String
+        Dim lPageNo As Integer
         ' Index 0 holds the first report found on the page, and index 1 a second, different report
         ' on the same page.
         Dim erepGetReportID(1) As EnumReport
@@ -68,24 +67,23 @@ Partial Friend Class ClassPdfDef
 
         areaTexts.Clear()
 
-        sJoken = "Operator='Tj' OR Operator='TJ'"
         ' Rows must stay sorted by PageNo first, because the per-page scan stops at the first row
         ' of a later page. The result is a snapshot array, so rows copied in below are never
         ' scanned.
-        Dim targetRows = gdtTj.Select(sJoken, "PageNo,Y1,X1,ObjOrder")
+        Dim targetRows = gdtTj.Select("Operator='Tj' OR Operator='TJ'", "PageNo,Y1,X1,ObjOrder")
         If targetRows IsNot Nothing AndAlso targetRows.Length > 0 Then
             ' Cleared so the first page is never treated as a continuation.
             mePreviousReportId = EnumReport.erepNone
-            For ll = lStart To lEnd
+            For lPageNo = lStart To lEnd
                 cCol = EnumCol.ecolIsReport
                 eReport = EnumReport.erepInfo
-                Call SetMdbPdfStreamTjToReportIdSub(ll, cCol, eReport, erepGetReportID(0), erepGetReportID(1), targetRows)
+                Call SetMdbPdfStreamTjToReportIdSub(lPageNo, cCol, eReport, erepGetReportID(0), erepGetReportID(1), targetRows)
                 ' A page with no report header of its own is retried as a continuation page,
                 ' searching from the previous page's report. It is kept only when that same report
                 ' matches; otherwise the page stays untagged.
                 If mePreviousReportId <> EnumReport.erepNone AndAlso erepGetReportID(0) = EnumReport.erepNone Then
                     cCol = EnumCol.ecolIsReportNext
-                    Call SetMdbPdfStreamTjToReportIdSub(ll, cCol, mePreviousReportId, erepGetReportID(0), erepGetReportID(1), targetRows)
+                    Call SetMdbPdfStreamTjToReportIdSub(lPageNo, cCol, mePreviousReportId, erepGetReportID(0), erepGetReportID(1), targetRows)
                     If mePreviousReportId = erepGetReportID(0) Then
                     Else
                         erepGetReportID(0) = EnumReport.erepNone
@@ -94,7 +92,7 @@ Partial Friend Class ClassPdfDef
                 End If
                 If erepGetReportID(0) Then
                     For i As Integer = 0 To gdtTj.Rows.Count - 1
-                        If ThatsNullInt(gdtTj.Rows(i)("PageNo"), 0) = ll Then
+                        If ThatsNullInt(gdtTj.Rows(i)("PageNo"), 0) = lPageNo Then
                             gdtTj.Rows(i)("ReportId") = erepGetReportID(0)
                         End If
                     Next
@@ -107,7 +105,7 @@ Partial Friend Class ClassPdfDef
                     ' The loop end is fixed when the loop starts, so the copies added here are not
                     ' visited again in this loop.
                     For i As Integer = 0 To gdtTj.Rows.Count - 1
-                        If ThatsNullInt(gdtTj.Rows(i)("PageNo"), 0) = ll Then
+                        If ThatsNullInt(gdtTj.Rows(i)("PageNo"), 0) = lPageNo Then
                             Dim newRow As DataRow = gdtTj.NewRow
                             newRow("PageNo") = gdtTj.Rows(i)("PageNo")
                             ' The copy keeps the page, order, text, position and size but carries
@@ -134,8 +132,8 @@ Partial Friend Class ClassPdfDef
                 Else
                     mePreviousReportId = erepGetReportID(1)
                 End If
-                ' ll / lEnd is floating division; page 3 of 8 gives 37.5, which CInt rounds to 38.
-                If lEnd <> 0 Then gclsPdf.RaiseEventProgress("設計書ファイルを解析中...", "3/4", CInt(ll / lEnd * 100))
+                ' lPageNo / lEnd is floating division; page 3 of 8 gives 37.5, which CInt rounds to 38.
+                If lEnd <> 0 Then gclsPdf.RaiseEventProgress("設計書ファイルを解析中...", "3/4", CInt(lPageNo / lEnd * 100))
             Next
         End If
         gclsPdf.RaiseEventProgress("設計書ファイルを解析中...", "3/4", 100)
