@@ -59,7 +59,7 @@ Partial Friend Class ClassPdfDef
         Dim iLevel%
         Dim sLine As String
         Dim sWord As String
-        Dim mvStackValue
+        Dim vStackValue
         Dim iCount As Integer
         Dim sLeft As String
         Dim sRight As String
@@ -115,15 +115,15 @@ Partial Friend Class ClassPdfDef
                     ' The last column is always kept empty: UBound gives its index, it is filled,
                     ' and one more empty column is added. For example, bounds (1,0) become (1,1),
                     ' with column 0 holding the pair.
-                    mvStackValue = mtJokenValue(iEnumReport, iEnumSection, iEnumCol, iEnumStackType)
-                    iCount = UBound(mvStackValue, 2)
-                    mvStackValue(0, iCount) = sLeft
-                    mvStackValue(1, iCount) = sRight
+                    vStackValue = mtJokenValue(iEnumReport, iEnumSection, iEnumCol, iEnumStackType)
+                    iCount = UBound(vStackValue, 2)
+                    vStackValue(0, iCount) = sLeft
+                    vStackValue(1, iCount) = sRight
                     ' ReDim Preserve can only grow the last dimension, so pairs are stored along
                     ' dimension 2.
-                    ReDim Preserve mvStackValue(1, iCount + 1)
+                    ReDim Preserve vStackValue(1, iCount + 1)
                     mtJokenValue(iEnumReport, iEnumSection, iEnumCol, iEnumStackType) = Nothing
-                    mtJokenValue(iEnumReport, iEnumSection, iEnumCol, iEnumStackType) = mvStackValue
+                    mtJokenValue(iEnumReport, iEnumSection, iEnumCol, iEnumStackType) = vStackValue
                 Case -1
                     'コメント
             End Select
