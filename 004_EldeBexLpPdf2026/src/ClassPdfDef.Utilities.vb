@@ -353,7 +353,7 @@ Partial Friend Class ClassPdfDef
     Private Sub InitializeClass()
         mcoToId(0) = New Collection
         With mcoToId(0)
-            .Add(EnumCol.ecolNone, "")
+            .Add(EnumReport.erepNone, "")
             .Add(EnumReport.erepCover, "HYOUSI")
             .Add(EnumReport.erepKutiwake, "KUTIWAKE")
             .Add(EnumReport.erepUtiwake, "UTIWAKE")
@@ -372,7 +372,7 @@ Partial Friend Class ClassPdfDef
 
         mcoToId(1) = New Collection
         With mcoToId(1)
-            .Add(EnumCol.ecolNone, "")
+            .Add(EnumSection.esecNone, "")
 
             .Add(EnumSection.esecReport, "REPORT")
             .Add(EnumSection.esecHeadInfo, "HEADINFO")
