@@ -197,22 +197,22 @@ Friend Module ModuleProc
 
     Public Function GetLocalSettingFilePath(Optional ByVal bShowErrMessage As Boolean = True) As String
         On Error Resume Next
-        Dim edition As String = My.Application.Info.DirectoryPath
+        Dim sFilePath As String = My.Application.Info.DirectoryPath
         ' Makes sure there is exactly one "\" between the folder and the file name.
-        If edition.Substring(edition.Length - 1, 1) <> "\" Then
-            edition = edition & "\"
+        If sFilePath.Substring(sFilePath.Length - 1, 1) <> "\" Then
+            sFilePath = sFilePath & "\"
         End If
-        edition = edition & "LandSetting.xml"
+        sFilePath = sFilePath & "LandSetting.xml"
 
         ' Returns "" when the file is missing. The message box appears only when
         ' bShowErrMessage is True.
-        If Not System.IO.File.Exists(edition) Then
+        If Not System.IO.File.Exists(sFilePath) Then
             If bShowErrMessage = True Then
                 MsgBox("設定保存用のファイルが見つかりません", , "エラーメッセージ")
             End If
-            edition = "" '2013.11.12 追加
+            sFilePath = "" '2013.11.12 追加
         End If
-        Return edition
+        Return sFilePath
     End Function
 
     ''' <summary>
