@@ -8,7 +8,7 @@ Partial Friend Class ClassPdfDef
     ''' result. cXMin, cYMin and sInArea are outputs written by INAREA.
     ''' </summary>
     Private Function CalcStackSub(ByRef vStackValue As Object, ByRef sConText As String, ByRef vConValue As Object, ByRef cXMin As Decimal, ByRef cYMin As Decimal, ByRef cX1S As Decimal, ByRef cY1S As Decimal, ByRef sText As String, ByRef cX1 As Decimal, ByRef cY1 As Decimal, ByRef cTfs As Decimal, ByRef sInArea As String, cRowHeight As Decimal, cBaseY1 As Decimal, ByRef sConTextLine As String, ByRef cConTextLineY As Decimal, ByRef lCurrentPage As Integer, ByRef clsMatrix As ClassAnalyzeAsGrid, ByRef sConTextLineWithY As String) As Object
-        Dim cInAreaIsSZ As Boolean = False
+        Dim bInAreaIsS As Boolean = False
         Dim vOprStack() As Object
         Dim vTmp As Object
         Dim aSplit() As String
@@ -168,16 +168,16 @@ Partial Friend Class ClassPdfDef
                             vOprStack(lBackUpGStack) = cX1
                             ' Records which coordinate set was pushed last, so a later INAREA can
                             ' tag sInArea with Z or S.
-                            cInAreaIsSZ = False
+                            bInAreaIsS = False
                         Case "XS"
                             vOprStack(lBackUpGStack) = cX1S
-                            cInAreaIsSZ = True
+                            bInAreaIsS = True
                         Case "YZ"
                             vOprStack(lBackUpGStack) = cY1
-                            cInAreaIsSZ = False
+                            bInAreaIsS = False
                         Case "YS"
                             vOprStack(lBackUpGStack) = cY1S
-                            cInAreaIsSZ = True
+                            bInAreaIsS = True
                         Case "XMIN"
                             vOprStack(lBackUpGStack) = cXMin
                         Case "YMIN"
@@ -513,7 +513,7 @@ Partial Friend Class ClassPdfDef
                             End If
                             ' The S or Z prefix comes from the last XS, YS, XZ or YZ token read
                             ' before this INAREA, not from the operands themselves.
-                            If cInAreaIsSZ Then
+                            If bInAreaIsS Then
                                 sInArea = "S,"
                             Else
                                 sInArea = "Z,"
