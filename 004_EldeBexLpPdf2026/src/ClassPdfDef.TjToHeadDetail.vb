@@ -50,9 +50,9 @@ Partial Friend Class ClassPdfDef
         Dim lLp As Integer, lLineNo As Integer
         Dim lRowPrev As Integer
         Dim cDiff As Decimal
-        Dim bP As Boolean
+        Dim bInArea As Boolean
         Dim sVarVal() As String
-        Dim sName As String
+        Dim sStandLine As String
         Dim bHeadRead As Boolean
         Dim drNew As DataRow = Nothing
         Dim objSource As ClassAnalyzeAsGrid = New ClassAnalyzeAsGrid()
@@ -293,13 +293,13 @@ Partial Friend Class ClassPdfDef
                                                 ElseIf eSecInArea = EnumSection.esecBodyCol Then
                                                     cDiff = cPageConDiffB
                                                 End If
-                                                bP = False
+                                                bInArea = False
                                                 If eSecInArea = EnumSection.esecHeadCol Then
-                                                    bP = GetInArea(ThatsNullNum(sVarVal(0)), ThatsNullNum(sVarVal(1)) - cDiff, cBaseX(0), cBaseY(0), cBaseX(1), cBaseY(1))
+                                                    bInArea = GetInArea(ThatsNullNum(sVarVal(0)), ThatsNullNum(sVarVal(1)) - cDiff, cBaseX(0), cBaseY(0), cBaseX(1), cBaseY(1))
                                                 ElseIf eSecInArea = EnumSection.esecBodyCol Then
-                                                    bP = GetInArea(ThatsNullNum(sVarVal(0)), ThatsNullNum(sVarVal(1)) - cDiff, cBaseX(2), cBaseY(2), cBaseX(3), cBaseY(3))
+                                                    bInArea = GetInArea(ThatsNullNum(sVarVal(0)), ThatsNullNum(sVarVal(1)) - cDiff, cBaseX(2), cBaseY(2), cBaseX(3), cBaseY(3))
                                                 End If
-                                                If bP Then
+                                                If bInArea Then
 
                                                     drNew = gdtTj.NewRow()
                                                     drNew("PageNo") = lPageNo
@@ -443,12 +443,12 @@ Partial Friend Class ClassPdfDef
 
                                                         ' When the joined text is still over 127, it is
                                                         ' split once after the longest leading part that
-                                                        ' CarefulLeftB allows within 127. Len(sName) + 1 is
+                                                        ' CarefulLeftB allows within 127. Len(sStandLine) + 1 is
                                                         ' the character position just after that part.
                                                         If GetLenB(sTekiyo) > 127 Then
                                                             sTekiyo = DeleteCrLf(sTekiyo)
-                                                            sName = CarefulLeftB(sTekiyo, 127)
-                                                            sTekiyo = sName & vbCrLf & Mid(sTekiyo, Len(sName) + 1)
+                                                            sStandLine = CarefulLeftB(sTekiyo, 127)
+                                                            sTekiyo = sStandLine & vbCrLf & Mid(sTekiyo, Len(sStandLine) + 1)
                                                         End If
 
                                                 End Select
@@ -611,8 +611,8 @@ Partial Friend Class ClassPdfDef
                                             End If
                                             If GetLenB(sTekiyo) > 127 Then
                                                 sTekiyo = DeleteCrLf(sTekiyo)
-                                                sName = CarefulLeftB(sTekiyo, 127)
-                                                sTekiyo = sName & vbCrLf & Mid(sTekiyo, Len(sName) + 1)
+                                                sStandLine = CarefulLeftB(sTekiyo, 127)
+                                                sTekiyo = sStandLine & vbCrLf & Mid(sTekiyo, Len(sStandLine) + 1)
                                             End If
                                             ' Same HSTAND line rules as for detail rows, and then
                                             ' the column's MaxLength is applied.
@@ -656,13 +656,13 @@ Partial Friend Class ClassPdfDef
                         ElseIf eSecInArea = EnumSection.esecBodyCol Then
                             cDiff = cPageConDiffB
                         End If
-                        bP = False
+                        bInArea = False
                         If eSecInArea = EnumSection.esecHeadCol Then
-                            bP = GetInArea(ThatsNullNum(sVarVal(0)), ThatsNullNum(sVarVal(1)) - cDiff, cBaseX(0), cBaseY(0), cBaseX(1), cBaseY(1))
+                            bInArea = GetInArea(ThatsNullNum(sVarVal(0)), ThatsNullNum(sVarVal(1)) - cDiff, cBaseX(0), cBaseY(0), cBaseX(1), cBaseY(1))
                         ElseIf eSecInArea = EnumSection.esecBodyCol Then
-                            bP = GetInArea(ThatsNullNum(sVarVal(0)), ThatsNullNum(sVarVal(1)) - cDiff, cBaseX(2), cBaseY(2), cBaseX(3), cBaseY(3))
+                            bInArea = GetInArea(ThatsNullNum(sVarVal(0)), ThatsNullNum(sVarVal(1)) - cDiff, cBaseX(2), cBaseY(2), cBaseX(3), cBaseY(3))
                         End If
-                        If bP Then
+                        If bInArea Then
 
                             drNew = gdtTj.NewRow()
                             drNew("PageNo") = lPageNo
