@@ -150,9 +150,9 @@ Partial Friend Class ClassPdfDef
         Dim r As Object
 
         Dim sText As String
-        Dim dblX As Decimal
-        Dim dblY As Decimal
-        Dim dblTfs As Decimal
+        Dim cX1 As Decimal
+        Dim cY1 As Decimal
+        Dim cTfs As Decimal
         Dim rowTxtTmp(16) As String
         Dim rowTxtPre(16) As String
         Dim rowTxtOut(16) As String
@@ -181,9 +181,9 @@ Partial Friend Class ClassPdfDef
                 End If
                 If ThatsNullInt(targetRow(i)("PageNo"), 0) = lPageNo Then
                     sText = ThatsNull(targetRow(i)("Text"))
-                    dblX = ThatsNullNum(targetRow(i)("X1"), 0)
-                    dblY = ThatsNullNum(targetRow(i)("Y1"), 0)
-                    dblTfs = ThatsNullNum(targetRow(i)("Tfs"), 0)
+                    cX1 = ThatsNullNum(targetRow(i)("X1"), 0)
+                    cY1 = ThatsNullNum(targetRow(i)("Y1"), 0)
+                    cTfs = ThatsNullNum(targetRow(i)("Tfs"), 0)
 
                     r = Nothing
                     For erepThis = eReportFindStart To EnumReport.erepOther
@@ -192,7 +192,7 @@ Partial Friend Class ClassPdfDef
                         If erepThis = eGetReportID1 Then
                         Else
                             'レポート全体組み合わせ判定
-                            r = CalcStack(mtJokenValue, erepThis, EnumSection.esecReport, ecolReport, rowTxtTmp(erepThis), JokenOldTemp(erepThis), rowYFirst(erepThis), rowYLast(erepThis), 0, 0, sText, dblX, dblY, dblTfs, "", 0, 0, rowTxtPre(erepThis), rowYPre(erepThis), lPageNo, (Nothing), rowTxtOut(erepThis))
+                            r = CalcStack(mtJokenValue, erepThis, EnumSection.esecReport, ecolReport, rowTxtTmp(erepThis), JokenOldTemp(erepThis), rowYFirst(erepThis), rowYLast(erepThis), 0, 0, sText, cX1, cY1, cTfs, "", 0, 0, rowTxtPre(erepThis), rowYPre(erepThis), lPageNo, (Nothing), rowTxtOut(erepThis))
                             If IsNothing(r) = False Then
                                 rowTxtTmp(erepThis) = String.Concat(rowTxtTmp(erepThis), sText)
                                 ' CalcStack's result is passed back in on the next text item as
@@ -200,12 +200,12 @@ Partial Friend Class ClassPdfDef
                                 JokenOldTemp(erepThis) = r
                                 ' Texts at the same Y as the previous match join the same line; a
                                 ' new Y starts a new line with CrLf.
-                                If dblY = rowYPre(erepThis) OrElse rowYPre(erepThis) = -999 Then
+                                If cY1 = rowYPre(erepThis) OrElse rowYPre(erepThis) = -999 Then
                                     rowTxtPre(erepThis) = String.Concat(rowTxtPre(erepThis), sText)
                                 Else
                                     rowTxtPre(erepThis) = String.Concat(rowTxtPre(erepThis), vbCrLf, sText)
                                 End If
-                                rowYPre(erepThis) = dblY
+                                rowYPre(erepThis) = cY1
                                 ' True means this report's full condition is met, so other reports
                                 ' are not tried for this text item.
                                 If r = True Then Exit For
