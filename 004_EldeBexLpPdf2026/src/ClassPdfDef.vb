@@ -54,8 +54,7 @@ Partial Friend Class ClassPdfDef
         SetMdbPdfStreamTjToReportId = False
         Dim lStart As Integer = 1
         Dim lEnd As Integer
-        Dim ll As Integer
-        Dim sJoken As String
+        Dim lPageNo As Integer
         ' Index 0 holds the first report found on the page, and index 1 a second, different report
         ' on the same page.
         Dim erepGetReportID(1) As EnumReport
@@ -68,24 +67,23 @@ Partial Friend Class ClassPdfDef
 
         areaTexts.Clear()
 
-        sJoken = "Operator='Tj' OR Operator='TJ'"
         ' Rows must stay sorted by PageNo first, because the per-page scan stops at the first row
         ' of a later page. The result is a snapshot array, so rows copied in below are never
         ' scanned.
-        Dim targetRows = gdtTj.Select(sJoken, "PageNo,Y1,X1,ObjOrder")
+        Dim targetRows = gdtTj.Select("Operator='Tj' OR Operator='TJ'", "PageNo,Y1,X1,ObjOrder")
         If targetRows IsNot Nothing AndAlso targetRows.Length > 0 Then
             ' Cleared so the first page is never treated as a continuation.
             mePreviousReportId = EnumReport.erepNone
-            For ll = lStart To lEnd
+            For lPageNo = lStart To lEnd
                 cCol = EnumCol.ecolIsReport
                 eReport = EnumReport.erepInfo
-                Call SetMdbPdfStreamTjToReportIdSub(ll, cCol, eReport, erepGetReportID(0), erepGetReportID(1), targetRows)
+                Call SetMdbPdfStreamTjToReportIdSub(lPageNo, cCol, eReport, erepGetReportID(0), erepGetReportID(1), targetRows)
                 ' A page with no report header of its own is retried as a continuation page,
                 ' searching from the previous page's report. It is kept only when that same report
                 ' matches; otherwise the page stays untagged.
                 If mePreviousReportId <> EnumReport.erepNone AndAlso erepGetReportID(0) = EnumReport.erepNone Then
                     cCol = EnumCol.ecolIsReportNext
-                    Call SetMdbPdfStreamTjToReportIdSub(ll, cCol, mePreviousReportId, erepGetReportID(0), erepGetReportID(1), targetRows)
+                    Call SetMdbPdfStreamTjToReportIdSub(lPageNo, cCol, mePreviousReportId, erepGetReportID(0), erepGetReportID(1), targetRows)
                     If mePreviousReportId = erepGetReportID(0) Then
                     Else
                         erepGetReportID(0) = EnumReport.erepNone
@@ -94,7 +92,7 @@ Partial Friend Class ClassPdfDef
                 End If
                 If erepGetReportID(0) Then
                     For i As Integer = 0 To gdtTj.Rows.Count - 1
-                        If ThatsNullInt(gdtTj.Rows(i)("PageNo"), 0) = ll Then
+                        If ThatsNullInt(gdtTj.Rows(i)("PageNo"), 0) = lPageNo Then
                             gdtTj.Rows(i)("ReportId") = erepGetReportID(0)
                         End If
                     Next
@@ -107,7 +105,7 @@ Partial Friend Class ClassPdfDef
                     ' The loop end is fixed when the loop starts, so the copies added here are not
                     ' visited again in this loop.
                     For i As Integer = 0 To gdtTj.Rows.Count - 1
-                        If ThatsNullInt(gdtTj.Rows(i)("PageNo"), 0) = ll Then
+                        If ThatsNullInt(gdtTj.Rows(i)("PageNo"), 0) = lPageNo Then
                             Dim newRow As DataRow = gdtTj.NewRow
                             newRow("PageNo") = gdtTj.Rows(i)("PageNo")
                             ' The copy keeps the page, order, text, position and size but carries
@@ -134,8 +132,8 @@ Partial Friend Class ClassPdfDef
                 Else
                     mePreviousReportId = erepGetReportID(1)
                 End If
-                ' ll / lEnd is floating division; page 3 of 8 gives 37.5, which CInt rounds to 38.
-                If lEnd <> 0 Then gclsPdf.RaiseEventProgress("設計書ファイルを解析中...", "3/4", CInt(ll / lEnd * 100))
+                ' lPageNo / lEnd is floating division; page 3 of 8 gives 37.5, which CInt rounds to 38.
+                If lEnd <> 0 Then gclsPdf.RaiseEventProgress("設計書ファイルを解析中...", "3/4", CInt(lPageNo / lEnd * 100))
             Next
         End If
         gclsPdf.RaiseEventProgress("設計書ファイルを解析中...", "3/4", 100)
@@ -152,9 +150,9 @@ Partial Friend Class ClassPdfDef
         Dim r As Object
 
         Dim sText As String
-        Dim dblX As Decimal
-        Dim dblY As Decimal
-        Dim dblTfs As Decimal
+        Dim cX1 As Decimal
+        Dim cY1 As Decimal
+        Dim cTfs As Decimal
         Dim rowTxtTmp(16) As String
         Dim rowTxtPre(16) As String
         Dim rowTxtOut(16) As String
@@ -169,7 +167,7 @@ Partial Friend Class ClassPdfDef
         If targetRow IsNot Nothing AndAlso targetRow.Length > 0 Then
 
             ' -999 marks that no text has been matched yet for that report.
-            For erepThis = EnumReport.erepInfo To 15
+            For erepThis = EnumReport.erepInfo To EnumReport.erepOther
                 rowYFirst(erepThis) = -999
                 rowYLast(erepThis) = -999
                 rowYPre(erepThis) = -999
@@ -183,18 +181,18 @@ Partial Friend Class ClassPdfDef
                 End If
                 If ThatsNullInt(targetRow(i)("PageNo"), 0) = lPageNo Then
                     sText = ThatsNull(targetRow(i)("Text"))
-                    dblX = ThatsNullNum(targetRow(i)("X1"), 0)
-                    dblY = ThatsNullNum(targetRow(i)("Y1"), 0)
-                    dblTfs = ThatsNullNum(targetRow(i)("Tfs"), 0)
+                    cX1 = ThatsNullNum(targetRow(i)("X1"), 0)
+                    cY1 = ThatsNullNum(targetRow(i)("Y1"), 0)
+                    cTfs = ThatsNullNum(targetRow(i)("Tfs"), 0)
 
                     r = Nothing
-                    For erepThis = eReportFindStart To 15
+                    For erepThis = eReportFindStart To EnumReport.erepOther
                         ' Skip the report already found first, so a second hit is always a
                         ' different report.
                         If erepThis = eGetReportID1 Then
                         Else
                             'レポート全体組み合わせ判定
-                            r = CalcStack(mtJokenValue, erepThis, EnumSection.esecReport, ecolReport, rowTxtTmp(erepThis), JokenOldTemp(erepThis), rowYFirst(erepThis), rowYLast(erepThis), 0, 0, sText, dblX, dblY, dblTfs, "", 0, 0, rowTxtPre(erepThis), rowYPre(erepThis), lPageNo, (Nothing), rowTxtOut(erepThis))
+                            r = CalcStack(mtJokenValue, erepThis, EnumSection.esecReport, ecolReport, rowTxtTmp(erepThis), JokenOldTemp(erepThis), rowYFirst(erepThis), rowYLast(erepThis), 0, 0, sText, cX1, cY1, cTfs, "", 0, 0, rowTxtPre(erepThis), rowYPre(erepThis), lPageNo, (Nothing), rowTxtOut(erepThis))
                             If IsNothing(r) = False Then
                                 rowTxtTmp(erepThis) = String.Concat(rowTxtTmp(erepThis), sText)
                                 ' CalcStack's result is passed back in on the next text item as
@@ -202,12 +200,12 @@ Partial Friend Class ClassPdfDef
                                 JokenOldTemp(erepThis) = r
                                 ' Texts at the same Y as the previous match join the same line; a
                                 ' new Y starts a new line with CrLf.
-                                If dblY = rowYPre(erepThis) OrElse rowYPre(erepThis) = -999 Then
+                                If cY1 = rowYPre(erepThis) OrElse rowYPre(erepThis) = -999 Then
                                     rowTxtPre(erepThis) = String.Concat(rowTxtPre(erepThis), sText)
                                 Else
                                     rowTxtPre(erepThis) = String.Concat(rowTxtPre(erepThis), vbCrLf, sText)
                                 End If
-                                rowYPre(erepThis) = dblY
+                                rowYPre(erepThis) = cY1
                                 ' True means this report's full condition is met, so other reports
                                 ' are not tried for this text item.
                                 If r = True Then Exit For
