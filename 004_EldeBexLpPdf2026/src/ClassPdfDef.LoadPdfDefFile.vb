@@ -7,9 +7,9 @@ Partial Friend Class ClassPdfDef
         Dim iEnumSection As EnumSection
         Dim iEnumCol As EnumCol
         Dim iEnumStackType As EnumStackType
-        For iEnumReport = EnumReport.erepInfo To EnumReport.erepOuka
-            For iEnumSection = EnumSection.esecReport To EnumSection.esecHosoku
-                For iEnumCol = EnumCol.ecolReportColNone To EnumCol.ecolReportColOpNo
+        For iEnumReport = EnumReport.erepInfo To EnumReport.erepOther
+            For iEnumSection = EnumSection.esecReport To EnumSection.esecBodyCol
+                For iEnumCol = EnumCol.ecolReportColNone To EnumCol.ecolTemp16
                     For iEnumStackType = EnumStackType.esttJoken To EnumStackType.esttValue3
                         tJokenValue(iEnumReport, iEnumSection, iEnumCol, iEnumStackType) = Nothing
                     Next
@@ -25,9 +25,9 @@ Partial Friend Class ClassPdfDef
         Dim iEnumStackType As EnumStackType
         Dim tJokenValueStack(1, 0) As Object
 
-        For iEnumReport = EnumReport.erepInfo To EnumReport.erepOuka
-            For iEnumSection = EnumSection.esecReport To EnumSection.esecHosoku
-                For iEnumCol = EnumCol.ecolReportColNone To EnumCol.ecolReportColOpNo
+        For iEnumReport = EnumReport.erepInfo To EnumReport.erepOther
+            For iEnumSection = EnumSection.esecReport To EnumSection.esecBodyCol
+                For iEnumCol = EnumCol.ecolReportColNone To EnumCol.ecolTemp16
                     For iEnumStackType = EnumStackType.esttJoken To EnumStackType.esttValue3
                         tJokenValue(iEnumReport, iEnumSection, iEnumCol, iEnumStackType) = tJokenValueStack
                     Next

@@ -298,8 +298,6 @@ Partial Friend Class ClassPdfDef
         ecolTemp16
         ecolTableColEnd
         eColEnd
-        ' Last column that rules are kept for.
-        ecolReportColOpNo = ecolTemp16
     End Enum
 
     Private Enum EnumReport As Integer
@@ -320,8 +318,6 @@ Partial Friend Class ClassPdfDef
         erepDaika9
         erepOther
         erepEnd
-        ' Last report that rules are kept for (LoadPdfDefFile's loops).
-        erepOuka = erepOther
         ' Report that receives the blocks built from an item's own lines (KOKUDOKOUSTUUSYOU). Its
         ' value is given explicitly, so it must stay the last member.
         Head = erepDaika1
@@ -340,8 +336,6 @@ Partial Friend Class ClassPdfDef
         esecBodyInfo
         esecBodyCol
         esecEnd
-        ' Last section that rules are kept for.
-        esecHosoku = esecBodyCol
     End Enum
 
     Private Enum EnumStackType As Integer

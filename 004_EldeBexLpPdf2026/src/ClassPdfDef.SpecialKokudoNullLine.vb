@@ -487,7 +487,7 @@ Partial Friend Class ClassPdfDef
 
         On Error Resume Next
         Using sForm As New FormSpecial
-            sForm.ShowMethod0(CInt(eTargetReport))
+            sForm.ShowReportLines(CInt(eTargetReport))
         End Using
 
         For n As Integer = 0 To gdtHead.Rows.Count - 1

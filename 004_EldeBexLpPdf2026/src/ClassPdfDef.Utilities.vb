@@ -7,7 +7,7 @@ Partial Friend Class ClassPdfDef
     Private areaTexts As New Hashtable
     Private mcoToId(5) As Collection
     Private msColName(55) As String
-    Private mtJokenValue(16, 6, 55, 7) As Object
+    Private mtJokenValue(EnumReport.erepEnd, EnumSection.esecEnd, EnumCol.eColEnd, EnumStackType.esttEnd) As Object
     Private Const mlMUSI_ON_THIS_JYOKEN As Integer = 32
     Private mnValNumberTemp As Integer = 1
 

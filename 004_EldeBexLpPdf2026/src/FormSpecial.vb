@@ -18,7 +18,7 @@ Friend Class FormSpecial
     End Sub
 
     ''' <summary>Shows the lines (LineNo above 0) of the report reportId as a modal dialog.</summary>
-    Friend Sub ShowMethod0(ByVal reportId As Integer)
+    Friend Sub ShowReportLines(ByVal reportId As Integer)
         Dim dv As New DataView(ModuleDataBase.gdtHead, "ReportId=" & reportId & " AND LineNo>0", "ReportNo,LineNo", DataViewRowState.CurrentRows)
         grdLines.AutoGenerateColumns = False
         For Each sCol As String In {"hName", "hStand", "hUnit", "Quantity1", "Temp1"}
